@@ -537,6 +537,25 @@ Public Module Module1
         CustomerMaster
         AccountOpening
         SaleRestaurant
+        ProductMaster
+        ProductStoreData
+        StockJournal
+        AccountReceive
+        AccountPayment
+        AccountJournal
+        AccountContra
+        AccountDebitCreditNote
+        PurchaseInvoice
+        SaleInvoice
+        MaterialRequest
+        MaterialIssue
+    End Enum
+
+    ''' <summary>
+    ''' Values of MigrationMode: No for an existing target database, whose master data is kept.
+    ''' </summary>
+    Enum Migration
+        No = 0
     End Enum
 
     ''' <summary>

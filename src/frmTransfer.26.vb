@@ -231,6 +231,10 @@ Partial Public Class frmTransfer
         TenDigit = 10
     End Enum
 
+    Public Enum pictureLabel
+        Min
+    End Enum
+
     Public Delegate Sub UpdateTextHandler(ByVal s As Object)
 
 End Class
