@@ -1536,4 +1536,26 @@ Public Class clsDataAccess
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Checks one XML batch (an Sql element holding Insert, Update, Delete and sql elements) with
+    ''' XMLValidator.ValidateXML and saves it through clsXmlUtility.SaveXmlData in this process, in
+    ''' one transaction with iCommandTimeout seconds per command. A refused batch writes nothing.
+    ''' Every error, a refused batch included, reaches the caller. The batch is used up either way:
+    ''' xElement is Nothing afterwards, so the caller's next batch starts empty.
+    ''' bSendToOutBox, bSQLFound, bForAllLocation and bMLOutbox are the outbox options of the
+    ''' batch; this program keeps no outbox, so they are taken and not acted on.
+    ''' </summary>
+    Public Shared Sub InsertUpdateDelete(ByRef xElement As XElement, ByVal bSendToOutBox As Boolean, ByVal iMLDataType As MLExportImportDataType, ByVal iCreateLocationID As Integer, ByVal iModifyLocationID As Integer, ByVal iForOrToLocationID As Integer, ByVal iFromLocationID As Integer, ByVal sExportTableName As String, ByVal sExportTableColumnName As String, ByVal bSQLFound As Boolean, ByVal bForAllLocation As Boolean, ByVal bMLOutbox As Boolean, ByVal iCommandTimeout As Integer)
+        Dim objXMLValidator As New XMLValidator
+        Dim objOutput As Object = Nothing
+        Try
+            ' ValidateXML throws on the first failed check.
+            If objXMLValidator.ValidateXML(xElement, iMLDataType) Then
+                clsXmlUtility.SaveXmlData(xElement.ToString(SaveOptions.DisableFormatting), sExportTableName, sExportTableColumnName, "", True, iMLDataType, iCreateLocationID, iModifyLocationID, iForOrToLocationID, iFromLocationID, "", objOutput, iCommandTimeout)
+            End If
+        Finally
+            xElement = Nothing
+        End Try
+    End Sub
+
 End Class

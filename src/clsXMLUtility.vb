@@ -316,8 +316,75 @@ Public Class clsXmlUtility
             End If
         End Try
     End Sub
-    Public Shared Sub SaveXmlData(ByVal sXML As String, ByVal sExportTableName As String, ByVal sExportTableColumnName As String, ByVal sEndPointColumnName As String, ByVal bFromFrontEnd As Boolean, ByVal iMLDataType As Integer, ByVal iCreateLocationID As Integer, ByVal iModifyLocationID As Integer, ByVal iForOrToLocationID As Integer, ByVal iFromLocationID As Integer, ByVal strReturnKey As String, ByRef Output1 As Object)
+    ''' <summary>
+    ''' Runs the elements of one batch in order, on one connection and in one transaction:
+    ''' Insert, Update, Delete and sql, as AddXmlForInsert, AddXmlForUpdate, AddXmlForDelete and
+    ''' AddXmlForQuery build them. An Insert with GenerateID gets its IDColumnName from
+    ''' GenerateSerialNumber, and the number is kept under its KeyName for the FKey columns after it.
+    ''' Commits at the end; on an error rolls back and passes the error on. The export, end-point
+    ''' and return-key arguments and the other locations serve the outbox, which this program does
+    ''' not keep; they are not used here.
+    ''' </summary>
+    Public Shared Sub SaveXmlData(ByVal sXML As String, ByVal sExportTableName As String, ByVal sExportTableColumnName As String, ByVal sEndPointColumnName As String, ByVal bFromFrontEnd As Boolean, ByVal iMLDataType As Integer, ByVal iCreateLocationID As Integer, ByVal iModifyLocationID As Integer, ByVal iForOrToLocationID As Integer, ByVal iFromLocationID As Integer, ByVal strReturnKey As String, ByRef Output1 As Object, Optional ByVal iCommandTimeout As Integer = 600)
+        Dim xElementRoot As XElement = Nothing
+        Dim sqlConnection As SqlConnection = Nothing
+        Dim my_Transaction As SqlTransaction = Nothing
+        Dim sqlCommand As SqlCommand = Nothing
+        ' KeyName -> generated number, for this batch only
+        Dim hashTable As New Hashtable
+        Dim strTableName As String = ""
+        Dim sIDColumnName As String = ""
+        Dim dblSerial As Double = 0
 
+        xElementRoot = System.Xml.Linq.XElement.Parse(sXML, LoadOptions.PreserveWhitespace)
+        sqlConnection = New SqlConnection(GLOBAL_HashTable(HTKey.ConnectionString).ToString)
+        sqlConnection.Open()
+        my_Transaction = sqlConnection.BeginTransaction("MyTransaction")
+        Try
+            For Each xElementSql As XElement In xElementRoot.Elements
+                sqlCommand = New SqlCommand("", sqlConnection)
+                sqlCommand.CommandTimeout = iCommandTimeout
+                sqlCommand.Transaction = my_Transaction
+                Select Case xElementSql.Name.LocalName.ToLower
+                    Case "insert"
+                        strTableName = xElementSql.Attribute("Table").Value
+                        If xElementSql.Attributes("GenerateID").Any Then
+                            'The new number goes in as one more column
+                            sIDColumnName = xElementSql.Attribute("IDColumnName").Value
+                            dblSerial = GenerateSerialNumber(sqlConnection, strTableName, sIDColumnName, iCreateLocationID, my_Transaction)
+                            xElementSql.SetElementValue(sIDColumnName, dblSerial)
+                            If xElementSql.Attributes("KeyName").Any Then
+                                hashTable(xElementSql.Attribute("KeyName").Value) = dblSerial
+                            End If
+                        End If
+                        sqlCommand.CommandText = "INSERT INTO " & strTableName & " (" & GetColumnNameFromXmlNode(xElementSql) & ") VALUES (" & GetParmFromXml(xElementSql) & ")"
+                        AddParValue(xElementSql, sqlCommand, sqlConnection, strTableName, my_Transaction, hashTable)
+                        sqlCommand.ExecuteNonQuery()
+                    Case "update"
+                        strTableName = xElementSql.Attribute("Table").Value
+                        sIDColumnName = ""
+                        If xElementSql.Attributes("IDColumnName").Any Then
+                            sIDColumnName = xElementSql.Attribute("IDColumnName").Value
+                        End If
+                        sqlCommand.CommandText = "UPDATE " & strTableName & GetUpdateCommand(xElementSql, sIDColumnName)
+                        AddParValue(xElementSql, sqlCommand, sqlConnection, strTableName, my_Transaction, hashTable, sIDColumnName, IUD.Update)
+                        sqlCommand.ExecuteNonQuery()
+                    Case "delete"
+                        strTableName = xElementSql.Attribute("Table").Value
+                        sqlCommand.CommandText = "DELETE FROM " & strTableName & GetDeleteCommand(xElementSql)
+                        sqlCommand.ExecuteNonQuery()
+                    Case "sql"
+                        sqlCommand.CommandText = xElementSql.Value
+                        sqlCommand.ExecuteNonQuery()
+                End Select
+            Next
+            my_Transaction.Commit()
+        Catch ex As Exception
+            my_Transaction.Rollback("MyTransaction")
+            Throw
+        Finally
+            sqlConnection.Close()
+        End Try
     End Sub
 
     Public Shared Sub SendDataToOutBox(ByVal strXMLData As String, ByVal iMLDataType As Integer, ByVal sExportTableName As String, ByVal sExportTableColumnName As String, ByVal sEndPointColumnName As String, ByVal myTransaction As SqlTransaction, ByVal sqlConnection As SqlConnection, ByVal iCreateLocationID As Integer, ByVal iModifyLocationID As Integer, ByVal iForOrToLocationID As Integer, ByVal iFromLocationID As Integer, Optional ByVal bSQLFound As Boolean = False)
