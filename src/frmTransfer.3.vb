@@ -169,7 +169,7 @@ Partial Public Class frmTransfer
         ' DateDiff under the current culture. For 135 elapsed minutes the labels read "2 : 15
         ' Hrs".
         If Not Time.Text = "" Then
-            Hr = DateDiff(DateInterval.Minute, StartTime, Now)
+            Hr = DateDiff(DateInterval.Minute, CDate(StartTime), Now)
             Min = Math.Floor(Hr / 60)
             Hr = Hr Mod 60
             Duration.Text = Min & " : " & Hr & " Hrs"
