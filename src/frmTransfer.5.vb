@@ -80,8 +80,9 @@ Partial Public Class frmTransfer
             If My.Computer.FileSystem.FileExists(System.Windows.Forms.Application.StartupPath & "\MainFiles\FR6BlankDB.mdf") Then
 
                 If My.Computer.FileSystem.FileExists(System.Windows.Forms.Application.StartupPath & "\Data\" & DBName & ".mdf") = False Then
-                    ' OnlyErrorDialogs shows a dialog only if the copy fails.
-                    My.Computer.FileSystem.CopyFile(System.Windows.Forms.Application.StartupPath & "\MainFiles\FR6BlankDB.mdf", System.Windows.Forms.Application.StartupPath & "\Data\" & DBName & ".mdf", Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs)
+                    ' A failed copy throws, and CopyDB then returns False. (Mono's CopyFile overload
+                    ' with a UIOption copies directories only, so the plain overload is used.)
+                    My.Computer.FileSystem.CopyFile(System.Windows.Forms.Application.StartupPath & "\MainFiles\FR6BlankDB.mdf", System.Windows.Forms.Application.StartupPath & "\Data\" & DBName & ".mdf")
                     Return True
                 Else
                     Return False

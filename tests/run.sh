@@ -15,5 +15,11 @@ mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe --data "$data" > "$log" 2>&1 
 server=$!
 trap 'kill $server 2>/dev/null || true' EXIT
 for _ in $(seq 1 100); do grep -q "listening" "$log" && break; sleep 0.2; done
-export MONO_IOMAP=all FR5_SAMPLE_SQL="$top/tests/Data/FR5Sample.sql"
-xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests/DataTransfer.Tests/DataTransfer.Tests.vbproj --no-build -v q -nologo "$@"
+export MONO_IOMAP=all
+# The console runner sits beside the program (see the test project): extra arguments such as
+# "-class DataTransfer.Tests.StartTests" choose tests.
+bin=tests/DataTransfer.Tests/bin/Debug/net48
+status=0
+xvfb-run -a -s "-screen 0 1280x1024x24" mono "$bin/xunit.console.exe" "$bin/DataTransfer.Tests.dll" -noshadow -xml "$data/results.xml" "$@" || status=$?
+sed -n 's/.*<assembly [^>]* passed="\([0-9]*\)" failed="\([0-9]*\)" skipped="\([0-9]*\)".*/\1 passed, \2 failed, \3 skipped/p' "$data/results.xml"
+exit $status

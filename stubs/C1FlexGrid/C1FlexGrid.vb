@@ -84,6 +84,16 @@ Namespace C1.Win.C1FlexGrid
             RequestPaint()
         End Sub
 
+        ''' <summary>The image a cell shows, or Nothing.</summary>
+        Public Function GetCellImage(ByVal row As Integer, ByVal col As Integer) As Image
+            SyncLock SyncRoot
+                CheckCell(row, col)
+                Dim cellImage As Image = Nothing
+                m_Rows.List(row).Images.TryGetValue(col, cellImage)
+                Return cellImage
+            End SyncLock
+        End Function
+
         ''' <summary>Empties every cell of values and images; rows, columns and styles stay.</summary>
         Public Sub Clear()
             SyncLock SyncRoot
