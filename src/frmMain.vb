@@ -271,7 +271,7 @@ Public Class frmMain
 
 
             SQLCommString = "SELECT DesignationID,DesignationName,BackDays,PostDays FROM Designation " & _
-             "where DesignationName not in('[NONE]','[None]')"
+             "where DesignationName not in('[NONE]','[None]','Administrator')"
             ds(0) = clsDataAccess.ExecuteDataSet(SQLCommString, FR5Conn)
 
             Dim DesiRow As DataRow
@@ -910,6 +910,8 @@ Public Class frmMain
                 ds(1) = clsDataAccess.ExecuteDataSet("select MatrixID,MatrixName from MatrixMaster where MatrixName=@p0", FR6Conn, MatrixDesc)
                 If ds(1).Tables(0).Rows.Count > 0 Then MatrixId1 = Val(ds(1).Tables(0).Rows(0).Item("MatrixID").ToString)
                 ds(1) = Nothing
+
+                clsDataAccess.InsTableData("insert into ProductChildMaster(ProductID,ChildID,ProductChildID,AccountID,MatrixID,SellingPrice,PurchaseCost,PurchaseRate,MinusPercent,PlusPercent,MRP,Markup,Margin,Discount) values(@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9,@p10,@p11,@p12,@p13)", ProductId1, ChildId, ProductChildId, AccountId1, MatrixId1, SalesPrice, PurchaseCost, PurchasePrice, MinusPercent, PlusPercent, MaxRetailPrice, Markup, Margin, Discount)
 
                 ProgressBar1.Value = counter
                 counter = counter + 1
