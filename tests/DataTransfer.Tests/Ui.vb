@@ -9,20 +9,34 @@ Imports System.Threading
 Public Class Ui
     Implements IDisposable
 
-    Private ReadOnly m_Thread As Thread
+    ' Mono's WindowsFormsSynchronizationContext posts to one control made on the first thread that
+    ' made a window, so a BackgroundWorker completes only on that thread: every program runs, one
+    ' after another, on one UI thread that lives as long as the tests.
+    Private Shared ReadOnly Starts As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly m_Ended As New ManualResetEventSlim
     Private m_MainForm As Form
 
+    Shared Sub New()
+        Dim uiThread As New Thread(Sub()
+                                       For Each start As Action In Starts.GetConsumingEnumerable()
+                                           start()
+                                       Next
+                                   End Sub)
+        uiThread.SetApartmentState(ApartmentState.STA)
+        uiThread.IsBackground = True
+        uiThread.Start()
+    End Sub
+
     Public Sub New(ByVal ParamArray args As String())
-        m_Thread = New Thread(Sub()
-                                  Try
-                                      Call New DataTransfer.My.MyApplication().Run(args)
-                                  Catch ex As Exception
-                                      Console.WriteLine("program ended with " & ex.ToString())
-                                  End Try
-                              End Sub)
-        m_Thread.SetApartmentState(ApartmentState.STA)
-        m_Thread.IsBackground = True
-        m_Thread.Start()
+        Starts.Add(Sub()
+                       Try
+                           Call New DataTransfer.My.MyApplication().Run(args)
+                       Catch ex As Exception
+                           Console.WriteLine("program ended with " & ex.ToString())
+                       Finally
+                           m_Ended.Set()
+                       End Try
+                   End Sub)
         Dim deadline As Date = Now.AddSeconds(60)
         While m_MainForm Is Nothing AndAlso Now < deadline
             Thread.Sleep(100)
@@ -32,6 +46,8 @@ Public Class Ui
             End Try
         End While
         If m_MainForm Is Nothing Then Throw New TimeoutException("the program showed no window")
+        ' The handle comes before Load; a call through the message loop returns once Load has run.
+        Run(Function() m_MainForm.Visible)
     End Sub
 
     Public ReadOnly Property MainForm() As Form
@@ -42,7 +58,7 @@ Public Class Ui
 
     Public ReadOnly Property Ended() As Boolean
         Get
-            Return Not m_Thread.IsAlive
+            Return m_Ended.IsSet
         End Get
     End Property
 
@@ -77,22 +93,29 @@ Public Class Ui
 
     ''' <summary>
     ''' Waits for a message box, presses its button with the given text, and returns the message it
-    ''' showed. The click goes through BeginInvoke, as the box's own loop runs on the UI thread.
+    ''' showed once the box has closed. The click goes through BeginInvoke, as the box's own loop
+    ''' runs on the UI thread; waiting for the close keeps the next action out of that loop.
     ''' </summary>
     Public Function Answer(ByVal buttonText As String, Optional ByVal seconds As Integer = 60) As String
         Dim message As String = Nothing
+        Dim box As Form = Nothing
         Dim found As Boolean = WaitFor(Function()
                                            For Each f As Form In Application.OpenForms
                                                If f.GetType().Name = "MessageBoxForm" Then
                                                    message = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                                                    Dim button As Button = f.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = buttonText)
                                                    f.BeginInvoke(New Action(AddressOf button.PerformClick))
+                                                   box = f
                                                    Return True
                                                End If
                                            Next
                                            Return False
                                        End Function, seconds)
         If Not found Then Throw New TimeoutException("no message box to answer " & buttonText)
+        Dim deadline As Date = Now.AddSeconds(seconds)
+        While Not box.IsDisposed AndAlso box.Visible AndAlso Now < deadline
+            Thread.Sleep(50)
+        End While
         Return message
     End Function
 
@@ -104,7 +127,7 @@ Public Class Ui
             Answer("Yes", 5)
         Catch ex As Exception
         End Try
-        m_Thread.Join(10000)
+        m_Ended.Wait(10000)
     End Sub
 
 End Class
