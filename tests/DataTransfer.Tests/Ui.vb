@@ -2,8 +2,8 @@ Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
-''' Starts the program as its own start does (My.MyApplication with the given arguments) on a UI
-''' thread of its own, and lets a test act on its windows as a user does: run code on that thread,
+''' Starts the program as its own start does (My.MyApplication with the given arguments) on the
+''' tests' UI thread, and lets a test act on its windows as a user does: run code on that thread,
 ''' wait for a state, find controls by name and answer message boxes.
 ''' </summary>
 Public Class Ui
