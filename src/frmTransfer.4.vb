@@ -267,7 +267,7 @@ Partial Public Class frmTransfer
         ds.Tables(0).Rows.Clear()
         GridSetting(fgFR5m1)
 
-        GridCommonSettings(fgFR6m1, fgFR5m1.Right, 50, Master1.Width / 2, Master1.Height - 55, 13, 3, ScrollBars.None)
+        GridCommonSettings(fgFR6m1, fgFR5m1.Right, 50, Master1.Width / 2, Master1.Height - 55, 12, 3, ScrollBars.None)
         GridSetting(fgFR6m1)
         fgFR6m1.Cols(1).Width = fgFR6m1.Width / 2
         fgFR6m1.Cols(0).Visible = False

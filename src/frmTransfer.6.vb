@@ -25,7 +25,7 @@ Partial Public Class frmTransfer
 
             gblImageId = 0
             ds(0) = Nothing
-            Me.ProcRow = 10
+            Me.ProcRow = 9
             Me.ProcCount = 0
 
             ' With MigrationMode 0 the progress fields are still reset, but the step reports
@@ -47,10 +47,10 @@ Partial Public Class frmTransfer
                     clsDataAccess.InsTableData("insert into citymaster(CityName,StateID) values('" & dsRow(1).ToString.Replace("'", "''") & "'," & dsRow2(0) & ")")
                 Next
                 ds(1) = Nothing
-                Me.ProcRow = 10
-                ' Column 1 of grid row 10 shows how many source rows have been handled, whether or
+                Me.ProcRow = 9
+                ' Column 1 of grid row 9 shows how many source rows have been handled, whether or
                 ' not they were inserted.
-                Me.fgFR6m1.Item(10, 1) = I
+                Me.fgFR6m1.Item(9, 1) = I
                 I += 1
             Next
 
@@ -84,7 +84,7 @@ Partial Public Class frmTransfer
 
             gblImageId = 0
             ds(0) = Nothing
-            Me.ProcRow = 11
+            Me.ProcRow = 10
             Me.ProcCount = 0
             If MigrationMode = 0 Then
                 Return True
@@ -133,8 +133,8 @@ Partial Public Class frmTransfer
                             CreateLog("TransferGroupMaster-- " & Ex.Message)
                         End If
                     End Try
-                    Me.ProcRow = 11
-                    Me.fgFR6m1.Item(11, 1) = I
+                    Me.ProcRow = 10
+                    Me.fgFR6m1.Item(10, 1) = I
                     I += 1
                 End If
             Next
@@ -170,7 +170,7 @@ Partial Public Class frmTransfer
 
             ds(0) = Nothing
             gblImageId = 0
-            Me.ProcRow = 12
+            Me.ProcRow = 11
             Me.ProcCount = 0
             If MigrationMode = 0 Then
                 Return True
@@ -237,8 +237,8 @@ Partial Public Class frmTransfer
                     End Try
                 End If
 
-                Me.ProcRow = 12
-                Me.fgFR6m1.Item(12, 1) = I
+                Me.ProcRow = 11
+                Me.fgFR6m1.Item(11, 1) = I
                 I += 1
             Next
 

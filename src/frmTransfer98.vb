@@ -227,8 +227,8 @@ Partial Public Class frmTransfer
             FR6Conn.Open()
             ds(0) = Nothing
             gblImageId = 0
-            ' Size progress is written to grid row 6, the same row TransferDesignationMaster uses.
-            ProcRow = 6
+            ' Size progress is written to grid row 5, the row of SizeMaster in the source list.
+            ProcRow = 5
             ProcCount = 0
             If MigrationMode = Migration.No Then
                 Return True
@@ -251,8 +251,8 @@ Partial Public Class frmTransfer
                     End If
                 End Try
 
-                ProcRow = 6
-                fgFR6m1(6, 1) = I
+                ProcRow = 5
+                fgFR6m1(5, 1) = I
                 I = I + 1
             Next
             ds(0) = Nothing
@@ -322,7 +322,7 @@ Partial Public Class frmTransfer
             FR6Conn.Open()
             gblImageId = 0
             ds(0) = Nothing
-            ProcRow = 7
+            ProcRow = 6
             ProcCount = 0
             If MigrationMode = Migration.No Then
                 Return True
@@ -341,8 +341,8 @@ Partial Public Class frmTransfer
                         CreateLog("TransferCostCenterMaster -- " & ex.Message)
                     End If
                 End Try
-                ProcRow = 7
-                fgFR6m1(7, 1) = I
+                ProcRow = 6
+                fgFR6m1(6, 1) = I
                 I = I + 1
             Next
             ds(0) = Nothing
@@ -361,7 +361,7 @@ Partial Public Class frmTransfer
             FR6Conn.Open()
             ds(0) = Nothing
             gblImageId = 0
-            ProcRow = 8
+            ProcRow = 7
             ProcCount = 0
             If MigrationMode = Migration.No Then
                 Return True
@@ -381,8 +381,8 @@ Partial Public Class frmTransfer
                     End If
                 End Try
 
-                ProcRow = 8
-                fgFR6m1(8, 1) = I
+                ProcRow = 7
+                fgFR6m1(7, 1) = I
                 I = I + 1
             Next
 
@@ -402,7 +402,7 @@ Partial Public Class frmTransfer
             FR6Conn.Open()
             gblImageId = 0
             ds(0) = Nothing
-            ProcRow = 9
+            ProcRow = 8
             ProcCount = 0
             If MigrationMode = Migration.No Then
                 Return True
@@ -416,7 +416,7 @@ Partial Public Class frmTransfer
                 ' states and returns False. DISTINCT in the query means each country name is
                 ' inserted only once.
                 clsDataAccess.InsTableData("insert into countrymaster(CountryName) values('" & Replace(Row(0).ToString, "'", "''") & "')")
-                fgFR6m1(9, 1) = I
+                fgFR6m1(8, 1) = I
                 I = I + 1
             Next
             ds(0) = Nothing
@@ -430,7 +430,7 @@ Partial Public Class frmTransfer
                     clsDataAccess.InsTableData("insert into statemaster(StateName,CountryID) values('" & Replace(Row(0).ToString, "'", "''") & "'," & Row1(0) & ")")
                 Next
                 ds(1) = Nothing
-                ProcRow = 9
+                ProcRow = 8
                 ProcCount = I
                 I = I + 1
             Next
