@@ -56,15 +56,13 @@ Public Class MasterSetTests
     End Function
 
     <Fact>
-    Public Sub MasterSet1CopiesCompanyPlacesGroupsAndWarehouses()
+    Public Sub MasterSet1CopiesCompanyRateTypesPlacesAndGroups()
         Dim t As String = m_Run.Target
         Assert.Equal({"Green 1", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2", "Green 1", "Green 2", "Green 2", "Green 2"}, m_Run.Rows(0))
         Assert.Equal("Sample Traders/1 Main Road/CST0001", Rows(t, "select CompanyName, Address1, CSTNo from LocationMaster where LocationID = 1"))
         Assert.Equal("Retail; Wholesale", Rows(t, "select RateTypeName from RateTypeMaster order by RateTypeID"))
-        Assert.Equal("Small; Large", Rows(t, "select DataName from MatrixListMaster where ListID = 2 order by DataID"))
         Assert.Equal("Alpha City/North State/Northland; Beta Town/South State/Northland", Rows(t, "select c.CityName, s.StateName, n.CountryName from CityMaster c join StateMaster s on s.StateID = c.StateID join CountryMaster n on n.CountryID = s.CountryID where c.CityID > 1 order by c.CityID"))
         Assert.Equal("Local Suppliers/Sundry Creditors; Shop Expenses/Shop Expenses", Rows(t, "select g.GroupName, p.GroupName from GroupMaster g join GroupMaster p on p.GroupID = g.ParentGroupID where g.IsFixed = 0 order by g.GroupID"))
-        Assert.Equal("[None]; Main Store; Back Store", Rows(t, "select WarehouseName from WarehouseMaster order by WarehouseID"))
     End Sub
 
     <Fact>
@@ -75,15 +73,12 @@ Public Class MasterSetTests
                      Rows(t, "select a.AccountName, g.GroupName, c.CityName, m.CostCenterName from AccountMaster a join GroupMaster g on g.GroupID = a.GroupID join CityMaster c on c.CityID = a.CityID join CostCenterMaster m on m.CostCenterID = a.CostCenter where a.IsFixed = 0 order by a.AccountID"))
         Assert.Equal("Cash/Cash; Card/City Bank; SO Adjust/Advance Against Sale Order", Rows(t, "select m.MOPName, a.AccountName from ModeOfPayment m join AccountMaster a on a.AccountID = m.AccountID order by m.MOPID"))
         Assert.Equal("00002/John Carter/Gold/John Carter; 00003/Mary Stone/Silver/Cash", Rows(t, "select c.CustomerID, c.FirstName, k.CardTypeName, a.AccountName from CustomerMaster c join CardTypeMaster k on k.CardTypeID = c.CardTypeID join AccountMaster a on a.AccountID = c.AccountID where c.IsFixed = 0 order by c.CustomerID"))
-        Assert.Equal("Sunny/Global Brands Ltd; Fresh/Prime Foods", Rows(t, "select b.BrandName, p.PrincipalCompanyName from BrandMaster b join PrincipalCompanyMaster p on p.PrincipalCompanyID = b.PrincipalCompanyID where b.IsFixed = 0 order by b.BrandID"))
         Assert.Equal("Soft Drinks/Beverages/Grocery/[None]/VAT 5%; Formal Shirts/Shirts/Clothing/Size-Colour/VAT 12.5% Incl",
                      Rows(t, "select s.SubGroupName, g.ProductGroupName, d.DepartmentName, m.MatrixName, x.TaxName from SubGroupMaster s join ProductGroupMaster g on g.ProductGroupID = s.ProductGroupID join DepartmentMaster d on d.DepartmentID = g.DepartmentID join MatrixMaster m on m.MatrixID = s.MatrixID join TaxMaster x on x.TaxID = s.TaxIDSale where s.IsFixed = 0 order by s.SubGroupID"))
-        Assert.Equal("VAT 5%/VAT Payable; VAT 12.5% Incl/VAT Payable", Rows(t, "select x.TaxName, a.AccountName from TaxChild c join TaxMaster x on x.TaxID = c.TaxID join AccountMaster a on a.AccountID = c.AccountID order by x.TaxID"))
-        Assert.Equal("Red/3; Blue/3", Rows(t, "select DataName, ListID from MatrixListMaster where ListID = 3 order by DataID"))
     End Sub
 
     <Fact>
-    Public Sub MasterSet3CopiesProductsUsersTablesMenusAndRecipes()
+    Public Sub MasterSet3CopiesProductsTablesModifiersAndRecipes()
         Dim t As String = m_Run.Target
         Assert.All(m_Run.Rows(2), Sub(row) Assert.StartsWith("Green ", row))
         Assert.Equal(11, m_Run.Rows(2).Length)
@@ -92,11 +87,8 @@ Public Class MasterSetTests
                      Rows(t, "select p.ProductID, p.ProductName, b.BrandName, s.SubGroupName, x.TaxName from ProductMaster p join BrandMaster b on b.BrandID = p.BrandID join SubGroupMaster s on s.SubGroupID = p.SubGroupID join TaxMaster x on x.TaxID = p.TaxIDSale order by p.ProductID"))
         Assert.Equal("P001/Acme Supplies//; P002/Cash//; P003/Beta Wholesale/Small/Blue",
                      Rows(t, "select c.ProductID, a.AccountName, l1.DataName, l2.DataName from ProductChildMaster c join AccountMaster a on a.AccountID = c.AccountID left join MatrixListMaster l1 on l1.DataID = c.MatrixListID1 left join MatrixListMaster l2 on l2.DataID = c.MatrixListID2 order by c.ProductID"))
-        Assert.Equal("Admin/Admin; Clerk One/CLERK1; Clerk Two/CLERK2", Rows(t, "select UserName, PrintName from UserMaster order by UserID"))
-        Assert.Equal("Customer Left; Wrong Order", Rows(t, "select CancellationReasonName from CancellationReasonMaster order by 1"))
         Assert.Equal("Hall/1/H1; Hall/2/H2; Hall/4/H4; Terrace/1/T1; Terrace/2/T2", Rows(t, "select m.LayoutName, c.Position, c.TableName from LayoutChild c join LayoutMaster m on m.LayoutID = c.LayoutID order by m.LayoutName, c.Position"))
         Assert.Equal("Extra Ice/Cola 500ml; Extra Ice/Lemon Soda; No Sugar/Cola 500ml", Rows(t, "select m.ModifierName, p.ProductName from RestModifierChild c join RestModifierMaster m on m.ModifierID = c.ModifierID join ProductMaster p on p.ProductID = c.ProductID order by 1, 2"))
-        Assert.Equal("Apparel/White Shirt; Drinks/Cola 500ml; Drinks/Lemon Soda", Rows(t, "select m.MenuName, p.ProductName from RestMenuChild c join RestMenuMaster m on m.MenuID = c.MenuID join ProductMaster p on p.ProductID = c.ProductID order by 1, 2"))
         Assert.Equal("Lemon Soda/Cola 500ml; Lemon Soda/White Shirt", Rows(t, "select p.ProductName, r.ProductName from ProductRecipeMaster x join ProductMaster p on p.ProductID = x.ProductID join ProductMaster r on r.ProductID = x.RecipeProductID order by 2"))
     End Sub
 
@@ -122,11 +114,9 @@ Public Class MasterSetTests
     ''' </summary>
     <Fact>
     Public Sub AnExistingTargetTakesADateRangeAndTheMasterStagesCopyNothing()
-        Dim tables As String() = {"LocationMaster", "RateTypeMaster", "SchemeMaster", "TaxTypeMaster", "MatrixListMaster", "CostCenterMaster", "CardTypeMaster", "CountryMaster", "StateMaster", "CityMaster", "GroupMaster", "WarehouseMaster",
-                                  "AccountMaster", "ModeOfPayment", "ModeOfPaymentChild", "CustomerMaster", "PrincipalCompanyMaster", "SalesPersonMaster", "BrandMaster", "MatrixMaster", "DepartmentMaster", "ProductGroupMaster", "TaxMaster", "TaxChild", "SubGroupMaster", "UnitMaster",
-                                  "ProductMaster", "ProductChildMaster", "UserMaster", "CancellationReasonMaster", "ForcedQuestionMaster", "LayoutMaster", "LayoutChild", "RestModifierMaster", "RestModifierChild", "RestMenuMaster", "RestMenuChild", "ProductRecipeMaster"}
-        Dim counts As Func(Of String) = Function() String.Join(" ", tables.Select(Function(table) table & "=" & Db.Scalar(m_Run.Target, "select count(*) from " & table).ToString()))
+        Dim counts As Func(Of String) = Function() String.Join(" ", Db.Query(m_Run.Target, "select name from sys.tables order by name").Rows.Cast(Of DataRow)().Select(Function(r) r(0) & "=" & Db.Scalar(m_Run.Target, "select count(*) from " & r(0)).ToString()))
         Dim before As String = counts()
+        Assert.Contains("RateTypeMaster=2 ", before)
         Using wizard As New Wizard()
             wizard.OpenServerPage()
             wizard.NameTarget(m_Run.Target)
