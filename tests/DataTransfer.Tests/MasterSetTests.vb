@@ -18,18 +18,26 @@ Public Class MasterSetRun
             wizard.StartNewMigration(Target)
             For stage As Integer = 0 To 2
                 If stage > 0 Then NextStage(wizard, stage)
-                wizard.Migrate()
+                Migrate(wizard)
                 Rows.Add(GridRows(wizard, Grids(stage)))
             Next
         End Using
     End Sub
 
-    ''' <summary>Next to the stage's page, and waits until its Migrate button shows.</summary>
+    ''' <summary>Next to the stage's page.</summary>
     Public Shared Sub NextStage(ByVal wizard As Wizard, ByVal stage As Integer)
         wizard.Click("btnNext")
         Assert.True(wizard.WaitForPage(Pages(stage)), Pages(stage) & " did not show")
-        Dim migrate As Button = wizard.Find(Of Button)("Button1")
-        Assert.True(wizard.WaitFor(Function() migrate.Visible), "Migrate did not show")
+    End Sub
+
+    ''' <summary>
+    ''' Migrate once it can be pressed: the page's name changes before the wizard's timer shows
+    ''' the button, and a press on a hidden button does nothing.
+    ''' </summary>
+    Public Shared Sub Migrate(ByVal wizard As Wizard)
+        Dim button As Button = wizard.Find(Of Button)("Button1")
+        Assert.True(wizard.WaitFor(Function() button.CanSelect), "Migrate did not show")
+        wizard.Migrate()
     End Sub
 
     Public Shared Function GridRows(ByVal wizard As Wizard, ByVal gridName As String) As String()
@@ -101,7 +109,7 @@ Public Class MasterSetTests
             wizard.StartNewMigration(target)
             Db.Query(target, "insert into RateTypeMaster(RateTypeName) values('Retail')")
             Dim logged As Integer = If(IO.File.Exists(log), IO.File.ReadAllText(log).Length, 0)
-            wizard.Migrate()
+            MasterSetRun.Migrate(wizard)
             Assert.Equal("Green 2", MasterSetRun.GridRows(wizard, "fgFR6m1")(1))
             Assert.Contains("TransferRateTypeMaster -- RateTypeName Change to 00001", IO.File.ReadAllText(log).Substring(logged))
         End Using
@@ -128,7 +136,7 @@ Public Class MasterSetTests
             MasterSetRun.NextStage(wizard, 0)
             For stage As Integer = 0 To 2
                 If stage > 0 Then MasterSetRun.NextStage(wizard, stage)
-                wizard.Migrate()
+                MasterSetRun.Migrate(wizard)
                 Assert.All(MasterSetRun.GridRows(wizard, MasterSetRun.Grids(stage)), Sub(row) Assert.StartsWith("Green ", row))
             Next
         End Using
