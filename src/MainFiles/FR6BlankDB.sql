@@ -611,7 +611,8 @@ CREATE TABLE LayoutChild (
 
 -- ---------------------------------------------------------------------------------------------
 -- Purchase side. SubTotal, TaxTotal and RoundOffAmt are read (balancing updates, postings)
--- but not written by the transfers; they keep their default 0.
+-- but not written by the transfers: SubTotal and TaxTotal follow the lines (triggers below the
+-- sale side), RoundOffAmt keeps its default 0 until a transfer's update.
 -- ---------------------------------------------------------------------------------------------
 
 CREATE TABLE PurchaseOrderHeader (
@@ -1017,6 +1018,43 @@ CREATE TABLE SaleReturnPayment (
     IsTIP bit DEFAULT 0,
     CONSTRAINT FK_SaleReturnPayment_SaleReturnHeader FOREIGN KEY (SerialNumber) REFERENCES SaleReturnHeader (SerialNumber) ON DELETE CASCADE
 );
+
+-- A bill's totals follow its lines: TaxTotal is the sum of the lines' tax amounts, and on the
+-- purchase side SubTotal is the sum of quantity times cost, so that BillAmount = SubTotal +
+-- TaxTotal + OtherCharges - OtherDiscount (the balancing updates) and the postings balance.
+
+CREATE TRIGGER PurchaseOrderDetail_Totals AFTER INSERT ON PurchaseOrderDetail BEGIN
+    UPDATE PurchaseOrderHeader SET SubTotal = (SELECT SUM(Quantity * PurchaseCost) FROM PurchaseOrderDetail WHERE SerialNumber = NEW.SerialNumber),
+        TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM PurchaseOrderDetail WHERE SerialNumber = NEW.SerialNumber)
+    WHERE SerialNumber = NEW.SerialNumber;
+END;
+
+CREATE TRIGGER PurchaseDetail_Totals AFTER INSERT ON PurchaseDetail BEGIN
+    UPDATE PurchaseHeader SET SubTotal = (SELECT SUM(Quantity * PurchaseCost) FROM PurchaseDetail WHERE SerialNumber = NEW.SerialNumber),
+        TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM PurchaseDetail WHERE SerialNumber = NEW.SerialNumber)
+    WHERE SerialNumber = NEW.SerialNumber;
+END;
+
+CREATE TRIGGER PurchaseReturnDetail_Totals AFTER INSERT ON PurchaseReturnDetail BEGIN
+    UPDATE PurchaseReturnHeader SET SubTotal = (SELECT SUM(Quantity * PurchaseCost) FROM PurchaseReturnDetail WHERE SerialNumber = NEW.SerialNumber),
+        TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM PurchaseReturnDetail WHERE SerialNumber = NEW.SerialNumber)
+    WHERE SerialNumber = NEW.SerialNumber;
+END;
+
+CREATE TRIGGER SaleOrderDetail_Totals AFTER INSERT ON SaleOrderDetail BEGIN
+    UPDATE SaleOrderHeader SET TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleOrderDetail WHERE SerialNumber = NEW.SerialNumber)
+    WHERE SerialNumber = NEW.SerialNumber;
+END;
+
+CREATE TRIGGER SaleDetail_Totals AFTER INSERT ON SaleDetail BEGIN
+    UPDATE SaleHeader SET TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleDetail WHERE SerialNumber = NEW.SerialNumber)
+    WHERE SerialNumber = NEW.SerialNumber;
+END;
+
+CREATE TRIGGER SaleReturnDetail_Totals AFTER INSERT ON SaleReturnDetail BEGIN
+    UPDATE SaleReturnHeader SET TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleReturnDetail WHERE SerialNumber = NEW.SerialNumber)
+    WHERE SerialNumber = NEW.SerialNumber;
+END;
 
 -- ---------------------------------------------------------------------------------------------
 -- Stock vouchers

@@ -2,27 +2,46 @@ Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
-''' Starts the program as its own start does (My.MyApplication with the given arguments) on a UI
-''' thread of its own, and lets a test act on its windows as a user does: run code on that thread,
-''' wait for a state, find controls by name and answer message boxes.
+''' Starts the program as its own start does (My.MyApplication with the given arguments) on the UI
+''' thread the tests share, and lets a test act on its windows as a user does: run code on that
+''' thread, wait for a state, find controls by name and answer message boxes.
 ''' </summary>
 Public Class Ui
     Implements IDisposable
 
-    Private ReadOnly m_Thread As Thread
+    ''' <summary>
+    ''' Every program runs on this one thread, one after another: Mono's
+    ''' WindowsFormsSynchronizationContext posts (BackgroundWorker completions) to a control made by
+    ''' the first thread that uses it, so that thread must outlive every program.
+    ''' </summary>
+    Private Shared ReadOnly s_Programs As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private Shared ReadOnly s_Thread As Thread = StartThread()
+
+    Private ReadOnly m_Ended As New ManualResetEvent(False)
     Private m_MainForm As Form
 
+    Private Shared Function StartThread() As Thread
+        Dim t As New Thread(Sub()
+                                For Each program As Action In s_Programs.GetConsumingEnumerable()
+                                    program()
+                                Next
+                            End Sub)
+        t.SetApartmentState(ApartmentState.STA)
+        t.IsBackground = True
+        t.Start()
+        Return t
+    End Function
+
     Public Sub New(ByVal ParamArray args As String())
-        m_Thread = New Thread(Sub()
-                                  Try
-                                      Call New DataTransfer.My.MyApplication().Run(args)
-                                  Catch ex As Exception
-                                      Console.WriteLine("program ended with " & ex.ToString())
-                                  End Try
-                              End Sub)
-        m_Thread.SetApartmentState(ApartmentState.STA)
-        m_Thread.IsBackground = True
-        m_Thread.Start()
+        s_Programs.Add(Sub()
+                           Try
+                               Call New DataTransfer.My.MyApplication().Run(args)
+                           Catch ex As Exception
+                               Console.WriteLine("program ended with " & ex.ToString())
+                           Finally
+                               m_Ended.Set()
+                           End Try
+                       End Sub)
         Dim deadline As Date = Now.AddSeconds(60)
         While m_MainForm Is Nothing AndAlso Now < deadline
             Thread.Sleep(100)
@@ -42,7 +61,7 @@ Public Class Ui
 
     Public ReadOnly Property Ended() As Boolean
         Get
-            Return Not m_Thread.IsAlive
+            Return m_Ended.WaitOne(0)
         End Get
     End Property
 
@@ -104,7 +123,7 @@ Public Class Ui
             Answer("Yes", 5)
         Catch ex As Exception
         End Try
-        m_Thread.Join(10000)
+        m_Ended.WaitOne(10000)
     End Sub
 
 End Class

@@ -55,6 +55,7 @@ Public Class Wizard
 
     ''' <summary>Presses Migrate on the current stage page and waits until the stage ends.</summary>
     Public Sub Migrate(Optional ByVal seconds As Integer = 300)
+        Assert.True(WaitFor(Function() Find(Of Control)("Button1").Visible), "no Migrate button")
         Click("Button1")
         Assert.True(WaitFor(Function() (Form.threadTransfer Is Nothing OrElse Not Form.threadTransfer.IsAlive) AndAlso Find(Of Button)("btnNext").Enabled, seconds), "the stage did not end")
     End Sub
