@@ -2,7 +2,6 @@ Imports System.Xml.Linq
 
 ''' <summary>One migration of the sample run stage by stage, as a user runs it, up to Transaction Set 2.</summary>
 Public Class FullMigration
-    Implements IDisposable
 
     Public ReadOnly Target As String = Db.NewName("Fr6Tr")
     ''' <summary>Status and count of each row of fgFR6T and fgFR6T2, e.g. Rows("fgFR6T2", 2) = "Green 2".</summary>
@@ -30,9 +29,6 @@ Public Class FullMigration
     Public Function Scalar(ByVal sql As String) As Object
         Return Db.Scalar(Target, sql)
     End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-    End Sub
 
 End Class
 
@@ -64,6 +60,7 @@ Public Class TransactionTests
         Assert.Equal(2, CInt(m.Scalar("SELECT COUNT(*) FROM PurchaseOrderHeader")))
         Assert.Equal(2, CInt(m.Scalar("SELECT COUNT(*) FROM PurchaseDetail WHERE SerialNumber = 201.0001")))
         AssertPosted("PurchaseHeader", "201.0001", 3)
+        Assert.Equal(#2/11/2026#, CDate(m.Scalar("SELECT DueDate FROM PurchaseHeader WHERE SerialNumber = 201.0001")))
         Assert.Equal("INV-A1", m.Scalar("SELECT RefName FROM RefMaster WHERE SerialNumber = (SELECT AccountSerialNumber FROM PurchaseHeader WHERE SerialNumber = 201.0001)"))
         AssertPosted("PurchaseReturnHeader", "301.0001", 3)
         AssertPosted("SaleOrderHeader", "401.0001", 2)
@@ -97,12 +94,12 @@ Public Class TransactionTests
         Assert.Equal(before, CInt(m.Scalar("SELECT COUNT(*) FROM TransactionMaster")))
     End Sub
 
-    ''' <summary>The lines the run added to Migration_Stat.log.</summary>
-    Private Shared Function StatLog(ByVal from As Long) As String
-        Dim path As String = IO.Path.Combine(Application.StartupPath, "Migration_Stat.log")
-        If Not IO.File.Exists(path) Then Return ""
-        Return IO.File.ReadAllText(path).Substring(CInt(from))
-    End Function
+    ''' <summary>Migrate on the first stage page, with the automatic process on: the stages follow by themselves.</summary>
+    Private Shared Sub MigrateToTheEnd(ByVal w As Wizard)
+        Assert.True(w.WaitFor(Function() w.Find(Of Control)("Button1").Visible), "no Migrate button")
+        w.Click("Button1")
+        Assert.True(w.WaitForPage("wpFinish", 900), "the finish page did not show")
+    End Sub
 
     <Fact>
     Public Sub TheAutomaticProcessRunsEveryStageToTheFinishPage()
@@ -111,12 +108,12 @@ Public Class TransactionTests
         Dim target As String = Db.NewName("Fr6Au")
         Using w As New Wizard()
             w.StartNewMigration(target, True)
-            w.Click("Button1")
-            Assert.True(w.WaitForPage("wpFinish", 900), "the finish page did not show")
+            MigrateToTheEnd(w)
         End Using
-        Dim log As String = StatLog(from)
-        Assert.Contains("TableName : Productmaster", log)
-        Assert.Contains("TableName : Saleheader   FR5 Data : 2   FR6 Data : 2", log)
+        Dim log As String = IO.File.ReadAllText(path).Substring(CInt(from))
+        For Each table As String In {"Companymaster", "Accountmaster", "Productmaster", "Purchaseheader   FR5 Data : 4   FR6 Data : 4", "Saleheader   FR5 Data : 2   FR6 Data : 2"}
+            Assert.Contains("TableName : " & table, log)
+        Next
         Assert.Contains("Migration Process End On", log)
         Assert.Equal(2, CInt(Db.Scalar(target, "SELECT COUNT(*) FROM SaleHeader")))
     End Sub
@@ -137,8 +134,7 @@ Public Class TransactionTests
                   End Sub)
             w.Click("btnNext")
             Assert.True(w.WaitForPage("wpProcess", 120), "the first stage page did not show")
-            w.Click("Button1")
-            Assert.True(w.WaitForPage("wpFinish", 900), "the finish page did not show")
+            MigrateToTheEnd(w)
         End Using
         Assert.Equal(1, CInt(Db.Scalar(target, "SELECT COUNT(*) FROM PurchaseHeader WHERE SerialNumber = 201.0001")))
         Assert.Equal(0, CInt(Db.Scalar(target, "SELECT COUNT(*) FROM PurchaseHeader WHERE SerialNumber = 205.0001")))
