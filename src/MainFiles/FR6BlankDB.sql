@@ -1019,9 +1019,11 @@ CREATE TABLE SaleReturnPayment (
     CONSTRAINT FK_SaleReturnPayment_SaleReturnHeader FOREIGN KEY (SerialNumber) REFERENCES SaleReturnHeader (SerialNumber) ON DELETE CASCADE
 );
 
--- A bill's totals follow its lines: TaxTotal is the sum of the lines' tax amounts, and on the
--- purchase side SubTotal is the sum of quantity times cost, so that BillAmount = SubTotal +
--- TaxTotal + OtherCharges - OtherDiscount (the balancing updates) and the postings balance.
+-- A bill's totals follow its lines: TaxTotal is the sum of the lines' tax amounts (the postings
+-- balance with it). On the purchase side SubTotal is the sum of quantity times cost, so that
+-- BillAmount = SubTotal + TaxTotal + OtherCharges - OtherDiscount (the balancing updates); on
+-- the sale side it is the lines' amounts with their tax, so that RoundOffAmt = BillAmount -
+-- SubTotal is the round-off (a rate that includes its tax carries it already).
 
 CREATE TRIGGER PurchaseOrderDetail_Totals AFTER INSERT ON PurchaseOrderDetail BEGIN
     UPDATE PurchaseOrderHeader SET SubTotal = (SELECT SUM(Quantity * PurchaseCost) FROM PurchaseOrderDetail WHERE SerialNumber = NEW.SerialNumber),
@@ -1042,17 +1044,20 @@ CREATE TRIGGER PurchaseReturnDetail_Totals AFTER INSERT ON PurchaseReturnDetail 
 END;
 
 CREATE TRIGGER SaleOrderDetail_Totals AFTER INSERT ON SaleOrderDetail BEGIN
-    UPDATE SaleOrderHeader SET TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleOrderDetail WHERE SerialNumber = NEW.SerialNumber)
+    UPDATE SaleOrderHeader SET SubTotal = (SELECT SUM(Quantity * FinalSaleRate + CASE WHEN IncludeInRate = 1 THEN 0 ELSE TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4 END) FROM SaleOrderDetail WHERE SerialNumber = NEW.SerialNumber),
+        TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleOrderDetail WHERE SerialNumber = NEW.SerialNumber)
     WHERE SerialNumber = NEW.SerialNumber;
 END;
 
 CREATE TRIGGER SaleDetail_Totals AFTER INSERT ON SaleDetail BEGIN
-    UPDATE SaleHeader SET TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleDetail WHERE SerialNumber = NEW.SerialNumber)
+    UPDATE SaleHeader SET SubTotal = (SELECT SUM(Quantity * FinalSaleRate + CASE WHEN IncludeInRate = 1 THEN 0 ELSE TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4 END) FROM SaleDetail WHERE SerialNumber = NEW.SerialNumber),
+        TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleDetail WHERE SerialNumber = NEW.SerialNumber)
     WHERE SerialNumber = NEW.SerialNumber;
 END;
 
 CREATE TRIGGER SaleReturnDetail_Totals AFTER INSERT ON SaleReturnDetail BEGIN
-    UPDATE SaleReturnHeader SET TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleReturnDetail WHERE SerialNumber = NEW.SerialNumber)
+    UPDATE SaleReturnHeader SET SubTotal = (SELECT SUM(Quantity * FinalSaleRate + CASE WHEN IncludeInRate = 1 THEN 0 ELSE TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4 END) FROM SaleReturnDetail WHERE SerialNumber = NEW.SerialNumber),
+        TaxTotal = (SELECT SUM(TaxAmount1 + TaxAmount2 + TaxAmount3 + TaxAmount4) FROM SaleReturnDetail WHERE SerialNumber = NEW.SerialNumber)
     WHERE SerialNumber = NEW.SerialNumber;
 END;
 

@@ -76,6 +76,7 @@ Public Class TransactionTests
         Assert.Equal(3, CInt(m.Scalar("SELECT COUNT(*) FROM SaleDetail")))
         Assert.Equal("City Bank", m.Scalar("SELECT BankName FROM SalePayment WHERE SerialNumber = 502.0001"))
         AssertPosted("SaleHeader", "501.0001", 3)
+        Assert.Equal(0.2D, Math.Round(CDec(m.Scalar("SELECT RoundOffAmt FROM SaleHeader WHERE SerialNumber = 501.0001")), 2))
         AssertPosted("SaleReturnHeader", "601.0001", 3)
         For Each table As String In {"PhysicalStockHeader", "ProdConsHeader", "StockTransferHeader"}
             Assert.Equal(2, CInt(m.Scalar("SELECT COUNT(*) FROM " & table)))
