@@ -95,6 +95,22 @@ Public Class TransactionTests
         Assert.Equal(before, CInt(m.Scalar("SELECT COUNT(*) FROM TransactionMaster")))
     End Sub
 
+    <Fact>
+    Public Sub ASecondPostingOfTheSameBillsUpdatesTheirVouchers()
+        Dim connection As String = "data source=localhost;initial catalog=" & m.Target & ";timeout=0;uid=sa;pwd="
+        DataTransfer.Module1.MainConnectionString = connection
+        DataTransfer.Module1.HashTableAddOrUpdate(DataTransfer.HTKey.ConnectionString, connection)
+        Dim voucher As Object = m.Scalar("SELECT AccountSerialNumber FROM PurchaseHeader WHERE SerialNumber = 201.0001")
+        Dim counts As Func(Of String) = Function() String.Join(" ", From table In {"TransactionMaster", "TransactionChild", "RefMaster"} Select m.Scalar("SELECT COUNT(*) FROM " & table))
+        Dim before As String = counts()
+        ' The voucher's lines are taken away: only the second posting writes them again.
+        Db.Query(m.Target, "DELETE FROM TransactionChild WHERE SerialNumber = " & voucher.ToString)
+        DataTransfer.Module1.TransferDataToAccount(DataTransfer.TransactionEntry.Purchase)
+        Assert.Equal(before, counts())
+        Assert.Equal(voucher, m.Scalar("SELECT AccountSerialNumber FROM PurchaseHeader WHERE SerialNumber = 201.0001"))
+        AssertPosted("PurchaseHeader", "201.0001", 3)
+    End Sub
+
     ''' <summary>Migrate on the first stage page, with the automatic process on: the stages follow by themselves.</summary>
     Private Shared Sub MigrateToTheEnd(ByVal w As Wizard)
         Assert.True(w.WaitFor(Function() w.Find(Of Control)("Button1").Visible), "no Migrate button")
