@@ -13,7 +13,7 @@ cp src/bin/Debug/net48/MainFiles/FR6BlankDB.mdf "$data/FR6BlankDB.mdf"
 log="$data/server.log"
 mono stubs/SqlServer/bin/Debug/net48/SqlServer.exe --data "$data" > "$log" 2>&1 &
 server=$!
-trap 'kill $server 2>/dev/null || true' EXIT
+trap 'kill $server 2>/dev/null; rm -rf "$data"' EXIT
 for _ in $(seq 1 100); do grep -q "listening" "$log" && break; sleep 0.2; done
 export MONO_IOMAP=all
 # The console runner sits beside the program (see the test project): extra arguments such as
