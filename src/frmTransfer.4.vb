@@ -271,8 +271,8 @@ Partial Public Class frmTransfer
         GridSetting(fgFR6m1)
         fgFR6m1.Cols(1).Width = fgFR6m1.Width / 2
         fgFR6m1.Cols(0).Visible = False
-        ' Hides the same row index as fgFR5m1 so the side-by-side rows stay aligned.
-        fgFR6m1.Rows(5).Visible = False
+        ' Hides CostCentre's row, as fgFR5m1 does once its header row is added, so the side-by-side rows stay aligned.
+        fgFR6m1.Rows(6).Visible = False
         CreateFooter(Footer1, fgFR5m1)
         AddImageToGrid(fgFR6m1)
         AddGridRow(ds, "accountmaster", 1)

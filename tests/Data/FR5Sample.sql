@@ -85,7 +85,7 @@ CREATE TABLE CostCentre (
     CostCentreName nvarchar(100) COLLATE NOCASE,
     TempID int
 );
-INSERT INTO CostCentre VALUES (1, '[NONE]', -1), (2, 'Store', -1), (3, 'Office', -1);
+INSERT INTO CostCentre VALUES (1, '[NONE]', -1), (2, 'Store', -1), (3, 'Office', -1), (4, 'Warehouse Desk', -1);
 
 CREATE TABLE CRMCardType (
     CardType int NOT NULL PRIMARY KEY,

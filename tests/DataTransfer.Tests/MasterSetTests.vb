@@ -12,6 +12,8 @@ Public Class MasterSetRun
     Public ReadOnly Target As String = Db.NewName("Masters")
     ''' <summary>Per stage (0 to 2), per grid row from 1: "image count", e.g. "Green 2".</summary>
     Public ReadOnly Rows As New List(Of String())
+    ''' <summary>Master Set 1's FR6 line shown beside the FR5 list's Sizemaster.</summary>
+    Public ReadOnly SizeLine As String
 
     Public Sub New()
         Using wizard As New Wizard()
@@ -21,6 +23,7 @@ Public Class MasterSetRun
                 Migrate(wizard)
                 Rows.Add(GridRows(wizard, Grids(stage)))
             Next
+            SizeLine = LineBeside(wizard, "Sizemaster")
         End Using
     End Sub
 
@@ -39,6 +42,15 @@ Public Class MasterSetRun
         Assert.True(wizard.WaitFor(Function() button.CanSelect), "Migrate did not show")
         wizard.Migrate()
     End Sub
+
+    ''' <summary>The FR6 line of Master Set 1 at the place among the visible rows that an FR5 table has.</summary>
+    Public Shared Function LineBeside(ByVal wizard As Wizard, ByVal table As String) As String
+        Dim fr5 As C1.Win.C1FlexGrid.C1FlexGrid = wizard.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)("fgFR5m1")
+        Dim fr6 As C1.Win.C1FlexGrid.C1FlexGrid = wizard.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)("fgFR6m1")
+        Dim shown As Func(Of C1.Win.C1FlexGrid.C1FlexGrid, Integer()) = Function(g) wizard.Run(Function() Enumerable.Range(1, g.Rows.Count - 1).Where(Function(r) g.Rows(r).Visible).ToArray())
+        Dim place As Integer = Array.FindIndex(shown(fr5), Function(r) wizard.Run(Function() CStr(fr5(r, 1))) = table)
+        Return GridRows(wizard, "fgFR6m1")(shown(fr6)(place) - 1)
+    End Function
 
     Public Shared Function GridRows(ByVal wizard As Wizard, ByVal gridName As String) As String()
         Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = wizard.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(gridName)
@@ -66,7 +78,8 @@ Public Class MasterSetTests
     <Fact>
     Public Sub MasterSet1CopiesCompanyRateTypesPlacesAndGroups()
         Dim t As String = m_Run.Target
-        Assert.Equal({"Green 1", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2", "Green 1", "Green 2", "Green 2", "Green 2"}, m_Run.Rows(0))
+        Assert.Equal({"Green 1", "Green 2", "Green 2", "Green 2", "Green 2", "Green 3", "Green 2", "Green 1", "Green 2", "Green 2", "Green 2"}, m_Run.Rows(0))
+        Assert.Equal("Green 2", m_Run.SizeLine)
         Assert.Equal("Sample Traders/1 Main Road/CST0001", Rows(t, "select CompanyName, Address1, CSTNo from LocationMaster where LocationID = 1"))
         Assert.Equal("Retail; Wholesale", Rows(t, "select RateTypeName from RateTypeMaster order by RateTypeID"))
         Assert.Equal("Alpha City/North State/Northland; Beta Town/South State/Northland", Rows(t, "select c.CityName, s.StateName, n.CountryName from CityMaster c join StateMaster s on s.StateID = c.StateID join CountryMaster n on n.CountryID = s.CountryID where c.CityID > 1 order by c.CityID"))
