@@ -34,6 +34,9 @@ Public Class FinishTests
             program.Run(Sub() wizardControl.SelectedPage = program.Form.wpFinish)
             Assert.True(program.WaitForPage("wpFinish"))
             Console.WriteLine("finish page shown")
+            ' A press on a button that is not shown yet does nothing.
+            Dim finish As Button = program.Find(Of Button)("btnFinish")
+            Assert.True(program.WaitFor(Function() finish.CanSelect), "Finish did not show")
             program.Click("btnFinish")
             Threading.Thread.Sleep(10000)
         End Using
