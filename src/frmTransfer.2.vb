@@ -251,10 +251,9 @@ Partial Public Class frmTransfer
                 End Try
             End While
         Catch ex As Exception
-            ' Any failure outside a single database shows the error, and End then terminates the
-            ' application.
+            ' Any failure outside a single database shows the error; the wizard stays open, so the
+            ' sign-in can be corrected.
             XtraMessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            End
         End Try
     End Sub
 

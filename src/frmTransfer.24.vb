@@ -760,14 +760,14 @@ Partial Public Class frmTransfer
             Sleep(2000)
         End If
 
-        ' This step sets no ProcRow of its own, so its status goes to whatever row ProcRow last
-        ' pointed at.
         rValue = TransferProdConsTransaction()
         If rValue = True Then
             Me.gblImageId = 1
+            Me.ProcRow = 12
         Else
             Me.isEroor = True
             Me.gblImageId = 2
+            Me.ProcRow = 12
         End If
         Sleep(2000)
 

@@ -93,9 +93,12 @@ Partial Public Class frmTransfer
         Dim SqlCmd As New SqlCommand(SelectStatement, FR5Conn)
         SqlCmd.Parameters.AddWithValue("@FieldId", If(FieldId, ""))
         SqlCmd.Connection.Open()
-        SqlCmd.ExecuteNonQuery()
-        sqlDa.SelectCommand = SqlCmd
-        SqlCmd.Connection.Close()
+        Try
+            SqlCmd.ExecuteNonQuery()
+            sqlDa.SelectCommand = SqlCmd
+        Finally
+            SqlCmd.Connection.Close()
+        End Try
         sqlDa.Fill(dtField)
         Return dtField
     End Function
@@ -125,6 +128,7 @@ Partial Public Class frmTransfer
             End If
             Return Id
         Catch ex As Exception
+            FR6Conn.Close()
             CreateLog("Error in ReturnFieldIdFromFR6 : " & ex.Message)
             Return -1
         End Try

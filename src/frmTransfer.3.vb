@@ -316,9 +316,10 @@ Partial Public Class frmTransfer
 
     ''' <summary>
     ''' Counts rows in the source database. With TempId = 1, rows whose TempID is 1 are excluded.
-    ''' m_TableName is inserted unquoted, so it must be a plain table name.
+    ''' m_TableName is inserted unquoted, so it must be a plain table name. A failed count is tried
+    ''' again, three times in all, and then counts 0.
     ''' </summary>
-    Private Function ReturnRecCount(ByVal m_TableName As String, ByVal TempId As Integer)
+    Private Function ReturnRecCount(ByVal m_TableName As String, ByVal TempId As Integer, Optional ByVal Tries As Integer = 1)
 
         Dim cmd As SqlClient.SqlCommand
         Dim DR As SqlClient.SqlDataAdapter
@@ -330,7 +331,7 @@ Partial Public Class frmTransfer
         Try
             ' timeout=0 sets no connect time limit, and CommandTimeout 0 below sets no query time
             ' limit.
-            Conn = New SqlConnection("data source=" & m_FR5Server & ";initial catalog=" & m_FR5Data & ";timeout=0;uid=sa;pwd=" & "")
+            Conn = New SqlConnection("data source=" & m_FR5Server & ";initial catalog=" & m_FR5Data & ";timeout=0;" & LoginText())
             Conn.Open()
 
             If TempId = 1 Then
@@ -355,8 +356,10 @@ Partial Public Class frmTransfer
             ds = Nothing
             Return intResult
         Catch ex As Exception
+            If Conn IsNot Nothing Then Conn.Close()
             intResult = 0
-            ReturnRecCount(m_TableName, TempId)
+            If Tries < 3 Then Return ReturnRecCount(m_TableName, TempId, Tries + 1)
+            Return intResult
         End Try
 
     End Function
@@ -374,7 +377,7 @@ Partial Public Class frmTransfer
         Dim Conn As SqlConnection
 
         Try
-            Conn = New SqlConnection("data source=" & m_FR6Server & ";initial catalog=" & m_FR6Data & ";uid=sa;pwd=" & "")
+            Conn = New SqlConnection("data source=" & m_FR6Server & ";initial catalog=" & m_FR6Data & ";" & LoginText())
             Conn.Open()
             SqlQuery = "select count(*) from " & m_TableName & ""
             DR = New SqlClient.SqlDataAdapter(SqlQuery, Conn)
@@ -386,6 +389,7 @@ Partial Public Class frmTransfer
             Conn.Close()
             Return intResult
         Catch ex As Exception
+            If Conn IsNot Nothing Then Conn.Close()
             Return 0
         End Try
 

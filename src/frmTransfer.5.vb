@@ -32,8 +32,10 @@ Partial Public Class frmTransfer
 
         ' CopyDB returns False when the target .mdf already exists or the blank template is
         ' missing. Either case comes back as 2, which the caller treats as existing data to
-        ' migrate into.
+        ' migrate into. A copy that failed has shown its error and set errType, and gives 1.
+        errType = 0
         If CopyDB(DBName) = False Then
+            If errType = 1 Then Return 1
             errType = 1
             Return 2
         End If
@@ -80,8 +82,9 @@ Partial Public Class frmTransfer
             If My.Computer.FileSystem.FileExists(System.Windows.Forms.Application.StartupPath & "\MainFiles\FR6BlankDB.mdf") Then
 
                 If My.Computer.FileSystem.FileExists(System.Windows.Forms.Application.StartupPath & "\Data\" & DBName & ".mdf") = False Then
-                    ' A failed copy throws, and CopyDB then returns False. (Mono's CopyFile overload
-                    ' with a UIOption copies directories only, so the plain overload is used.)
+                    ' A failed copy throws; CopyDB then shows the error, sets errType and returns
+                    ' False. (Mono's CopyFile overload with a UIOption copies directories only, so the
+                    ' plain overload is used.)
                     My.Computer.FileSystem.CopyFile(System.Windows.Forms.Application.StartupPath & "\MainFiles\FR6BlankDB.mdf", System.Windows.Forms.Application.StartupPath & "\Data\" & DBName & ".mdf")
                     Return True
                 Else
@@ -92,10 +95,17 @@ Partial Public Class frmTransfer
 
             End If
         Catch ex As Exception
-
+            XtraMessageBox.Show(Me, "Error Copying Database : " & vbCrLf & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Stop)
+            errType = 1
+            Return False
         End Try
     End Function
 
+    ''' <summary>The sign-in part of a connection string, as chosen on the server page.</summary>
+    Private Function LoginText() As String
+        If cbAuthType.SelectedIndex = 0 Then Return "Integrated Security=True"
+        Return "uid=" & txtUserName.Text & ";pwd=" & txtPassword.Text
+    End Function
 
     Public Sub ConnectConfig(ByVal DSource As String, Optional ByVal Uid As String = "", Optional ByVal Pwd As String = "", Optional ByVal InCat As String = "", Optional ByVal AuthType As String = "")
         Dim strConn As String = ""
@@ -125,6 +135,7 @@ Partial Public Class frmTransfer
         If isEroor = True Then
             If XtraMessageBox.Show(Me, "Migration Process Ended with Error, This may create problems in the next Process also." & vbCrLf & "Whould you Like to Continue ?", "Warning", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
                 e.Handled = True
+                Exit Sub
             End If
         End If
 
@@ -142,9 +153,8 @@ Partial Public Class frmTransfer
                 e.Handled = True
                 Exit Sub
             End If
-            ' CDate turns the dates back into text using the current culture, so the quoted values
-            ' follow the machine's date format.
-            GblDateRange = " between '" & CDate(dtFrom.Text) & "' and '" & CDate(DtTo.Text) & "'"
+            ' The dates are quoted month first, as the full range below is, whatever the culture.
+            GblDateRange = " between '" & CDate(dtFrom.Text).ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "' and '" & CDate(DtTo.Text).ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "'"
         End If
 
         If e.Page Is Transaction2 Then
@@ -181,7 +191,7 @@ Partial Public Class frmTransfer
             m_FR6Server = cbServer.Text
             m_FR5Data = cbSDatabase.Text
             ' timeout=0 lets the connection wait with no time limit.
-            FR5Conn = New SqlConnection("data source=" & m_FR5Server & ";initial catalog=" & m_FR5Data & ";timeout=0;uid=sa;pwd=")
+            FR5Conn = New SqlConnection("data source=" & m_FR5Server & ";initial catalog=" & m_FR5Data & ";timeout=0;" & LoginText())
 
             ' The source, branch and version checks all run before CreateNewDB, so rejecting the
             ' source leaves no new .mdf behind.
@@ -234,7 +244,7 @@ Partial Public Class frmTransfer
                 Exit Sub
             End If
 
-            FR6Conn = New SqlConnection("data source=" & m_FR6Server & ";initial catalog=" & m_FR6Data & ";timeout=0;uid=sa;pwd=")
+            FR6Conn = New SqlConnection("data source=" & m_FR6Server & ";initial catalog=" & m_FR6Data & ";timeout=0;" & LoginText())
 
             ' The target connection string is published through HashTableAddOrUpdate for use
             ' outside this form.
