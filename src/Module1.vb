@@ -636,7 +636,7 @@ Public Module Module1
                                "SELECT TaxID2 AS TaxAccount, SUM(TaxAmount2) AS TaxAmt, SerialNumber FROM PurchaseDetail WHERE TaxID2 > 0 GROUP BY TaxID2, SerialNumber HAVING SUM(TaxAmount2) <> 0 UNION ALL " & _
                                "SELECT TaxID3 AS TaxAccount, SUM(TaxAmount3) AS TaxAmt, SerialNumber FROM PurchaseDetail WHERE TaxID3 > 0 GROUP BY TaxID3, SerialNumber HAVING SUM(TaxAmount3) <> 0 UNION ALL " & _
                                "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM PurchaseDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0 ) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber " & _
-                               "WHERE H.IsOpening = 0 AND H.BillAmount<>0 "
+                               "WHERE H.IsOpening = 0 AND H.BillAmount<>0 ORDER BY H.SerialNumber"
 
                 Case TransactionEntry.PurchaseReturn
                     strHeaderTable = "PurchaseReturnHeader"
@@ -648,7 +648,7 @@ Public Module Module1
                                "(SELECT TaxID1 AS TaxAccount, SUM(TaxAmount1) AS TaxAmt, SerialNumber FROM PurchaseReturnDetail WHERE TaxID1 > 0 GROUP BY TaxID1, SerialNumber HAVING SUM(TaxAmount1) <> 0 UNION ALL " & _
                                "SELECT TaxID2 AS TaxAccount, SUM(TaxAmount2) AS TaxAmt, SerialNumber FROM PurchaseReturnDetail WHERE TaxID2 > 0 GROUP BY TaxID2, SerialNumber HAVING SUM(TaxAmount2) <> 0 UNION ALL " & _
                                "SELECT TaxID3 AS TaxAccount, SUM(TaxAmount3) AS TaxAmt, SerialNumber FROM PurchaseReturnDetail WHERE TaxID3 > 0 GROUP BY TaxID3, SerialNumber HAVING SUM(TaxAmount3) <> 0 UNION ALL " & _
-                               "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM PurchaseReturnDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0 ) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber  where H.BillAmount<>0"
+                               "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM PurchaseReturnDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0 ) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber  where H.BillAmount<>0 ORDER BY H.SerialNumber"
 
                 Case TransactionEntry.Sale
                     strHeaderTable = "SaleHeader"
@@ -674,7 +674,7 @@ Public Module Module1
                              "SELECT TaxID3 AS TaxAccount, SUM(TaxAmount3) AS TaxAmt, SerialNumber FROM SaleDetail WHERE TaxID3 > 0 GROUP BY TaxID3, SerialNumber HAVING SUM(TaxAmount3) <> 0 UNION ALL " & _
                              "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM SaleDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber) LEFT JOIN " & _
                              "(SELECT SUM(Amount - ReturnAmount) AS TIPAmount, MAX(MOPID) AS TIPMOP, SerialNumber FROM SalePayment WHERE IsTIP = 1 GROUP BY SerialNumber) AS P ON P.SerialNumber = H.SerialNumber " & _
-                             " where H.BillAmount<>0"
+                             " where H.BillAmount<>0 ORDER BY H.SerialNumber"
 
                 Case TransactionEntry.SaleReturn
                     strHeaderTable = "SaleReturnHeader"
@@ -695,7 +695,7 @@ Public Module Module1
                              "SELECT TaxID2 AS TaxAccount, SUM(TaxAmount2) AS TaxAmt, SerialNumber FROM SaleReturnDetail WHERE TaxID2 > 0 GROUP BY TaxID2, SerialNumber HAVING SUM(TaxAmount2) <> 0 UNION ALL " & _
                              "SELECT TaxID3 AS TaxAccount, SUM(TaxAmount3) AS TaxAmt, SerialNumber FROM SaleReturnDetail WHERE TaxID3 > 0 GROUP BY TaxID3, SerialNumber HAVING SUM(TaxAmount3) <> 0 UNION ALL " & _
                              "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM SaleReturnDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0 ) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber) LEFT JOIN " & _
-                             "(SELECT SUM(Amount - ReturnAmount) AS TIPAmount, MAX(MOPID) AS TIPMOP, SerialNumber FROM SaleReturnPayment WHERE IsTIP = 1 GROUP BY SerialNumber) AS P ON P.SerialNumber = H.SerialNumber where H.BillAmount<>0"
+                             "(SELECT SUM(Amount - ReturnAmount) AS TIPAmount, MAX(MOPID) AS TIPMOP, SerialNumber FROM SaleReturnPayment WHERE IsTIP = 1 GROUP BY SerialNumber) AS P ON P.SerialNumber = H.SerialNumber where H.BillAmount<>0 ORDER BY H.SerialNumber"
 
                 Case TransactionEntry.SaleOrder
                     strHeaderTable = "SaleOrderHeader"
@@ -716,7 +716,7 @@ Public Module Module1
                              "(SELECT TaxID1 AS TaxAccount, SUM(TaxAmount1) AS TaxAmt, SerialNumber FROM SaleOrderDetail WHERE TaxID1 > 0 GROUP BY TaxID1, SerialNumber HAVING SUM(TaxAmount1) <> 0 UNION ALL " & _
                              "SELECT TaxID2 AS TaxAccount, SUM(TaxAmount2) AS TaxAmt, SerialNumber FROM SaleOrderDetail WHERE TaxID2 > 0 GROUP BY TaxID2, SerialNumber HAVING SUM(TaxAmount2) <> 0 UNION ALL " & _
                              "SELECT TaxID3 AS TaxAccount, SUM(TaxAmount3) AS TaxAmt, SerialNumber FROM SaleOrderDetail WHERE TaxID3 > 0 GROUP BY TaxID3, SerialNumber HAVING SUM(TaxAmount3) <> 0 UNION ALL " & _
-                             "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM SaleOrderDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0 ) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber where H.BillAmount<>0"
+                             "SELECT TaxID4 AS TaxAccount, SUM(TaxAmount4) AS TaxAmt, SerialNumber FROM SaleOrderDetail WHERE TaxID4 > 0 GROUP BY TaxID4, SerialNumber HAVING SUM(TaxAmount4) <> 0 ) AS X GROUP BY TaxAccount, SerialNumber) AS D ON D.SerialNumber = H.SerialNumber where H.BillAmount<>0 ORDER BY H.SerialNumber"
             End Select
 
             AccountMasterDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
@@ -838,9 +838,10 @@ Public Module Module1
                             ' for the ledger, tax, round-off and charges entries of this bill.
                             If iAccountID = 0 Then iAccountID = iContraID
                             ' bSMRoundOffEntry makes sure the sales ledger entry is posted once
-                            ' per bill, on the first payment row. The same block after the loop is
-                            ' then skipped.
-                            If Not bSMRoundOffEntry Then
+                            ' per bill, on the first payment row. A sale order posts on the last
+                            ' payment row, when dblAmount holds every payment. The same block after
+                            ' the loop is then skipped.
+                            If Not bSMRoundOffEntry And (iTransactionEntry <> TransactionEntry.SaleOrder Or SalePayRowCounter = SalePaymentRows.Count - 1) Then
                                 iOptionResult = Val(GetOptionData(GLOBAL_HashTable(HTKey.VoucherOption), OptionID.SeparateEntryforOtherDiscAndChgs))
                                 If iTransactionEntry <> TransactionEntry.SaleOrder Then
                                     If iOptionResult = OptionResult.Yes Or iOptionResult = OptionResult.True Then
@@ -879,7 +880,7 @@ Public Module Module1
                                 bSMRoundOffEntry = True
                             End If
                             SalePayRowCounter += 1
-                            If SalePayRowCounter > objectDataTable.Rows.Count Then Exit While
+                            If SalePayRowCounter > SalePaymentRows.Count Then Exit While
                         End While
                     End If
 
@@ -976,8 +977,8 @@ Public Module Module1
                             ' With no usable payment account, the ledger itself becomes the contra
                             ' account.
                             If iAccountID = 0 Then iAccountID = objectDataTable.Rows(iRowNumber).Item("Ledger")
-                            ' This path runs only when the bill had no payment rows. In that case
-                            ' the ledger entry was not yet posted inside the payment loop.
+                            ' This path runs only when the payment loop posted no ledger entry,
+                            ' for example when the bill had no payment rows.
                             If Not bSMRoundOffEntry Then
                                 If iTransactionEntry = TransactionEntry.Sale Then
                                     If dAmount > 0 Then

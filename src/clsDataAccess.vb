@@ -1476,16 +1476,16 @@ Public Class clsDataAccess
             ' fails the rest of the sequence is skipped.
             ExecuteNonQuery(MainConnectionString, "EXEC sp_changedbowner 'sa'")
             ' Procedures are dropped before assemblies because SQL Server refuses to drop an
-            ' assembly that a procedure or another assembly still references. Any failing
-            ' statement, including a DROP of an object that does not exist, jumps to the Catch,
-            ' and the statements after it never run.
-            ExecuteNonQuery(MainConnectionString, "DROP Procedure SaveXMLData")
-            ExecuteNonQuery(MainConnectionString, "DROP Procedure SaveDataToInbox")
+            ' assembly that a procedure or another assembly still references. Each DROP runs only
+            ' when its object exists. Any failing statement jumps to the Catch, and the statements
+            ' after it never run.
+            ExecuteNonQuery(MainConnectionString, "IF OBJECT_ID(N'SaveXMLData') IS NOT NULL DROP Procedure SaveXMLData")
+            ExecuteNonQuery(MainConnectionString, "IF OBJECT_ID(N'SaveDataToInbox') IS NOT NULL DROP Procedure SaveDataToInbox")
             ' Closing brackets are doubled so the name stays one bracketed identifier. For
             ' example, "a]b" becomes [a]]b].
-            ExecuteNonQuery(MainConnectionString, "DROP Assembly [" & Replace(UtilityName, "]", "]]") & "]")
-            ExecuteNonQuery(MainConnectionString, "DROP ASSEMBLY [SYSTEM.XML.Linq]")
-            ExecuteNonQuery(MainConnectionString, "DROP ASSEMBLY [SYSTEM.Core]")
+            ExecuteNonQuery(MainConnectionString, False, "IF EXISTS (SELECT * FROM sys.assemblies WHERE name = @UtilityName) DROP Assembly [" & Replace(UtilityName, "]", "]]") & "]", New List(Of SqlParameter) From {New SqlParameter("@UtilityName", UtilityName)})
+            ExecuteNonQuery(MainConnectionString, "IF EXISTS (SELECT * FROM sys.assemblies WHERE name = N'SYSTEM.XML.Linq') DROP ASSEMBLY [SYSTEM.XML.Linq]")
+            ExecuteNonQuery(MainConnectionString, "IF EXISTS (SELECT * FROM sys.assemblies WHERE name = N'SYSTEM.Core') DROP ASSEMBLY [SYSTEM.Core]")
             ' Creates run in the reverse of the drop order. Single quotes are doubled inside the
             ' path literal, so C:\a'b\x.dll is sent as 'C:\a''b\x.dll'. The SQL Server service
             ' opens this path, so the file must be readable from the server machine.

@@ -226,13 +226,14 @@ Public Class clsXmlUtility
     Public Shared Function ReturnTotal(ByVal dblSerialNumber As Decimal, ByVal strTable As String) As Decimal
         Dim strSelect As New Text.StringBuilder
         Dim sqlCommand As SqlCommand
-        Dim sqlConnection As New SqlConnection(GLOBAL_HashTable(HTKey.ConnectionString).ToString)
-        sqlConnection.Open()
-        strSelect.Append("SELECT SUM(Quantity) AS Qty FROM " & strTable & " WHERE SerialNumber = @SerialNumber;")
-        sqlCommand = New SqlCommand(strSelect.ToString, sqlConnection)
-        sqlCommand.Parameters.AddWithValue("@SerialNumber", dblSerialNumber)
+        Using sqlConnection As New SqlConnection(GLOBAL_HashTable(HTKey.ConnectionString).ToString)
+            sqlConnection.Open()
+            strSelect.Append("SELECT ISNULL(SUM(Quantity), 0) AS Qty FROM " & strTable & " WHERE SerialNumber = @SerialNumber;")
+            sqlCommand = New SqlCommand(strSelect.ToString, sqlConnection)
+            sqlCommand.Parameters.AddWithValue("@SerialNumber", dblSerialNumber)
 
-        Return CType(sqlCommand.ExecuteScalar, Decimal)
+            Return CType(sqlCommand.ExecuteScalar, Decimal)
+        End Using
 
     End Function
 

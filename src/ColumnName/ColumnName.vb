@@ -13,7 +13,7 @@ Namespace ColumnName
         Private bFKey As Boolean = False
         Private bGenVchNumber As Boolean = False
         Private bGenerateID As Boolean = False
-        Private iVoucherID As String = String.Empty
+        Private iVoucherID As Integer
         ''' <summary>
         ''' This stays Nothing unless the voucher overload runs. Every other overload leaves Nothing
         ''' here, not an empty string.
@@ -239,7 +239,7 @@ Namespace ColumnName
         Private bFKey As Boolean = False
         Private bGenVchNumber As Boolean = False
         Private bGenerateID As Boolean = False
-        Private iVoucherID As String = String.Empty
+        Private iVoucherID As Integer
         Private dtVoucherDate As String
         Private strYMD As String = String.Empty
         Private iNoOfChar As Integer
