@@ -155,6 +155,7 @@ Partial Public Class frmTransfer
                 If IsMultiLocation = True Then
                     lngJM01 = 1
                     lngLocCode = rowTransfer.Item("LocationID6")
+                    strLocCode = 1
                     ' SerialNumber must contain a "." because the part after it is the warehouse
                     ' key. Without one, Split(".")(1) throws, the outer handler catches it, and
                     ' the whole transfer stops.
@@ -191,6 +192,8 @@ Partial Public Class frmTransfer
                 ' writes the absolute value of the rate.
                 If rowTransfer.Item("TaxRate") < 0 Then
                     intIncludeInRate = 1
+                Else
+                    intIncludeInRate = 0
                 End If
 
                 ' OPENING memos are numbered 1, 2, 3… in the order they are met, have no prefix,
@@ -215,6 +218,7 @@ Partial Public Class frmTransfer
                             StrnewMemoId = GetYMD(CDate(rowTransfer.Item("MemoDate").ToString), "Daily")
                         Else
                             StrMemoId = Mid(rowTransfer.Item("MemoID").ToString, 1, Len(rowTransfer.Item("MemoID").ToString) - Len(StrnewMemoId1) - 1)
+                            StrnewMemoId = ""
                         End If
 
                     Else
@@ -277,8 +281,8 @@ Partial Public Class frmTransfer
                             dblSNo = dblSNo + 1
                         Catch ex As Exception
                             ' On a duplicate-key error the header is retried once with a random
-                            ' VchIDYMD. Any other header error is dropped here, and the detail
-                            ' insert below still runs.
+                            ' VchIDYMD. Any other header error is logged, the order's lines are
+                            ' skipped and the function returns False.
                             If ex.Message.ToLower.Contains("unique") And _
                                 ex.Message.Contains("duplicate key") Then
                                 clsDataAccess.InsTableData("insert into PurchaseOrderHeader(SerialNumber," & _
@@ -301,6 +305,11 @@ Partial Public Class frmTransfer
                                 fgFR6T.Item(4, 1) = dblSNo
                                 dblSNo = dblSNo + 1
                                 CreateLog("TransferPurchaseOrderTransaction -- PurchaseOrderHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
+                            Else
+                                CreateLog("TransferPurchaseOrderTransaction --  " & ex.Message & "PurchaseOrder Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
+                                dblVNo = rowTransfer.Item("SerialNumber")
+                                intCode = 1
+                                Continue For
                             End If
                         End Try
 
@@ -327,11 +336,12 @@ Partial Public Class frmTransfer
                     I = I + 1
 
                 Catch ex As Exception
-                    ' If a line fails, its whole header is deleted and the serial is remembered so
-                    ' the order's later lines are skipped. intCode = 1 makes the function return
-                    ' False.
+                    ' If a line fails, its header and its lines already written are deleted and the
+                    ' serial is remembered so the order's later lines are skipped. intCode = 1
+                    ' makes the function return False.
                     dblVNo = rowTransfer.Item("SerialNumber")
                     clsDataAccess.ExecuteDataSet("Delete from PurchaseOrderHeader where SerialNumber=" & dblVNo, FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from PurchaseOrderDetail where SerialNumber=" & dblVNo, FR6Conn)
                     CreateLog("TransferPurchaseOrderTransaction --  " & ex.Message & "PurchaseOrder Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
                     intCode = 1
                 End Try

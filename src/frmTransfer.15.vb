@@ -121,6 +121,7 @@ Partial Public Class frmTransfer
                 If IsMultiLocation = True Then
                     DestLocationId = 1
                     WarehouseId = rowTransaction("LocationID6")
+                    DestWarehouseId = 1
 
                     ' The second dot-separated part of SerialNumber is looked up as the source
                     ' warehouse. A SerialNumber without a dot throws here, outside the per-row
@@ -151,6 +152,8 @@ Partial Public Class frmTransfer
                 ' absolute values.
                 If Val(rowTransaction("TaxRate").ToString) < 0 Then
                     m_IsExempted = 1
+                Else
+                    m_IsExempted = 0
                 End If
                 ' Opening rows get consecutive voucher numbers from 1, one per row in row order.
                 ' They are saved with VoucherID 8 and purchase account 52 instead of 12 and
@@ -177,6 +180,7 @@ Partial Public Class frmTransfer
                             OldVchID = GetYMD(rowTransaction("MemoDate").ToString, "Daily")
                         Else
                             OldMemoID = Mid(rowTransaction("MemoID").ToString, 1, Len(rowTransaction("MemoID").ToString) - Len(vchNumber) - 1)
+                            OldVchID = ""
                         End If
                     Else
                         vchNumber = rowTransaction("MemoID").ToString
@@ -253,9 +257,11 @@ Partial Public Class frmTransfer
                                 Else
 
                                     CreateLog("TransferPurchaseTransaction -- PurchaseHeader data not Saved where  Serial Number : " & rowTransaction("SerialNumber").ToString)
-                                    ' Marks the serial as handled so its remaining lines do not
-                                    ' try the header insert again.
+                                    ' Marks the serial as failed so its remaining lines are
+                                    ' skipped, and makes the function return False.
                                     PreFromDateNew = rowTransaction("SerialNumber")
+                                    PreDouble = rowTransaction("SerialNumber")
+                                    ErrCode = 1
                                     Continue For
                                 End If
 
@@ -315,11 +321,13 @@ Partial Public Class frmTransfer
                         I = I + 1
 
                     Catch ex As Exception
-                        ' A failed line removes its purchase header, and a failure of that delete
-                        ' is ignored. PreDouble makes the loop skip the rest of that purchase.
+                        ' A failed line removes its purchase header and the lines already
+                        ' written, and a failure of those deletes is ignored. PreDouble makes the
+                        ' loop skip the rest of that purchase.
                         PreDouble = rowTransaction("SerialNumber")
                         Try
                             clsDataAccess.ExecuteDataSet("Delete from PurchaseHeader where SerialNumber=" & PreDouble, FR6Conn)
+                            clsDataAccess.ExecuteDataSet("Delete from PurchaseDetail where SerialNumber=" & PreDouble, FR6Conn)
                         Catch ex1 As Exception
 
                         End Try
@@ -334,7 +342,8 @@ Partial Public Class frmTransfer
 
             Str = ""
             ' Triggers stay off through the balancing update and the posting to accounts, and are
-            ' turned back on only after TransferDataToAccount returns.
+            ' turned back on after TransferDataToAccount returns, or in the Catch below if a step
+            ' fails.
             Str = "DISABLE TRIGGER ALL ON PurchaseHeader"
             clsDataAccess.ExecuteDataSet(Str, FR6Conn)
             ' Balances every PurchaseHeader row in the table, not only those transferred here, so
@@ -362,6 +371,11 @@ Partial Public Class frmTransfer
             If ErrCode = 0 Then blnError = True Else blnError = False
         Catch ex As Exception
             CreateLog("TransferPurchaseTransaction -- " & ex.Message)
+            Try
+                clsDataAccess.ExecuteDataSet("ENABLE TRIGGER ALL ON PurchaseHeader", FR6Conn)
+            Catch ex1 As Exception
+
+            End Try
             blnError = False
         End Try
         ' Runs whether or not the transfer failed.

@@ -111,6 +111,7 @@ Partial Public Class frmTransfer
                 If IsMultiLocation = True Then
                     WarehouseID = "1"
                     MlocationID = dr("LocationID6")
+                    LocationId = 1
                     ' The SerialNumber text must contain a '.'. The part after the first dot is
                     ' the warehouse key. Without a dot, Split(".")(1) throws here, outside the
                     ' per-row handler, and that ends the whole transfer.
@@ -138,6 +139,8 @@ Partial Public Class frmTransfer
                 ' written as absolute values.
                 If Val(dr("TaxRate").ToString) < 0 Then
                     isNegative = 1
+                Else
+                    isNegative = 0
                 End If
                 ' Opening entries ignore their MemoID. They are numbered from a separate counter
                 ' that starts at 1, and they use VoucherID 8 and purchase account 52 instead of 12
@@ -162,6 +165,7 @@ Partial Public Class frmTransfer
                             YMD = GetYMD(dr("MemoDate").ToString, "Daily")
                         Else
                             VoucherID = Mid(dr("MemoID").ToString, 1, Len(dr("MemoID").ToString) - (Len(VoucherNo) + 1))
+                            YMD = ""
                         End If
                     Else
                         VoucherNo = dr("MemoID").ToString
@@ -206,7 +210,7 @@ Partial Public Class frmTransfer
                         Try
 
                             clsDataAccess.InsTableData("insert into PurchaseHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, SupplierRef," _
-                                                & "DueDate, SupplierRefDate,POSerialNumber, OtherDiscount,OtherCharges,  BillAmount,PurchaseAccountID,CreateLocationId, " _
+                                                & "SupplierRefDate, DueDate,POSerialNumber, OtherDiscount,OtherCharges,  BillAmount,PurchaseAccountID,CreateLocationId, " _
                                                 & " LocationID,ModifyLocationId,AccountSerialNumber, UserID,isOpening,Narration) " _
                                                 & " values(" & dr.Item("SerialNumber").ToString & ",'" & dr.Item("MemoDate").ToString & "'," _
                                                 & "'" & Replace(VoucherID, "'", "''") & "','" & YMD & "'," & VoucherNo & "," & IIf(isOpening = 0, 12, 8) & "," & supplierid & "," _
@@ -223,10 +227,11 @@ Partial Public Class frmTransfer
 
                             ' On a unique-key clash the header is retried once with a random
                             ' VchIDYMD, so the voucher number can stay the same. Any other insert
-                            ' error skips this row without deleting anything.
+                            ' error skips this purchase without deleting anything and marks the
+                            ' run as failed.
                             If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
                                 clsDataAccess.InsTableData("insert into PurchaseHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, SupplierRef," _
-                                                   & "DueDate, SupplierRefDate,POSerialNumber, OtherDiscount,OtherCharges,  BillAmount,PurchaseAccountID,CreateLocationId, " _
+                                                   & "SupplierRefDate, DueDate,POSerialNumber, OtherDiscount,OtherCharges,  BillAmount,PurchaseAccountID,CreateLocationId, " _
                                                    & " LocationID,ModifyLocationId,AccountSerialNumber, UserID,isOpening,Narration) " _
                                                    & " values(" & dr.Item("SerialNumber").ToString & ",'" & dr.Item("MemoDate").ToString & "'," _
                                                    & "'" & Replace(VoucherID, "'", "''") & "','" & RandomNumber() & "'," & VoucherNo & "," & IIf(isOpening = 0, 12, 8) & "," & supplierid & "," _
@@ -234,12 +239,14 @@ Partial Public Class frmTransfer
                                                    & "'" & dr.Item("BillDate").ToString & "','" & dr.Item("DueDate").ToString & "'," _
                                                    & "" & IIf(IsDBNull(dr.Item("POSerial").ToString), 0, IIf(IsDBNull(dr.Item("POSerial")), 0, dr.Item("POSerial").ToString)) & "," _
                                                    & "" & Val(dr.Item("OtherDiscountAmount").ToString) + Val(dr.Item("BillDiscountAmount").ToString) + (IIf(Val(dr.Item("OtherCharges").ToString) + Val(dr.Item("PackingCharges").ToString) < 0, Math.Abs(Val(dr.Item("OtherCharges").ToString) + Val(dr.Item("PackingCharges").ToString)), 0)) & "," & IIf(Val(dr.Item("OtherCharges").ToString) + Val(dr.Item("PackingCharges").ToString) < 0, 0, Val(dr.Item("OtherCharges").ToString) + Val(dr.Item("PackingCharges").ToString)) & "," & "" _
-                                                   & dr.Item("RoundOffAmount") & "," & "" & accountid & "," & LocationId & "," & IIf(IsMultiLocation = True, MlocationID, 1) & "," & LocationId & ",0," & operatorid & "," & isOpening & ",'Old MemoID: " & Replace(dr("MemoID").ToString, "'", "''") & "')")
+                                                   & dr.Item("RoundOffAmount") & "," & "" & IIf(isOpening = 0, accountid, 52) & "," & LocationId & "," & IIf(IsMultiLocation = True, MlocationID, 1) & "," & LocationId & ",0," & operatorid & "," & isOpening & ",'Old MemoID: " & Replace(dr("MemoID").ToString, "'", "''") & "')")
 
                                 ProcRow = 4 : fgFR6T(7, 1) = TrsNo : TrsNo += 1
                                 CreateLog("TransferPurchaseTransaction -- PurchaseHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & dr("SerialNumber").ToString)
                             Else
                                 CreateLog("TransferPurchaseTransaction -- PurchaseHeader data not Saved where  Serial Number : " & dr("SerialNumber").ToString)
+                                ErrorPurchaseSrlNo = dr("SerialNumber")
+                                isError = 1
                                 GoTo LoopNext
                             End If
                         End Try
@@ -263,11 +270,12 @@ Partial Public Class frmTransfer
                     ProcRow = 8 : fgFR6T(8, 1) = I : I += 1
 
                 Catch ex As Exception
-                    ' The header of the failing purchase is deleted so that no partial purchase is
-                    ' posted. A failure of that delete is ignored.
+                    ' The header and the lines already written of the failing purchase are deleted
+                    ' so that no partial purchase is posted. A failure of those deletes is ignored.
                     ErrorPurchaseSrlNo = dr("SerialNumber")
                     Try
                         clsDataAccess.ExecuteDataSet("Delete from PurchaseHeader where SerialNumber=" & ErrorPurchaseSrlNo, FR6Conn)
+                        clsDataAccess.ExecuteDataSet("Delete from PurchaseDetail where SerialNumber=" & ErrorPurchaseSrlNo, FR6Conn)
                     Catch ex1 As Exception
                     End Try
                     CreateLog("TransferPurchaseTransaction --  " & ex.Message & "Purchase Serial Number : " & dr("SerialNumber").ToString)

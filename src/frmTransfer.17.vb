@@ -125,6 +125,7 @@ Partial Public Class frmTransfer
                     strMultiLocation = 1
 
                     strLocationID6 = dataRow.Item("LocationID6")
+                    strWHouse6LocID = 1
 
                     ' The warehouse is looked up by the part of SerialNumber after the ".". A
                     ' SerialNumber without a "." raises an error here, outside the per-row Try, so
@@ -169,6 +170,8 @@ Partial Public Class frmTransfer
 
                 If dataRow("TaxRate") < 0 Then
                     intCheckNegative = 1
+                Else
+                    intCheckNegative = 0
                 End If
 
                 ' An "OPENING" memo is numbered in sequence from intReturnId, with the prefix
@@ -192,6 +195,7 @@ Partial Public Class frmTransfer
                             strReturnVoucherNumber = GetYMD(dataRow.Item("MemoDate").ToString, "Daily")
                         Else
                             strOpenMay = Mid(dataRow("MemoID").ToString, 1, Len(dataRow("MemoID").ToString) - Len(strOpenId) - 1)
+                            strReturnVoucherNumber = ""
                         End If
                     Else
                         strOpenId = dataRow.Item("MemoID").ToString
@@ -238,7 +242,8 @@ Partial Public Class frmTransfer
                             lngReturnAutoId = lngReturnAutoId + 1
                         Catch ex As Exception
                             ' Only a unique duplicate-key error is retried, once, with
-                            ' RandomNumber() as VchIDYMD. Any other error skips the whole return.
+                            ' RandomNumber() as VchIDYMD. Any other error skips the whole return
+                            ' and makes the result False.
                             If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
                                 clsDataAccess.InsTableData("insert into PurchaseReturnHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, POSerialNumber,OtherDiscount, OtherCharges, " & _
                           " BillAmount,PurchaseAccountID,CreateLocationId, " & _
@@ -250,6 +255,8 @@ Partial Public Class frmTransfer
                                 CreateLog("TransferPurchaseReturnTransaction -- PurchaseReturnHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & dataRow("SerialNumber").ToString)
                             Else
                                 CreateLog("TransferPurchaseReturnTransaction -- PurchaseReturnHeader data not Saved where  Serial Number : " & dataRow("SerialNumber").ToString)
+                                decErrorSlNo = dataRow("SerialNumber")
+                                intCheckAccount = 1
                                 GoTo NextRow
                             End If
                         End Try
@@ -307,10 +314,11 @@ Partial Public Class frmTransfer
                     fgFR6T(11, 1) = I
                     I = I + 1
                 Catch ex As Exception
-                    ' The header of the failed return is deleted, and decErrorSlNo makes its later
-                    ' rows skip.
+                    ' The header and the lines already written of the failed return are deleted,
+                    ' and decErrorSlNo makes its later rows skip.
                     decErrorSlNo = dataRow("SerialNumber")
                     clsDataAccess.ExecuteDataSet("Delete from PurchaseReturnHeader where SerialNumber=" & decErrorSlNo, FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from PurchaseReturnDetail where SerialNumber=" & decErrorSlNo, FR6Conn)
                     CreateLog("TransferPurchaseReturnTransaction --  " & ex.Message & "PurchaseReturn Serial Number : " & dataRow("SerialNumber").ToString)
                     intCheckAccount = 1
                 End Try
@@ -322,7 +330,8 @@ NextRow:
             Dim strQry As String = ""
 
             ' Triggers stay off through the balancing update and the posting to accounts, and are
-            ' turned back on only after TransferDataToAccount returns.
+            ' turned back on after TransferDataToAccount returns, or in the Catch below if a step
+            ' fails.
             strQry = "DISABLE TRIGGER ALL ON PurchaseReturnHeader"
             clsDataAccess.ExecuteDataSet(strQry, FR6Conn)
 
@@ -361,6 +370,10 @@ NextRow:
 
         Catch ex As Exception
             CreateLog("TransferPurchaseReturnTransaction -- " & ex.Message)
+            Try
+                clsDataAccess.ExecuteDataSet("ENABLE TRIGGER ALL ON PurchaseReturnHeader", FR6Conn)
+            Catch ex1 As Exception
+            End Try
             blnError = False
         End Try
         ' ShrinkDB runs after both success and failure.
