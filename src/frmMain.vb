@@ -26,10 +26,11 @@ Public Class frmMain
         txtFR5Data.Text = "FR5Data"
         txtFR6Data.Text = "FR6BlankDB"
 
-        ' The connection strings are built once when the form loads. Editing the server or
-        ' database boxes afterwards does not change where data is read or written.
-        FR5Conn = New SqlConnection("data source=" & txtFR5Server.Text & ";initial catalog=" & txtFR5Data.Text & ";uid=sa;pwd=")
-        FR6Conn = New SqlConnection("data source=" & txtFR6Server.Text & ";initial catalog=" & txtFR6Data.Text & ";uid=sa;pwd=")
+        ' The connection strings are built once when the form loads, with the login from the
+        ' SqlUser and SqlPassword settings of App.config. Editing the server or database boxes
+        ' afterwards does not change where data is read or written.
+        FR5Conn = New SqlConnection("data source=" & txtFR5Server.Text & ";initial catalog=" & txtFR5Data.Text & ";uid=" & System.Configuration.ConfigurationManager.AppSettings("SqlUser") & ";pwd=" & System.Configuration.ConfigurationManager.AppSettings("SqlPassword"))
+        FR6Conn = New SqlConnection("data source=" & txtFR6Server.Text & ";initial catalog=" & txtFR6Data.Text & ";uid=" & System.Configuration.ConfigurationManager.AppSettings("SqlUser") & ";pwd=" & System.Configuration.ConfigurationManager.AppSettings("SqlPassword"))
 
         With Timer1
             .Enabled = False
@@ -102,6 +103,7 @@ Public Class frmMain
         Catch ex As Exception
             ' An error stops the deletes at that statement, and cmdTransfer_Click still goes on to
             ' call Transfer_Proc.
+            FR6Conn.Close()
             MsgBox(ex.Message)
         End Try
 
@@ -222,10 +224,10 @@ Public Class frmMain
             ds(0) = clsDataAccess.ExecuteDataSet(SQLCommString, FR5Conn)
 
             Dim product() As String
-            ' Holds up to five product ids for one question. Each slot starts as a single space,
-            ' and only the first two slots are written, as Answer1 and Answer2. For example,
-            ' children 101 and 205 give "101" and "205", and a single child 101 gives "101" and "
-            ' ".
+            ' Holds up to five product ids for one question; further children are skipped. Each
+            ' slot starts as a single space, and only the first two slots are written, as Answer1
+            ' and Answer2. For example, children 101 and 205 give "101" and "205", and a single
+            ' child 101 gives "101" and " ".
             ReDim product(4)
 
             For Each ForcedQRow In ds(0).Tables(0).Rows
@@ -260,7 +262,7 @@ Public Class frmMain
                 For Each ForcedQCRow In ds(1).Tables(0).Rows
                     ' A null ProductID from the LEFT JOIN becomes an empty string here. A question
                     ' without children therefore writes "" as Answer1 and " " as Answer2.
-                    product(counter - 1) = ForcedQCRow.Item("ProductID").ToString
+                    If counter <= 5 Then product(counter - 1) = ForcedQCRow.Item("ProductID").ToString
                     counter = counter + 1
                 Next
 
@@ -445,7 +447,7 @@ Public Class frmMain
                 AccountId = AccountRow("accountcode")
                 AccountName = AccountRow("name")
                 GroupId = 1
-                GroupName = AccountRow("groupdescription")
+                GroupName = AccountRow("groupdescription").ToString
                 Country = ""
                 CountryId = 1
                 StateName = ""
@@ -759,14 +761,14 @@ Public Class frmMain
             For Each productRow In ds(0).Tables(0).Rows
                 ProductId = productRow("productid")
                 ProductName = productRow("productdescription")
-                PrintName = productRow("printdescription")
+                PrintName = productRow("printdescription").ToString
                 ' Each id starts at 1 and keeps that value when the name lookup below finds no row
                 ' in the target.
                 BrandId = 1
                 BrandName = productRow("brandname")
                 DepartmentId = 1
                 DepartmentName = productRow("departmentname")
-                MatrixId = 4
+                MatrixId = 1
                 MatrixName = productRow("matrixdescription")
                 ProductGroupId = 1
                 ProductGroupName = productRow("groupname")
@@ -776,7 +778,8 @@ Public Class frmMain
                 TaxName = productRow("taxname")
                 UnitId = 1
                 UnitName = productRow("unitname")
-                UPCEAN = productRow("upcean")
+                ' A null UPC/EAN is written as null, so products without one do not clash on it.
+                UPCEAN = IIf(IsDBNull(productRow("upcean")), Nothing, productRow("upcean"))
 
                 'check if product already exists
                 ds(5) = clsDataAccess.ExecuteDataSet("select productid,productname from productmaster where productname=@p0", FR6Conn, ProductName)
@@ -828,9 +831,19 @@ Public Class frmMain
 
                     ds(1) = Nothing
 
-                    ' ProductId is carried over from the source as it is. Brand, subgroup, group
-                    ' and department are written as target ids found by name.
-                    clsDataAccess.InsTableData("insert into productmaster(productid,productname,printname,upcean,brandid,subgroupid,productgroupid,departmentid) values(@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7)", ProductId, ProductName, PrintName, UPCEAN, BrandId, SubGroupId, ProductGroupId, DepartmentId)
+                    ds(1) = clsDataAccess.ExecuteDataSet("select matrixid,matrixname from matrixmaster where matrixname=@p0", FR6Conn, MatrixName)
+                    If ds(1).Tables(0).Rows.Count > 0 Then MatrixId = Val(ds(1).Tables(0).Rows(0).Item("matrixid").ToString)
+
+                    ds(1) = Nothing
+
+                    ds(1) = clsDataAccess.ExecuteDataSet("select taxid,taxname from taxmaster where taxname=@p0", FR6Conn, TaxName)
+                    If ds(1).Tables(0).Rows.Count > 0 Then TaxId = Val(ds(1).Tables(0).Rows(0).Item("taxid").ToString)
+
+                    ds(1) = Nothing
+
+                    ' ProductId is carried over from the source as it is. Brand, subgroup, group,
+                    ' department, matrix, tax and unit are written as target ids found by name.
+                    clsDataAccess.InsTableData("insert into productmaster(productid,productname,printname,upcean,brandid,subgroupid,productgroupid,departmentid,matrixid,taxidsale,unitid) values(@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9,@p10)", ProductId, ProductName, PrintName, UPCEAN, BrandId, SubGroupId, ProductGroupId, DepartmentId, MatrixId, TaxId, UnitId)
                 End If
 
                 ds(5) = Nothing
@@ -974,6 +987,8 @@ Public Class frmMain
             ' Any error ends the transfer at that step. Rows inserted before it stay, since each
             ' insert commits on its own. Running Transfer again clears the target through
             ' Delete_Proc first.
+            FR5Conn.Close()
+            FR6Conn.Close()
             MsgBox(ex.Message)
         End Try
     End Sub
