@@ -108,7 +108,7 @@ Partial Public Class frmTransfer
                     ' A failed insert is logged and flagged, but the loop carries on with the next
                     ' product.
                     Try
-                        clsDataAccess.InsTableData("insert into RestModifierChild(ModifierId,ProductId,Rate,KotPrinter) values(" & ModifierId & ",'" & ProductId & "'," & drow2("SalePrice") & "," & NewKotID & ")")
+                        clsDataAccess.InsTableData("insert into RestModifierChild(ModifierId,ProductId,Rate,KotPrinter) values(" & ModifierId & ",'" & ProductId & "'," & Convert.ToString(drow2("SalePrice"), Globalization.CultureInfo.InvariantCulture) & "," & NewKotID & ")")
                         ProcRow = 9
                         ' Grid row 9, column 1 shows how many modifier links have been written.
                         fgFR6m3(9, 1) = I
@@ -232,16 +232,21 @@ Partial Public Class frmTransfer
                         ProductId = ReturnFieldIdFromFR6(MatchProductID, "ProductMaster", "ProductName", "ProductID")
                     End If
 
+                    ' A product with no modifier or forced question in the old database gets 0, the
+                    ' value RestMenuChild holds for none.
+                    ModifierId = 0
                     If ReturnFieldNameFromFR5(drow2("ModifierId"), "RestModifier", "ModifierId").Rows.Count > 0 Then
                         MatchModifierID = ReturnFieldNameFromFR5(drow2("ModifierId"), "RestModifier", "ModifierId").Rows(0).Item("ModifierName").ToString
                         ModifierId = ReturnFieldIdFromFR6(MatchModifierID, "RestModifierMaster", "ModifierName", "ModifierID")
                     End If
 
+                    ForcedQuestionId1 = 0
                     If ReturnFieldNameFromFR5(drow2("ForcedQuestion1ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows.Count > 0 Then
                         MatchForcedQuestionId1 = ReturnFieldNameFromFR5(drow2("ForcedQuestion1ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows(0).Item("ForcedQuestionName").ToString
                         ForcedQuestionId1 = ReturnFieldIdFromFR6(MatchForcedQuestionId1, "ForcedQuestionMaster", "ForcedQuestionName", "ForcedQuestionID")
                     End If
 
+                    ForcedQuestionId2 = 0
                     If ReturnFieldNameFromFR5(drow2("ForcedQuestion2ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows.Count > 0 Then
                         MatchForcedQuestionId2 = ReturnFieldNameFromFR5(drow2("ForcedQuestion2ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows(0).Item("ForcedQuestionName").ToString
                         ForcedQuestionId2 = ReturnFieldIdFromFR6(MatchForcedQuestionId2, "ForcedQuestionMaster", "ForcedQuestionName", "ForcedQuestionID")
@@ -253,7 +258,7 @@ Partial Public Class frmTransfer
                     Try
                         ' MaxQty is always written as 0. AskPrice and AskQty come straight from
                         ' the old product.
-                        clsDataAccess.InsTableData("insert into RestMenuChild(MenuId,ProductId,Rate,KotPrinter,ForcedQuestionId1,ForcedQuestionId2,ModifierID,AskPrice,AskQty,MaxQty) values(" & MenuID & ",'" & ProductId & "'," & drow2("SalePrice") & "," & NewKotID & "," & ForcedQuestionId1 & "," & ForcedQuestionId2 & "," & ModifierId & "," & drow2("AskPrice") & "," & drow2("AskQuantity") & ",0)")
+                        clsDataAccess.InsTableData("insert into RestMenuChild(MenuId,ProductId,Rate,KotPrinter,ForcedQuestionId1,ForcedQuestionId2,ModifierID,AskPrice,AskQty,MaxQty) values(" & MenuID & ",'" & ProductId & "'," & Convert.ToString(drow2("SalePrice"), Globalization.CultureInfo.InvariantCulture) & "," & NewKotID & "," & ForcedQuestionId1 & "," & ForcedQuestionId2 & "," & ModifierId & "," & drow2("AskPrice") & "," & drow2("AskQuantity") & ",0)")
                         ProcRow = 10
                         fgFR6m3(10, 1) = I
                         I += 1
@@ -321,11 +326,15 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
                 FR5Conn.Close()
 
+                ' A product not found in the old product table leaves its ID empty instead of
+                ' keeping the previous row's.
+                NewProductId = ""
                 If ReturnFieldNameFromFR5(drow("ProductId"), "ProductMaster", "ProductId").Rows.Count > 0 Then
                     MatchProductID = ReturnFieldNameFromFR5(drow("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
                     NewProductId = ReturnFieldIdFromFR6(MatchProductID, "ProductMaster", "ProductName", "ProductID")
                 End If
 
+                NewRecipeProductId = ""
                 If ReturnFieldNameFromFR5(drow("RecipeProductID"), "ProductMaster", "ProductId").Rows.Count > 0 Then
                     RecipeProductName = ReturnFieldNameFromFR5(drow("RecipeProductID"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
                     NewRecipeProductId = ReturnFieldIdFromFR6(RecipeProductName, "ProductMaster", "ProductName", "ProductID")
@@ -338,7 +347,7 @@ Partial Public Class frmTransfer
                 FR6Conn.Open()
                 Try
                     ' The old quantity goes into RecipeQuantity, and Quantity is always 1.
-                    clsDataAccess.InsTableData("insert into ProductRecipeMaster(ProductID, RecipeQuantity, RecipeProductID, Quantity) values('" & NewProductId & "'," & drow("Qty") & ",'" & NewRecipeProductId & "',1)")
+                    clsDataAccess.InsTableData("insert into ProductRecipeMaster(ProductID, RecipeQuantity, RecipeProductID, Quantity) values('" & NewProductId & "'," & Convert.ToString(drow("Qty"), Globalization.CultureInfo.InvariantCulture) & ",'" & NewRecipeProductId & "',1)")
 
                     ProcRow = 11
                     ' Grid row 11, column 1 counts the recipe rows written.

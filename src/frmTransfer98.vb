@@ -77,7 +77,7 @@ Partial Public Class frmTransfer
                 squry = ""
                 ' All company details go onto LocationId 1. Single quotes are doubled so names
                 ' like O'Brien do not break the SQL text.
-                squry = "Update LocationMaster Set CompanyName='" & Replace(Row("CompanyName").ToString, "'", "''") & "',Address1='" & Replace(Row("Address1").ToString, "'", "''") & "',Address2='" & Replace(Row("Address2").ToString, "'", "''") & "',Pincode='" & Replace(Row("PinCode").ToString, "'", "''") & "',Phone='" & Replace(Row("Phone").ToString, "'", "''") & "',Email='" & Replace(Row("Email").ToString, "'", "''") & "',PANNO='" & Replace(Row("PanNo").ToString, "'", "''") & "',CSTNo='" & Replace(Row("CSTNo").ToString, "'", "''") & "',FinancialYear='" & Replace(Row("FinancialYear").ToString, "'", "''") & "',BookBegin='" & Replace(Row("BookBegin").ToString, "'", "''") & "' where LocationId=1"
+                squry = "Update LocationMaster Set CompanyName='" & Replace(Row("CompanyName").ToString, "'", "''") & "',Address1='" & Replace(Row("Address1").ToString, "'", "''") & "',Address2='" & Replace(Row("Address2").ToString, "'", "''") & "',Pincode='" & Replace(Row("PinCode").ToString, "'", "''") & "',Phone='" & Replace(Row("Phone").ToString, "'", "''") & "',Email='" & Replace(Row("Email").ToString, "'", "''") & "',PANNO='" & Replace(Row("PanNo").ToString, "'", "''") & "',CSTNo='" & Replace(Row("CSTNo").ToString, "'", "''") & "',FinancialYear='" & String.Format(Globalization.CultureInfo.InvariantCulture, "{0:dd-MMM-yyyy HH:mm:ss}", Row("FinancialYear")) & "',BookBegin='" & String.Format(Globalization.CultureInfo.InvariantCulture, "{0:dd-MMM-yyyy HH:mm:ss}", Row("BookBegin")) & "' where LocationId=1"
                 ' THIS IS FOR CHANGE THE LOCATION ID AS PER NEW FR6 COMPANY WISE LOCATION CONCEPT 
                 clsDataAccess.ExecuteDataSet(squry, FR6Conn)
 
@@ -161,12 +161,12 @@ Partial Public Class frmTransfer
             For Each Row As DataRow In ds(0).Tables(0).Rows
                 Try
                     ' The scheme name is cut to its first 50 characters before quotes are doubled.
-                    ' The dates are concatenated as text, so the target must accept their string
-                    ' form.
-                    clsDataAccess.InsTableData("insert into SchemeMaster(SchemeName,SchemeCode,WeekDay,FromDateTime,ToDateTime) values('" & Replace(Mid(Row(0).ToString, 1, 50), "'", "''") & "',001,0,'" & Row(1) & "','" & Row(2) & "')")
+                    ' The dates are written as dd-MMM-yyyy HH:mm:ss with English month names,
+                    ' whatever the culture; a null date gives ''.
+                    clsDataAccess.InsTableData("insert into SchemeMaster(SchemeName,SchemeCode,WeekDay,FromDateTime,ToDateTime) values('" & Replace(Mid(Row(0).ToString, 1, 50), "'", "''") & "',001,0,'" & String.Format(Globalization.CultureInfo.InvariantCulture, "{0:dd-MMM-yyyy HH:mm:ss}", Row(1)) & "','" & String.Format(Globalization.CultureInfo.InvariantCulture, "{0:dd-MMM-yyyy HH:mm:ss}", Row(2)) & "')")
                 Catch ex As Exception
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into SchemeMaster(SchemeName,SchemeCode,WeekDay,FromDateTime,ToDateTime) values('" & RandomNumber() & "',001,0,'" & Row(1) & "','" & Row(2) & "')")
+                        clsDataAccess.InsTableData("insert into SchemeMaster(SchemeName,SchemeCode,WeekDay,FromDateTime,ToDateTime) values('" & RandomNumber() & "',001,0,'" & String.Format(Globalization.CultureInfo.InvariantCulture, "{0:dd-MMM-yyyy HH:mm:ss}", Row(1)) & "','" & String.Format(Globalization.CultureInfo.InvariantCulture, "{0:dd-MMM-yyyy HH:mm:ss}", Row(2)) & "')")
                         CreateLog("TransferCRMSchemeMaster -- SchemeName Change to " & UserNumber)
                     Else
                         CreateLog("TransferCRMSchemeMaster -- " & ex.Message)
@@ -281,9 +281,11 @@ Partial Public Class frmTransfer
             ' Administrator is left out as well as the [NONE] placeholders.
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT DesignationID,DesignationName,isNull(BackDays,1) as BackDays,isNull(PostDays,1) as PostDays FROM Designation where DesignationName not in('[NONE]','[None]','Administrator')", FR5Conn)
 
+            Dim NewDesignationID As String
             I = 1
             For Each Row As DataRow In ds(0).Tables(0).Rows
 
+                NewDesignationID = Row(0)
                 Try
                     ' BackDays and PostDays are capped at 999, so a source value of 1500 is stored
                     ' as 999. Nulls already arrive as 1 from the isNull in the query.
@@ -291,16 +293,18 @@ Partial Public Class frmTransfer
                 Catch ex As Exception
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
                         clsDataAccess.InsTableData("insert into DesignationMaster(DesignationID,DesignationName,BackDays,PostDays) values(" & RandomNumber() & ",'" & Replace(Row(1).ToString, "'", "''") & "'," & IIf(Row(2) > 999, 999, Row(2)) & "," & IIf(Row(3) > 999, 999, Row(3)) & ")")
+                        NewDesignationID = UserNumber
                         CreateLog("TransferDesignationMaster --  DesignationName Change to " & UserNumber)
                     Else
+                        NewDesignationID = ""
                         CreateLog("TransferDesignationMaster -- " & ex.Message)
                     End If
                 End Try
 
-                ' This copies the application rights of designation 1 to the source DesignationID.
-                ' It runs even when the master row went in under a RandomNumber() ID. It sits
-                ' outside the per-row Try, so a failure here ends the step.
-                clsDataAccess.InsTableData("insert into DesignationChild(DesignationID,ApplicationID,ApplicationWeight) Select " & Row(0) & " as DesignationID,ApplicationID,ApplicationWeight from DesignationChild where DesignationID=1")
+                ' This copies the application rights of designation 1 to the ID the master row went
+                ' in under: the source DesignationID, or the RandomNumber() ID. A master row that
+                ' failed gets none. It sits outside the per-row Try, so a failure here ends the step.
+                If NewDesignationID <> "" Then clsDataAccess.InsTableData("insert into DesignationChild(DesignationID,ApplicationID,ApplicationWeight) Select " & NewDesignationID & " as DesignationID,ApplicationID,ApplicationWeight from DesignationChild where DesignationID=1")
 
                 ProcRow = 6
                 fgFR6m1(6, 1) = I

@@ -138,9 +138,9 @@ Partial Public Class frmTransfer
                         End If
 
                         s = s & "insert into ProductChildMaster(ProductID,ChildID,ProductChildID,AccountID,MatrixID,locationcode,MatrixListID1,MatrixListID2,Field1,SellingPrice,PurchaseCost,PurchaseRate,MinusPercent,PlusPercent,MRP,Markup,Margin,Discount) values('" & _
-                        Replace(ProductId, "'", "''") & "','" & Replace(ChildId, "'", "''") & "','" & Replace(ProductChildId, "'", "''") & "001" & "'," & AccountId & "," & MatrixId & ",'" & LocationCode & "'," & MatrixListId1 & "," & MatrixListId2 & ",'" & Replace(dr("Field3").ToString, "'", "''") & "'," & "" & dr("SalePrice") & "," &
-                        dr("PurchaseCost") & "," & dr("PurchasePrice") & "," & dr("MinusPercent") & "," & _
-                        dr("PlusPercent") & "," & dr("MaxRetailPrice") & "," & dr("Markup") & "," & dr("Margin") & "," & dr("Discount") & ")"
+                        Replace(ProductId, "'", "''") & "','" & Replace(ChildId, "'", "''") & "','" & Replace(ProductChildId, "'", "''") & "001" & "'," & AccountId & "," & MatrixId & ",'" & LocationCode & "'," & MatrixListId1 & "," & MatrixListId2 & ",'" & Replace(dr("Field3").ToString, "'", "''") & "'," & "" & Convert.ToString(dr("SalePrice"), Globalization.CultureInfo.InvariantCulture) & "," &
+                        Convert.ToString(dr("PurchaseCost"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("PurchasePrice"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("MinusPercent"), Globalization.CultureInfo.InvariantCulture) & "," & _
+                        Convert.ToString(dr("PlusPercent"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("MaxRetailPrice"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("Markup"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("Margin"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("Discount"), Globalization.CultureInfo.InvariantCulture) & ")"
 
                         clsDataAccess.InsTableData(s)
 
@@ -212,8 +212,9 @@ Partial Public Class frmTransfer
                     ds(2) = clsDataAccess.ExecuteDataSet("select designationid,designationname from designationmaster where designationname='" & Replace(DesignationDesc, "'", "''") & "'", FR6Conn)
                     If ds(2).Tables(0).Rows.Count > 0 Then
                         DesignationId = Val(ds(2).Tables(0).Rows(0)("designationid").ToString)
+                    Else
+                        DesignationId = 1
                     End If
-                    DesignationId = 1
                     ds(2) = Nothing
 
                     Try
@@ -337,7 +338,8 @@ Partial Public Class frmTransfer
             ds(0) = clsDataAccess.ExecuteDataSet(s, FR5Conn)
 
             ' Five answer slots match Answer1 to Answer5. Each is reset to a single space for
-            ' every question, so unused slots are stored as " ".
+            ' every question, so unused slots are stored as " ". Child products after the fifth
+            ' have no slot and are not stored.
             ReDim ForcedQuestionDesc(4)
 
             For Each dr As DataRow In ds(0).Tables(0).Rows
@@ -362,7 +364,7 @@ Partial Public Class frmTransfer
 
                     ' Through the LEFT JOIN, a question with no child rows yields one row whose
                     ' empty ProductID goes into slot 0.
-                    ForcedQuestionDesc(I - 1) = dr1("ProductID").ToString
+                    If I <= 5 Then ForcedQuestionDesc(I - 1) = dr1("ProductID").ToString
 
                     ProcRow = 5
                     fgFR6m3(5, 1) = I : I = I + 1
