@@ -58,15 +58,20 @@ Partial Public Class frmTransfer
 
                 strVoucherYMD = GetYMD(CDate(row("VoucherDate").ToString), "Daily")
                 Try
-                    clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & row("VoucherDate").ToString.Replace("'", "''") & "','" & strVoucherYMD & "'," & StrVoucherIDNo & ", " + VchType + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
+                    clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & CDate(row("VoucherDate")).ToString("dd-MMM-yyyy", Globalization.CultureInfo.InvariantCulture) & "','" & strVoucherYMD & "'," & StrVoucherIDNo & ", " + VchType + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
                     StrVoucherIDNo += 1
                     ProcRow = 1
                     fgFR6T(1, 1) = rno
                     rno = rno + 1
                 Catch ex As Exception
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & row("VoucherDate").ToString.Replace("'", "''") & "','" & RandomNumber() & "'," & StrVoucherIDNo & ", " + VchType + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
-                        CreateLog("TransferAccountsTransaction --  TransactionMaster Change to " + UserNumber)
+                        Try
+                            clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & CDate(row("VoucherDate")).ToString("dd-MMM-yyyy", Globalization.CultureInfo.InvariantCulture) & "','" & RandomNumber() & "'," & StrVoucherIDNo & ", " + VchType + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
+                            CreateLog("TransferAccountsTransaction --  TransactionMaster Change to " + UserNumber)
+                        Catch ex1 As Exception
+                            CreateLog("TransferAccountsTransaction --  " + ex1.Message + "TransactionMaster Serial Number : " + row("SerialNumber").ToString)
+                            Flag = 1
+                        End Try
                     Else
                         CreateLog("TransferAccountsTransaction --  " + ex.Message + "TransactionMaster Serial Number : " + row("SerialNumber").ToString)
                         Flag = 1
@@ -108,7 +113,7 @@ Partial Public Class frmTransfer
                             End If
                             fixStep = CDbl(row("SerialNumber").ToString + ".0001")
                         End If
-                        clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & row("SerialNumber").ToString + ".0001" & "'," & IIf(row("ToBy") = 1, 43, 42) & "," & "" & AccountID & "," & CostCentreCode & ", " & ContraCode & "," & row("DebitAmount") & "," & row("CreditAmount") & ",'" & CStr(row("ReconciliationDate")).Replace("'", "''") & "')")
+                        clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & row("SerialNumber").ToString + ".0001" & "'," & IIf(row("ToBy") = 1, 43, 42) & "," & "" & AccountID & "," & CostCentreCode & ", " & ContraCode & "," & Convert.ToString(row("DebitAmount"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(row("CreditAmount"), Globalization.CultureInfo.InvariantCulture) & ",'" & CStr(row("ReconciliationDate")).Replace("'", "''") & "')")
                         StrVoucherIDNo += 1
                         ProcRow = 2
                         fgFR6T(2, 1) = rno

@@ -7,7 +7,7 @@ Partial Public Class frmTransfer
 
     ''' <summary>
     ''' Returns True when every voucher master row was inserted, directly or on the duplicate retry.
-    ''' It returns False when a master insert failed for another reason or an exception escaped.
+    ''' It returns False when a master insert or its retry failed, or an exception escaped.
     ''' Failed child or reference rows are only logged and never change the result.
     ''' </summary>
     Private Function TransferAccountsTransaction() As Boolean
@@ -80,15 +80,19 @@ Partial Public Class frmTransfer
                     RowIndex = RowIndex + 1
 
                 Catch ex As Exception
-                    ' Only a unique-key clash is retried, with a random VchIDYMD. The retry sits
-                    ' outside this Try, so if it fails the outer handler ends the whole transfer
-                    ' and returns False.
+                    ' Only a unique-key clash is retried, with a random VchIDYMD. A failed retry is
+                    ' logged and marks the run as failed, like any other master failure.
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster" & _
-                                                   "(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,CreateLocationID,LocationID,ModifyLocationID)" & _
-                                                   "values('" & dstTsHId("SerialNumber").ToString & IIf(CurrentLocationID < 10, ".000", ".00") & CurrentLocationID & "','" & dstTsHId("VoucherDate").ToString & "'," & "'" & RandomNumber() & "'," & InsertSerialNo & ", " & VoucherID & ",'" & dstTsHId("Narration").ToString.Replace("'", "''") & "', " & CurrentLocationID & ", " & CurrentLocationID & ", " & CurrentLocationID & ")")
+                        Try
+                            clsDataAccess.InsTableData("insert into TransactionMaster" & _
+                                                       "(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,CreateLocationID,LocationID,ModifyLocationID)" & _
+                                                       "values('" & dstTsHId("SerialNumber").ToString & IIf(CurrentLocationID < 10, ".000", ".00") & CurrentLocationID & "','" & dstTsHId("VoucherDate").ToString & "'," & "'" & RandomNumber() & "'," & InsertSerialNo & ", " & VoucherID & ",'" & dstTsHId("Narration").ToString.Replace("'", "''") & "', " & CurrentLocationID & ", " & CurrentLocationID & ", " & CurrentLocationID & ")")
 
-                        CreateLog("TransferAccountsTransaction --  TransactionMaster Change to " & UserNumber)
+                            CreateLog("TransferAccountsTransaction --  TransactionMaster Change to " & UserNumber)
+                        Catch ex1 As Exception
+                            CreateLog("TransferAccountsTransaction --  " & ex1.Message & "TransactionMaster Serial Number : " & dstTsHId("SerialNumber").ToString)
+                            k = 1
+                        End Try
                     Else
                         CreateLog("TransferAccountsTransaction --  " & ex.Message & "TransactionMaster Serial Number : " & dstTsHId("SerialNumber").ToString)
                         ' Any other master failure marks the run as failed but the loop continues.
@@ -174,7 +178,7 @@ Partial Public Class frmTransfer
                     ReceiptType = 0
                 End If
                 If AccountID = -1 Then
-                    CreateLog("TransferAccountsTransaction -- Unable To Insert Data Into RefMaster because AccountID is not Specify where  Serial Number : " & dstRefChild("SerialNumber").ToString)
+                    CreateLog("TransferAccountsTransaction -- Unable To Insert Data Into RefMaster because AccountID is not Specify where  Serial Number : " & dstRefChild("SerialNo").ToString)
                 Else
                     Try
                         If VchNumber = 1 Then
@@ -189,7 +193,7 @@ Partial Public Class frmTransfer
                         End If
 
                     Catch ex As Exception
-                        CreateLog("TransferAccountsTransaction --  " & ex.Message & "RefMaster Serial Number : " & dstRefChild("SerialNumber").ToString)
+                        CreateLog("TransferAccountsTransaction --  " & ex.Message & "RefMaster Serial Number : " & dstRefChild("SerialNo").ToString)
                     End Try
                 End If
 

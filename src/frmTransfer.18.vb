@@ -124,7 +124,8 @@ Partial Public Class frmTransfer
                 If IsMultiLocation Then
                     WarehouseID = 1
                     LocationID = DR3("LocationID6")
-                    ' The warehouse key is the text after the "." in SerialNumber.
+                    ' The warehouse key is the text after the "." in SerialNumber; no match gives 1.
+                    POSWarehouse = 1
                     If ReturnFieldNameFromFR5(DR3("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         WarehouseName = ReturnFieldNameFromFR5(DR3("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         ' The "[NONE]" warehouse maps to location 1.
@@ -151,6 +152,8 @@ Partial Public Class frmTransfer
                 ' written below as absolute values.
                 If DR3("TaxRate") < 0 Then
                     IncludeInRate = 1
+                Else
+                    IncludeInRate = 0
                 End If
                 ' OPENING memos take sequential voucher numbers starting at 1, counted per row
                 ' read, with prefix OPENING and no YMD.
@@ -175,6 +178,7 @@ Partial Public Class frmTransfer
                             YMD = GetYMD(CDate(DR3("MemoDate").ToString), "Daily")
                         Else
                             vchIDPrefix = Mid(DR3("MemoID").ToString, 1, Len(DR3("MemoID").ToString) - Len(VoucherNo) - 1)
+                            YMD = ""
                         End If
                     Else
                         VoucherNo = DR3("MemoID").ToString
@@ -294,10 +298,11 @@ Partial Public Class frmTransfer
 
 
                 Catch ex As Exception
-                    ' A failed detail line deletes the order header and marks the serial, so no
-                    ' more lines of that order are inserted.
+                    ' A failed detail line deletes the order header and its lines and marks the
+                    ' serial, so no more lines of that order are inserted.
                     SaleOrderSerialNumber = DR3("SerialNumber")
                     clsDataAccess.ExecuteDataSet("Delete from SaleOrderHeader where SerialNumber=" & SaleOrderSerialNumber, FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from SaleOrderDetail where SerialNumber=" & SaleOrderSerialNumber, FR6Conn)
                     CreateLog("TransferSaleOrderTransaction --  " & ex.Message & "SaleOrder Serial Number : " & DR3("SerialNumber").ToString)
                     IsError = 1
                 End Try

@@ -106,6 +106,7 @@ Partial Public Class frmTransfer
                 If IsMultiLocation Then
                     WarehouseID6 = "1"
                     strWarehouseID = row("LocationID6")
+                    LocationID6 = 1
                     If ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         strLocationID = ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         If strLocationID = "[NONE]" Then
@@ -133,7 +134,7 @@ Partial Public Class frmTransfer
                     CreateLog("TransferSaleReturnTransaction --  No Data found for product : " & row("ProductId"))
                     IsError = 1
                 Else
-                    If row("TaxRate") < 0 Then CheckTaxRate = 1
+                    If row("TaxRate") < 0 Then CheckTaxRate = 1 Else CheckTaxRate = 0
 
                     Dim oldMemoNo As String
                     Dim oldMemoNoYMD As String
@@ -156,6 +157,7 @@ Partial Public Class frmTransfer
                                 oldMemoNoYMD = GetYMD(row("MemoDate").ToString, "Daily")
                             Else
                                 oldMemoNo = Mid(row("MemoID").ToString, 1, Len(row("MemoID").ToString) - Len(oldVchNo) - 1)
+                                oldMemoNoYMD = ""
                             End If
                         Else
                             oldVchNo = row("MemoID").ToString
@@ -191,7 +193,7 @@ Partial Public Class frmTransfer
                                 VchNo += 1
                             Catch ex As Exception
                                 If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                                    frmTransfer.clsDataAccess.InsTableData("insert into SaleReturnHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID,LayoutID, DateTimeIn, CustomerID, LinkCustomerID,Narration, OtherCharges, OtherDiscount, BillAmount, CRMPoints, CRMPointsToParent, IsPrinted, SaleAccountID, AccountSerialNumber, CreateLocationID, LocationID, ModifyLocationID, UserID)  values(" & row("SerialNumber").ToString & ",'" & row("MemoDate").ToString & "'," & "'" & oldMemoNo.Replace("'", "''") & "','" & RandomNumber() & "'," & oldVchNo & ",17," & RateType & "," & "'" & CDate(row("MemoDate")) + " " + row("MemoTime") & "'," & "'" & CustomerCode.Replace("'", "''") & "',1,'Old MemoID: " & row("MemoID").ToString.Replace("'", "''") & "',0," & "0," & row("RoundOffAmount") & ",0,0," & row("IsPrinted") & "," & AccountCode & "," & "'" & IIf(row("VoucherNumber") = 0, 0, row("VoucherNumber").ToString & ".0001") & "'," & LocationID6 & "," & IIf(IsMultiLocation, strWarehouseID, 1) & "," & LocationID6 & "," & OperatorCode & ")")
+                                    frmTransfer.clsDataAccess.InsTableData("insert into SaleReturnHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID,LayoutID, DateTimeIn, CustomerID, LinkCustomerID,Narration, OtherCharges, OtherDiscount, BillAmount, CRMPoints, CRMPointsToParent, IsPrinted, SaleAccountID, AccountSerialNumber, CreateLocationID, LocationID, ModifyLocationID, UserID)  values(" & row("SerialNumber").ToString & ",'" & row("MemoDate").ToString & "'," & "'" & oldMemoNo.Replace("'", "''") & "','" & RandomNumber() & "'," & oldVchNo & ",17," & RateType & "," & "'" & CDate(row("MemoDate")) + " " + row("MemoTime") & "'," & "'" & CustomerCode.Replace("'", "''") & "',1,'Old MemoID: " & row("MemoID").ToString.Replace("'", "''") & "',0," & "0," & row("RoundOffAmount") & ",0,0," & row("IsPrinted") & "," & AccountCode & "," & "0," & LocationID6 & "," & IIf(IsMultiLocation, strWarehouseID, 1) & "," & LocationID6 & "," & OperatorCode & ")")
                                     ProcRow = 6
                                     fgFR6T2.Item(6, 1) = VchNo
                                     VchNo += 1
@@ -220,6 +222,7 @@ Partial Public Class frmTransfer
                     Catch ex As Exception
                         ErrorSerialNumber = row("SerialNumber")
                         frmTransfer.clsDataAccess.ExecuteDataSet("Delete from SaleReturnHeader where SerialNumber=" & ErrorSerialNumber, FR6Conn)
+                        frmTransfer.clsDataAccess.ExecuteDataSet("Delete from SaleReturnDetail where SerialNumber=" & ErrorSerialNumber, FR6Conn)
                         CreateLog("TransferSaleReturnTransaction --  " & ex.Message & "SaleReturn Serial Number : " & row("SerialNumber").ToString)
                         IsError = 1
                     End Try

@@ -11,6 +11,7 @@ Partial Public Class frmTransfer
             Dim dr As DataRow
             Dim QryStr As String
             Dim PrevReference As Double
+            Dim FailedReference As Double
 
             Dim MemoNo As String
             Dim DateYMD As String
@@ -81,7 +82,7 @@ Partial Public Class frmTransfer
             ' SerialNumber is what makes the header check below work.
             QryStr = "SELECT PM.SerialNumber, isnull(PM.MemoID,'') as MemoID, isnull(PM.MemoDate,'') as MemoDate, isnull(PM.WarehouseID,'0001') " & _
                      "AS LocationCode, isnull(PM.Remarks,'') as Remarks, isNull(U.UserID,'1') as OperatorCode, PC.ProductID, " & _
-                     "PC.ChildID,PC.Quantity, ISNULL(W6.WarehouseID, 1) AS WarehouseID6, ISNULL(WL6.LocationID, 1) AS LocationID6, PC.CostPrice, PC.SellingPrice " & _
+                     "PC.ChildID,PC.Quantity, ISNULL(W6.WarehouseID, 1) AS WarehouseID6, ISNULL(WL6.LocationID, 1) AS LocationID6, isnull(PC.CostPrice,0) as CostPrice, isnull(PC.SellingPrice,0) as SellingPrice " & _
                      "FROM PhysicalStockMaster AS PM INNER JOIN PhysicalStockChild AS PC ON PM.SerialNumber = PC.SerialNumber " & _
                      ReturnQueryString("WarehouseMaster", "PM", "W5", "W6", "") & _
                      ReturnQueryString("WarehouseLocation", "PM", "WL5", "WL6", "") & _
@@ -129,7 +130,8 @@ Partial Public Class frmTransfer
                     End If
                     ' The part of SerialNumber after "." is looked up as WareHouseID. A serial
                     ' without "." throws here, outside the per-row Try, and ends the whole
-                    ' transfer.
+                    ' transfer. No match leaves location 1.
+                    LocationID5 = 1
                     If ReturnFieldNameFromFR5(dr("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         WareHouseNAME = ReturnFieldNameFromFR5(dr("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         If WareHouseNAME = "[NONE]" Then
@@ -162,7 +164,7 @@ Partial Public Class frmTransfer
 
                 ' The last "/" segment is the voucher number. "A/B/C/12" gives MemoNo "12", a
                 ' prefix of "A/B", and a date part from MemoDate. "A/B/12" gives a prefix of "A/B"
-                ' and keeps the previous row's DateYMD.
+                ' and no date part.
                 If InStr(dr("MemoID"), "/") > 0 Then
                     MemoNo2 = dr("MemoID").ToString.Split("/")
                     MemoNo = MemoNo2(UBound(MemoNo2))
@@ -172,6 +174,7 @@ Partial Public Class frmTransfer
                         DateYMD = GetYMD(dr("MemoDate").ToString, "Daily")
                     Else
                         Remarks2 = Mid$(dr("MemoID").ToString, 1, Len(dr("MemoID").ToString) - Len(MemoNo) - 1)
+                        DateYMD = ""
                     End If
                 Else
                     MemoNo = dr("MemoID").ToString
@@ -190,6 +193,8 @@ Partial Public Class frmTransfer
                 FR5Conn.Open()
                 FR6Conn.Open()
                 Try
+                    ' The remaining lines of a voucher whose line failed are skipped.
+                    If FailedReference = dr("SerialNumber") Then GoTo nextCheck
 
                     ' Rows arrive ordered by SerialNumber, so a header is written only on the
                     ' first line of each voucher and the following lines add only detail rows.
@@ -241,21 +246,23 @@ Partial Public Class frmTransfer
                     ' Every detail row gets LocationCode '001' whatever its warehouse.
                     clsDataAccess.InsTableData("insert into PhysicalStockDetail(SerialNumber, ProductID, ChildID, LocationCode, Quantity, " & _
                                                "PurchaseCost, SaleRate) values(" & dr("SerialNumber").ToString & ",'" & ProductId.Replace("'", "''") & "', " & _
-                                               "'" & dr("ChildID").ToString.Replace("'", "''") & "','001'," & dr("Quantity") & "," & dr("CostPrice") & "," & _
-                                                dr("SellingPrice") & ")")
+                                               "'" & dr("ChildID").ToString.Replace("'", "''") & "','001'," & Convert.ToString(dr("Quantity"), Globalization.CultureInfo.InvariantCulture) & "," & _
+                                                Convert.ToString(dr("CostPrice"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(dr("SellingPrice"), Globalization.CultureInfo.InvariantCulture) & ")")
                     PreviousProduct = ProductId
                     ProcRow = 11
                     fgFR6T2.Item(11, 1) = I
                     I = I + 1
                 Catch ex As Exception
+                    FailedReference = dr("SerialNumber")
                     clsDataAccess.ExecuteDataSet("Delete from PhysicalStockHeader where SerialNumber=" & dr("SerialNumber"), FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from PhysicalStockDetail where SerialNumber=" & dr("SerialNumber"), FR6Conn)
                     CreateLog("TransferPhysicalStockTransaction --  " & ex.Message & "PhysicalStock Serial Number : " & dr("SerialNumber").ToString)
                     lblnError = 1
                 End Try
 
                 ' This point is reached after a caught detail or header failure as well, so the
-                ' remaining lines of that voucher do not retry the header. Rows that jump to
-                ' nextCheck leave PrevReference unchanged.
+                ' remaining lines of that voucher do not retry the header; FailedReference skips
+                ' them. Rows that jump to nextCheck leave PrevReference unchanged.
                 PrevReference = dr("SerialNumber")
 
 nextCheck:

@@ -110,6 +110,8 @@ Partial Public Class frmTransfer
                     ToLocCode = rowProdCons("LocationID6")
                     ' The text after the first "." of SerialNumber is used as the WareHouseID. A
                     ' serial without "." throws here, and the outer Catch ends the whole transfer.
+                    ' No match leaves location 1.
+                    ToWareCode = 1
                     If ReturnFieldNameFromFR5(rowProdCons("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         Dim strWarehouseName As String = ReturnFieldNameFromFR5(rowProdCons("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         If strWarehouseName = "[NONE]" Then
@@ -166,6 +168,7 @@ Partial Public Class frmTransfer
                             strVchYMD = GetYMD(CDate(rowProdCons("MemoDate").ToString()), "Daily")
                         Else
                             VoucherPrefix = Mid(rowProdCons("MemoID").ToString(), 1, Len(rowProdCons("MemoID").ToString()) - Len(LastID) - 1)
+                            strVchYMD = ""
                         End If
                     Else
                         LastID = rowProdCons("MemoID").ToString()
@@ -258,10 +261,12 @@ Partial Public Class frmTransfer
                                   ex.Message & "ProdCons Serial Number : " & rowProdCons("SerialNumber").ToString())
                         intFailCount = 1
 
-                        ' A failed detail line also removes the voucher header and marks the
-                        ' serial. Rows still to come for that serial are skipped.
+                        ' A failed detail line also removes the voucher header and its lines
+                        ' already written, and marks the serial. Rows still to come for that serial
+                        ' are skipped.
                         dblCheckSerial = rowProdCons("SerialNumber")
                         clsDataAccess.ExecuteDataSet("Delete from ProdConsHeader where SerialNumber=" & dblCheckSerial, FR6Conn)
+                        clsDataAccess.ExecuteDataSet("Delete from ProdConsDetail where SerialNumber=" & dblCheckSerial, FR6Conn)
                         Exit Try
 
 

@@ -23,6 +23,7 @@ Partial Public Class frmTransfer
             Dim ToLocID As String
             Dim UpdateLocID As String
             Dim DuplicateSerialNumber As Double
+            Dim FailedSerialNumber As Double
 
             ' Grid rows 13 and 14 show header and detail counts.
             ProcRow = 13
@@ -99,8 +100,10 @@ Partial Public Class frmTransfer
                 If IsMultiLocation = True Then
                     DefaultFromWarehouseID = 1
 
-                    ' Location and warehouse IDs are not reset per row. When a warehouse lookup
-                    ' finds nothing, the previous row's ID is reused.
+                    ' When a warehouse lookup finds nothing, its location ID stays 1.
+                    FromLocID = 1
+                    ToLocID = 1
+                    UpdateLocID = 1
                     If ReturnFieldNameFromFR5(dr!FromWarehouse, "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         FromWareHouseName = ReturnFieldNameFromFR5(dr!FromWarehouse, "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         FromLocID = ReturnFieldIdFromFR6(FromWareHouseName, "LocationMaster", "LocationName", "LocationID")
@@ -161,9 +164,9 @@ Partial Public Class frmTransfer
                 'Update MemoID
                 Dim Ar As String()
                 ' MemoID parsing. "A/B/C/25" has four parts, so the prefix is "A/B", the number is
-                ' "25" and the YMD comes from MemoDate. "INV/2/7" gives prefix "INV/2" and number
-                ' "7", and VchIdYMD keeps the previous row's value. Without a slash the whole
-                ' MemoID is the number and the prefix is empty.
+                ' "25" and the YMD comes from MemoDate. "INV/2/7" gives prefix "INV/2", number
+                ' "7" and no YMD. Without a slash the whole MemoID is the number and the prefix is
+                ' empty.
                 If InStr(dr!MemoID, "/") > 0 Then
                     Ar = dr!MemoID.ToString.Split("/")
                     VchNumber = Ar(UBound(Ar))
@@ -172,6 +175,7 @@ Partial Public Class frmTransfer
                         VchIdYMD = GetYMD(CDate(dr!MemoDate.ToString), "Daily")
                     Else
                         VchIdPreFix = Mid(dr!MemoID.ToString, 1, Len(dr!MemoID.ToString) - Len(VchNumber) - 1)
+                        VchIdYMD = ""
                     End If
                 Else
                     VchNumber = dr!MemoID.ToString
@@ -194,6 +198,8 @@ Partial Public Class frmTransfer
                     FR5Conn.Open()
                     FR6Conn.Open()
                     Try
+                        ' The remaining rows of a transfer whose row failed are skipped.
+                        If FailedSerialNumber = dr!SerialNumber Then Continue For
                         ' A header is written only when the serial number differs from the
                         ' previous row's. The query sorts by SerialNumber, so each transfer's rows
                         ' arrive together and get one header plus one detail per row.
@@ -249,12 +255,15 @@ Partial Public Class frmTransfer
                     Catch ex As Exception
                         CreateLog("TransferStockTransferTransaction -- " & " " & ex.Message & "StockTransfer Serial Number : " & dr!SerialNumber.ToString)
                         RowIns = 1
-                        clsDataAccess.ExecuteDataSet("Delete from StockTransfer where SerialNumber=" & dr!SerialNumber, FR6Conn)
+                        FailedSerialNumber = dr!SerialNumber
+                        clsDataAccess.ExecuteDataSet("Delete from StockTransferHeader where SerialNumber=" & dr!SerialNumber, FR6Conn)
+                        clsDataAccess.ExecuteDataSet("Delete from StockTransferDetail where SerialNumber=" & dr!SerialNumber, FR6Conn)
                     End Try
 
-                    ' This is set after the detail attempt, even if the detail failed. After a
-                    ' failed header the Continue For skips this line, so the next row with the
-                    ' same serial tries the header again.
+                    ' This is set after the detail attempt, even if the detail failed; a failed
+                    ' detail marks the serial so its remaining rows are skipped. After a failed
+                    ' header the Continue For skips this line, so the next row with the same
+                    ' serial tries the header again.
                     DuplicateSerialNumber = dr!SerialNumber
                 End If
 

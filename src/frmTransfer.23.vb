@@ -89,7 +89,7 @@ Partial Public Class frmTransfer
                     ' On a duplicate-key failure the header is retried with the same serial, but
                     ' VchIDYMD is replaced by RandomNumber().
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TotalBal & "','" & dr.Item("ReceivedDate").ToString() & "','" & RandomNumber() & "'," & AccID & ", " & VoucherID & ",'" & dr.Item("Remarks").ToString().Replace("'", "''") & "',1)")
+                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TotalBal & "','" & dr.Item("ReceivedDate").ToString() & "','" & RandomNumber() & "'," & AccID & ", " & VoucherID & ",'System generated voucher during Migration.',1)")
                         CreateLog("TransferDueFromCustomerTransaction -- " & " TransactionMaster Change to " & UserNumber)
                     Else
                         CreateLog("TransferDueFromCustomerTransaction -- " & " " & ex.Message)
@@ -240,7 +240,7 @@ Partial Public Class frmTransfer
                     End If
                 Catch ex As Exception
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TransAmount & "','" & dr.Item("MemoDate").ToString() & "','" & RandomNumber() & "'," & AccID & ", " & VoucherID & ",'" & dr.Item("Remarks").ToString().Replace("'", "''") & "',1)")
+                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TransAmount & "','" & dr.Item("MemoDate").ToString() & "','" & RandomNumber() & "'," & AccID & ", " & VoucherID & ",'Pending Due from Customer. System generated voucher during Migration .',1)")
                         CreateLog("TransferReceipt -- " & " TransactionMaster Change to " & UserNumber)
                     Else
                         CreateLog("TransferReceipt -- " & " " & ex.Message)
