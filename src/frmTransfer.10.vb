@@ -109,12 +109,11 @@ Partial Public Class frmTransfer
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT pm.productid,pm.ProductDescription,pm.PrintDescription,pm.BrandID,pm.DepartmentID,pm.MatrixID,pm.GroupID,pm.SubGroupID,pm.TaxID,pm.UnitID,pm.upcean,b.BrandName, isNull(d.DepartmentName,'') as DepartmentName , mm.MatrixDescription,isNull(pg.GroupName,'') as GroupName,isNull(sg.SubGroupName,'') as SubGroupName, tm.TaxName, u.UnitName,pm.PrintBarcode,Pm.picture1,Pm.Picture2,Pm.ReOrderLevel,Pm.SafetyLevel,Pm.ReOrderQuantity,Pm.MinOrderQuantity,isnull(Pm.Discount,0) as Discount,Pm.AskPrice,Pm.AskQuantity,Pm.ProductRemarks,isnull(Pm.UseFIFO,0) as UseFifo,isnull(Pm.SalePrice,0) as SalePrice,0 as PurchaseCost,Pm.UserDefinedCode  FROM dbo.ProductMaster pm JOIN brand b ON pm.BrandID = b.BrandID LEFT JOIN Department d ON pm.DepartmentID=d.DepartmentID JOIN MatrixMaster mm ON pm.MatrixID=mm.Id LEFT JOIN ProductGroup pg ON pm.GroupID=pg.GroupID LEFT JOIN dbo.SubGroup sg ON pm.SubGroupID=sg.SubGroupID JOIN dbo.TaxMaster tm ON pm.TaxID=tm.TaxID JOIN dbo.Units u ON pm.UnitID=u.UnitID", FR5Conn)
             I = 1
             For Each dtrow As DataRow In ds(0).Tables(0).Rows
-                ' These assignments into String throw on DBNull. productdescription,
-                ' printdescription and upcean have no isNull in the query, so one NULL ends the
-                ' entire product step through the outer Catch.
+                ' productdescription, printdescription and upcean have no isNull in the query, so
+                ' they are read with ToString and a NULL becomes an empty string.
                 strProductID = dtrow("productid")
-                strProductName = dtrow("productdescription")
-                strPrintDescription = dtrow("printdescription")
+                strProductName = dtrow("productdescription").ToString
+                strPrintDescription = dtrow("printdescription").ToString
                 ' These 1s are the fallback ids kept when the name lookup below finds no row in
                 ' the target database.
                 intBrandID = 1
@@ -133,7 +132,7 @@ Partial Public Class frmTransfer
                 ' The unit falls back to the source id, not to 1, when no unit name matches.
                 intUnitID = dtrow("unitid")
                 strUnitname = dtrow("unitname")
-                strUPCEAN = dtrow("upcean")
+                strUPCEAN = dtrow("upcean").ToString
 
                 ds(5) = clsDataAccess.ExecuteDataSet("select productid,productname from productmaster where productname='" & Replace(strProductName, "'", "''") & "'", FR6Conn)
 
@@ -200,7 +199,7 @@ Partial Public Class frmTransfer
 
                 End If
                 ds(1) = Nothing
-                ds(1) = clsDataAccess.ExecuteDataSet("select TaxID from Taxmaster where TaxName='" & Replace(strTaxName, "'", "''") & "'", FR6Conn)
+                ds(1) = clsDataAccess.ExecuteDataSet("select TaxID from Taxmaster where TaxName='" & Replace(Mid(strTaxName, 1, 25), "'", "''") & "'", FR6Conn)
                 If ds(1).Tables(0).Rows.Count > 0 Then
                     intTaxID = Val(ds(1).Tables(0).Rows(0)("Taxid").ToString)
 
@@ -232,12 +231,12 @@ Partial Public Class frmTransfer
                     ' exactly. These retry inserts have no Try of their own, so a second failure
                     ' leaves the loop and the whole step returns False.
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") And ex.Message.Contains("UPCEAN") Then
-                        clsDataAccess.InsTableData("insert into productmaster(productid,productname,printname,upcean,brandid,subgroupid,productgroupid,departmentid,MatrixID,TaxIdSale,PrintBarcode,Picture1,Picture2,ReOrderLevel,SafetyLevel,ReOrderQuantity,MinimumOrderQuantity,ProductDiscount,AskQuantity,AskRate,ProductMessage,UseFiFo,StandardSalePrice,StandardCostPrice,UserDefinedCode) values('" & Replace(strProductID, "'", "''") & "','" & Replace(strProductName, "'", "''") & "','" & Replace(strPrintDescription, "'", "''") & "','" & RandomNumber() & "'," & intBrandID & "," & "" & intSubGroupID & "," & intGroupID & "," & intDepartmentID & "," & intMatrixID & "," & intTaxID & "," & dtrow("PrintBarcode") & ",'" & Replace(dtrow("Picture1").ToString, "'", "''") & "','" & Replace(dtrow("Picture2").ToString, "'", "''") & "'," & "" & dtrow("ReOrderLevel") & "," & dtrow("SafetyLevel") & "," & dtrow("ReOrderQuantity") & "," & dtrow("MinOrderQuantity") & "," & Val(dtrow("Discount")) & "," & dtrow("AskQuantity") & "," & dtrow("AskPrice") & "," & "'" & Replace(dtrow("ProductRemarks").ToString, "'", "''") & "'" & "," & dtrow("UseFIFO") & "," & dtrow("SalePrice") & "," & dtrow("PurchaseCost") & ",'" & Replace(dtrow("UserDefinedCode").ToString, "'", "''") & "')")
+                        clsDataAccess.InsTableData("insert into productmaster(productid,productname,printname,upcean,brandid,subgroupid,productgroupid,departmentid,MatrixID,TaxIdSale,PrintBarcode,Picture1,Picture2,ReOrderLevel,SafetyLevel,ReOrderQuantity,MinimumOrderQuantity,ProductDiscount,AskQuantity,AskRate,ProductMessage,UseFiFo,StandardSalePrice,StandardCostPrice,UserDefinedCode,unitid) values('" & Replace(strProductID, "'", "''") & "','" & Replace(strProductName, "'", "''") & "','" & Replace(strPrintDescription, "'", "''") & "','" & RandomNumber() & "'," & intBrandID & "," & "" & intSubGroupID & "," & intGroupID & "," & intDepartmentID & "," & intMatrixID & "," & intTaxID & "," & dtrow("PrintBarcode") & ",'" & Replace(dtrow("Picture1").ToString, "'", "''") & "','" & Replace(dtrow("Picture2").ToString, "'", "''") & "'," & "" & dtrow("ReOrderLevel") & "," & dtrow("SafetyLevel") & "," & dtrow("ReOrderQuantity") & "," & dtrow("MinOrderQuantity") & "," & Val(dtrow("Discount")) & "," & dtrow("AskQuantity") & "," & dtrow("AskPrice") & "," & "'" & Replace(dtrow("ProductRemarks").ToString, "'", "''") & "'" & "," & dtrow("UseFIFO") & "," & dtrow("SalePrice") & "," & dtrow("PurchaseCost") & ",'" & Replace(dtrow("UserDefinedCode").ToString, "'", "''") & "'," & intUnitID & ")")
 
                         CreateLog("TransferProductMaster -- UPCEAN '" & dtrow("UPCEAN").ToString & "' converted to : " & UserNumber)
 
                     ElseIf ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") And ex.Message.Contains("ProductName") Then
-                        clsDataAccess.InsTableData("insert into productmaster(productid,productname,printname,upcean,brandid,subgroupid,productgroupid,departmentid,MatrixID,TaxIdSale,PrintBarcode,Picture1,Picture2,ReOrderLevel,SafetyLevel,ReOrderQuantity,MinimumOrderQuantity,ProductDiscount,AskQuantity,AskRate,ProductMessage,UseFiFo,StandardSalePrice,StandardCostPrice,UserDefinedCode) values('" & Replace(strProductID, "'", "''") & "','" & RandomNumber() & "','" & Replace(strPrintDescription, "'", "''") & "','" & UserNumber & "'," & intBrandID & "," & "" & intSubGroupID & "," & intGroupID & "," & intDepartmentID & "," & intMatrixID & "," & intTaxID & "," & dtrow("PrintBarcode") & ",'" & Replace(dtrow("Picture1").ToString, "'", "''") & "','" & Replace(dtrow("Picture2").ToString, "'", "''") & "'," & "" & dtrow("ReOrderLevel") & "," & dtrow("SafetyLevel") & "," & dtrow("ReOrderQuantity") & "," & dtrow("MinOrderQuantity") & "," & Val(dtrow("Discount")) & "," & dtrow("AskQuantity") & "," & dtrow("AskPrice") & "," & "'" & Replace(dtrow("ProductRemarks").ToString, "'", "''") & "'" & "," & dtrow("UseFIFO") & "," & dtrow("SalePrice") & "," & dtrow("PurchaseCost") & ",'" & Replace(dtrow("UserDefinedCode").ToString, "'", "''") & "')")
+                        clsDataAccess.InsTableData("insert into productmaster(productid,productname,printname,upcean,brandid,subgroupid,productgroupid,departmentid,MatrixID,TaxIdSale,PrintBarcode,Picture1,Picture2,ReOrderLevel,SafetyLevel,ReOrderQuantity,MinimumOrderQuantity,ProductDiscount,AskQuantity,AskRate,ProductMessage,UseFiFo,StandardSalePrice,StandardCostPrice,UserDefinedCode,unitid) values('" & Replace(strProductID, "'", "''") & "','" & RandomNumber() & "','" & Replace(strPrintDescription, "'", "''") & "','" & Replace(strUPCEAN, "'", "''") & "'," & intBrandID & "," & "" & intSubGroupID & "," & intGroupID & "," & intDepartmentID & "," & intMatrixID & "," & intTaxID & "," & dtrow("PrintBarcode") & ",'" & Replace(dtrow("Picture1").ToString, "'", "''") & "','" & Replace(dtrow("Picture2").ToString, "'", "''") & "'," & "" & dtrow("ReOrderLevel") & "," & dtrow("SafetyLevel") & "," & dtrow("ReOrderQuantity") & "," & dtrow("MinOrderQuantity") & "," & Val(dtrow("Discount")) & "," & dtrow("AskQuantity") & "," & dtrow("AskPrice") & "," & "'" & Replace(dtrow("ProductRemarks").ToString, "'", "''") & "'" & "," & dtrow("UseFIFO") & "," & dtrow("SalePrice") & "," & dtrow("PurchaseCost") & ",'" & Replace(dtrow("UserDefinedCode").ToString, "'", "''") & "'," & intUnitID & ")")
 
                         CreateLog("TransferProductMaster -- ProductName '" & strProductName & "' converted to : " & UserNumber)
 

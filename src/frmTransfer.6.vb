@@ -101,12 +101,13 @@ Partial Public Class frmTransfer
 
                 ' The query's isNull turns a group with no GroupChild row into parent code 0.
                 If dsRow("ParentGroupCode") <> 0 Then
+                    ParentGroupID = -1
                     If ReturnFieldNameFromFR5(dsRow("ParentGroupCode"), "GroupMaster", "Groupcode").Rows.Count > 0 Then
                         ParentGroupDescription = ReturnFieldNameFromFR5(dsRow("ParentGroupCode"), "GroupMaster", "Groupcode").Rows(0)("GroupDescription").ToString
                         ParentGroupID = ReturnFieldIdFromFR6(ParentGroupDescription, "GroupMaster", "GroupName", "GroupID")
                     End If
-                    ' A lookup result of -1 means the parent name is not in the target, so the
-                    ' group's type becomes its parent.
+                    ' -1 means the parent code is not in the source or its name is not in the
+                    ' target, so the group's type becomes its parent.
                     If ParentGroupID = -1 Then
                         ParentGroupID = dsRow("GroupType")
                     End If
@@ -223,13 +224,13 @@ Partial Public Class frmTransfer
                         ' The source warehouse whose ID equals HOLocation is not inserted. Its
                         ' names overwrite LocationId 1 instead.
                         If DSROW(13).ToString <> HOLocation Then
-                            clsDataAccess.InsTableData("insert into locationmaster(LocationName,printname,CompanyName,LocationCode,Address1,Address2,Address3,CityId,StateId,PinCode,Phone,Remarks, CSTNo,VATNo,ServiceTaxNo) values('" & DSROW(0).ToString.Replace("'", "''") & "','" & DSROW(1).ToString.Replace("'", "''") & "','" & CompanyName.Replace("'", "''") & "','" & LocationCode & "','" & DSROW(2).ToString.Replace("'", "''") & "', '" & DSROW(3).ToString.Replace("'", "''") & "','" & DSROW(4).ToString.Replace("'", "''") & "'," & iCityId & "," & iStateId & ", '" & DSROW(6).ToString.Replace("'", "''") & "','" & DSROW(8).ToString.Replace("'", "''") & "','" & DSROW(9).ToString.Replace("'", "''") & "','" & DSROW(10).ToString.Replace("'", "''") & "','" & DSROW(11).ToString.Replace("'", "''") & "','" & DSROW(11).ToString.Replace("'", "''") & "')")
+                            clsDataAccess.InsTableData("insert into locationmaster(LocationName,printname,CompanyName,LocationCode,Address1,Address2,Address3,CityId,StateId,PinCode,Phone,Remarks, CSTNo,VATNo,ServiceTaxNo) values('" & DSROW(0).ToString.Replace("'", "''") & "','" & DSROW(1).ToString.Replace("'", "''") & "','" & CompanyName.Replace("'", "''") & "','" & LocationCode & "','" & DSROW(2).ToString.Replace("'", "''") & "', '" & DSROW(3).ToString.Replace("'", "''") & "','" & DSROW(4).ToString.Replace("'", "''") & "'," & iCityId & "," & iStateId & ", '" & DSROW(6).ToString.Replace("'", "''") & "','" & DSROW(8).ToString.Replace("'", "''") & "','" & DSROW(9).ToString.Replace("'", "''") & "','" & DSROW(10).ToString.Replace("'", "''") & "','" & DSROW(11).ToString.Replace("'", "''") & "','" & DSROW(12).ToString.Replace("'", "''") & "')")
                         Else
                             clsDataAccess.ExecuteDataSet("Update LocationMaster set LocationName='" & DSROW(0).ToString.Replace("'", "''") & "',PrintName='" & DSROW(1).ToString.Replace("'", "''") & "' where LocationId=1", FR6Conn)
                         End If
                     Catch Ex As Exception
                         If Ex.Message.ToLower.Contains("unique") And Ex.Message.Contains("duplicate key") Then
-                            clsDataAccess.InsTableData("insert into locationmaster(LocationName,printname,CompanyName,LocationCode,Address1,Address2,Address3,CityId,StateId,PinCode,Phone,Remarks, CSTNo,VATNo,ServiceTaxNo) values('" & RandomNumber() & "','" & DSROW(1).ToString.Replace("'", "''") & "','" & CompanyName.Replace("'", "''") & "','" & LocationCode & "','" & DSROW(2).ToString.Replace("'", "''") & "', " & "'" & DSROW(3).ToString.Replace("'", "''") & "','" & DSROW(4).ToString.Replace("'", "''") & "'," & iCityId & "," & iStateId & ", '" & DSROW(6).ToString.Replace("'", "''") & "','" & DSROW(8).ToString.Replace("'", "''") & "','" & DSROW(9).ToString.Replace("'", "''") & "','" & DSROW(10).ToString.Replace("'", "''") & "','" & DSROW(11).ToString.Replace("'", "''") & "','" & DSROW(11).ToString.Replace("'", "''") & "')")
+                            clsDataAccess.InsTableData("insert into locationmaster(LocationName,printname,CompanyName,LocationCode,Address1,Address2,Address3,CityId,StateId,PinCode,Phone,Remarks, CSTNo,VATNo,ServiceTaxNo) values('" & RandomNumber() & "','" & DSROW(1).ToString.Replace("'", "''") & "','" & CompanyName.Replace("'", "''") & "','" & LocationCode & "','" & DSROW(2).ToString.Replace("'", "''") & "', " & "'" & DSROW(3).ToString.Replace("'", "''") & "','" & DSROW(4).ToString.Replace("'", "''") & "'," & iCityId & "," & iStateId & ", '" & DSROW(6).ToString.Replace("'", "''") & "','" & DSROW(8).ToString.Replace("'", "''") & "','" & DSROW(9).ToString.Replace("'", "''") & "','" & DSROW(10).ToString.Replace("'", "''") & "','" & DSROW(11).ToString.Replace("'", "''") & "','" & DSROW(12).ToString.Replace("'", "''") & "')")
                             CreateLog("TransferWarehouseMaster --  LocationName Change to " & UserNumber)
                         Else
                             CreateLog("TransferWarehouseMaster -- " & Ex.Message)
@@ -333,6 +334,7 @@ Partial Public Class frmTransfer
     End Function
 
     Private Function TransferModeOfPaymentChildMaster() As Boolean
+        Dim MOPID As String
         Try
             gblImageId = 0
             FR5Conn.Close()
@@ -348,9 +350,18 @@ Partial Public Class frmTransfer
             ds(0) = clsDataAccess.ExecuteDataSet("select * from ModeOfPaymentChild ", FR5Conn)
             I = 1
             For Each DSROW As DataRow In ds(0).Tables(0).Rows
-                ' The source ModeOfPaymentId is written unchanged, so it must identify the same
-                ' mode in the target database.
-                clsDataAccess.InsTableData("insert into ModeOfPaymentChild(MOPID,DenominationName,DenominationValue,DenominationPicture) values(" & DSROW("ModeOfPaymentId").ToString & ",'" & DSROW("DenominationName").ToString.Replace("'", "''") & "','" & DSROW("DenominationValue").ToString.Replace("'", "''") & "','" & DSROW("DenominationPicture").ToString.Replace("'", "''") & "')")
+                FR6Conn.Close()
+                FR5Conn.Close()
+
+                ' The target gives the modes new ids, so each denomination follows its mode by
+                ' name. A mode not found in the source or the target gives -1.
+                MOPID = -1
+                If ReturnFieldNameFromFR5(DSROW("ModeOfPaymentId"), "ModeOfPayment", "ModeOfPaymentId").Rows.Count > 0 Then
+                    MOPID = ReturnFieldIdFromFR6(ReturnFieldNameFromFR5(DSROW("ModeOfPaymentId"), "ModeOfPayment", "ModeOfPaymentId").Rows(0)("ModeOfPaymentName").ToString, "ModeOfPayment", "MOPName", "MOPId")
+                End If
+
+                FR6Conn.Open()
+                clsDataAccess.InsTableData("insert into ModeOfPaymentChild(MOPID,DenominationName,DenominationValue,DenominationPicture) values(" & MOPID & ",'" & DSROW("DenominationName").ToString.Replace("'", "''") & "','" & DSROW("DenominationValue").ToString.Replace("'", "''") & "','" & DSROW("DenominationPicture").ToString.Replace("'", "''") & "')")
 
                 Me.ProcRow = 3
                 Me.fgFR6m2.Item(3, 1) = I

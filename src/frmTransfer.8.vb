@@ -36,6 +36,7 @@ Partial Public Class frmTransfer
         Dim strStateNames As String
         Dim strCountryNames As String
         Dim CardIssueDate As String
+        Dim blnFailed As Boolean = False
 
         'Transfer Customer Master
         Try
@@ -237,10 +238,12 @@ Partial Public Class frmTransfer
 
                         CreateLog("TransferCustomerMaster -- Customer firstname Change to " & UserNumber)
                     ElseIf ex.Message.ToLower.Contains("data type to smalldatetime") And ex.Message.ToLower.Contains("out-of-range") Then
+                        ' Only a date outside smalldatetime's range (1900-01-01 to 2079-06-06) takes
+                        ' the year 2078; a null or valid date keeps its text.
                         clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid," & _
                                     "BirthDate,AnniversaryDate,SpouseName,Address1,Address2,Address3,PinCode,Phone,Mobile,Fax,Email,Website,Remarks,POSRemarks,CardIssueDate,OpeningPoint,AllowCreditSale) " & _
                                     "values('" & FR6CustNo & "',82,'" & SqlText(strFirstName) & "','" & SqlText(strLastName) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & CardIssueDate & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
-                                    "'" & Replace(row0.Item("DOB").ToString, DatePart(DateInterval.Year, row0.Item("DOB")), "2078") & "','" & Replace(row0.Item("DOA").ToString, DatePart(DateInterval.Year, row0.Item("DOA")), "2078") & "','" & SqlText(row0.Item("SpouseName").ToString) & "','" & SqlText(row0.Item("Add1").ToString) & "','" & SqlText(row0.Item("Add2").ToString) & "','" & SqlText(row0.Item("Add3").ToString) & "'," & _
+                                    "'" & If(IsDBNull(row0.Item("DOB")) OrElse (row0.Item("DOB") >= #1/1/1900# AndAlso row0.Item("DOB") < #6/7/2079#), row0.Item("DOB").ToString, Replace(row0.Item("DOB").ToString, DatePart(DateInterval.Year, row0.Item("DOB")), "2078")) & "','" & If(IsDBNull(row0.Item("DOA")) OrElse (row0.Item("DOA") >= #1/1/1900# AndAlso row0.Item("DOA") < #6/7/2079#), row0.Item("DOA").ToString, Replace(row0.Item("DOA").ToString, DatePart(DateInterval.Year, row0.Item("DOA")), "2078")) & "','" & SqlText(row0.Item("SpouseName").ToString) & "','" & SqlText(row0.Item("Add1").ToString) & "','" & SqlText(row0.Item("Add2").ToString) & "','" & SqlText(row0.Item("Add3").ToString) & "'," & _
                                     "'" & SqlText(row0.Item("PinCode").ToString) & "','" & SqlText(row0.Item("Phone_O").ToString) & "','" & SqlText(row0.Item("MobileNo").ToString) & "','" & SqlText(row0.Item("Fax").ToString) & "'," & _
                                     "'" & SqlText(row0.Item("Email").ToString) & "','" & SqlText(row0.Item("Website").ToString) & "','" & SqlText(row0.Item("OtherInfo").ToString) & "','" & SqlText(row0.Item("SaleNotes").ToString) & "','" & row0.Item("Today").ToString & "'," & row0.Item("OpeningPoints").ToString & "," & _
                                      IIf(AccountID <> 1, 1, 0) & ")")
@@ -264,6 +267,7 @@ Partial Public Class frmTransfer
         Catch ex As Exception
             CreateLog("TransferCustomerMaster -- " & ex.Message)
             blnError = False
+            blnFailed = True
         End Try
 
         'Transfer Suppliers Master
@@ -315,6 +319,7 @@ Partial Public Class frmTransfer
         Catch ex As Exception
             CreateLog("TransferCustomerMaster -- " & ex.Message)
             blnError = False
+            blnFailed = True
         End Try
 
         'Transfer SalesPersons Master
@@ -363,8 +368,9 @@ Partial Public Class frmTransfer
             blnError = False
         End Try
 
-        ' Each section overwrites blnError, so the result reflects only the sales staff section.
-        Return blnError
+        ' Each section overwrites blnError, so blnFailed keeps a failure of the customer or
+        ' supplier section: the result is True only when all three sections finished.
+        Return blnError And Not blnFailed
     End Function
 
 #End Region

@@ -283,12 +283,13 @@ Partial Public Class frmTransfer
 
             For Each dr As DataRow In ds(0).Tables(0).Rows
 
-                ' TaxID stays 0 when the tax name is not found in the target, and the row is still
-                ' inserted with it.
+                ' The name is looked up as TransferTaxMaster stores it, cut to its first 25
+                ' characters. TaxID stays 0 when the tax name is not found in the target, and the
+                ' row is still inserted with it.
                 Dim TaxID As Integer = 0
                 Dim AccountCode As Integer = 0
 
-                ds(1) = ExecuteDataSet("select taxid,taxname from taxmaster where taxname='" & dr("TaxName").ToString.Replace("'", "''") & "'", FR6Conn)
+                ds(1) = ExecuteDataSet("select taxid,taxname from taxmaster where taxname='" & Mid(dr("TaxName").ToString, 1, 25).Replace("'", "''") & "'", FR6Conn)
 
                 If ds(1).Tables(0).Rows.Count > 0 Then
 
@@ -346,9 +347,8 @@ Partial Public Class frmTransfer
 
             If MigrationMode = 0 Then Return True
 
-            ' These are set outside the loop and only overwritten when a lookup succeeds, so a row
-            ' whose tax, group or matrix is not found keeps the previous row's ID, or 1 for the
-            ' first row.
+            ' These are set to 1 again for each row and only overwritten when a lookup succeeds,
+            ' so a row whose tax, group or matrix is not found in the source gets 1.
             vTaxID = 1
             vTaxName = ""
             vProductGroupID = 1
@@ -368,9 +368,12 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
                 FR5Conn.Close()
 
+                vTaxID = 1
+                vProductGroupID = 1
+                vMatrix = 1
                 If (ReturnFieldNameFromFR5(dr("TaxID"), "TaxMaster", "TaxId").Rows.Count > 0) Then
                     vTaxName = ReturnFieldNameFromFR5(dr("TaxId"), "TaxMaster", "TaxId").Rows(0).Item("TaxName").ToString
-                    vTaxID = ReturnFieldIdFromFR6(vTaxName, "TaxMaster", "TaxName", "TaxId")
+                    vTaxID = ReturnFieldIdFromFR6(Mid(vTaxName, 1, 25), "TaxMaster", "TaxName", "TaxId")
                 End If
 
                 If (ReturnFieldNameFromFR5(dr("GroupID"), "ProductGroup", "GroupID").Rows.Count > 0) Then
