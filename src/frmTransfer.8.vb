@@ -237,7 +237,7 @@ Partial Public Class frmTransfer
                                      IIf(AccountID <> 1, 1, 0) & ")")
 
                         CreateLog("TransferCustomerMaster -- Customer firstname Change to " & UserNumber)
-                    ElseIf ex.Message.ToLower.Contains("data type to smalldatetime") And ex.Message.ToLower.Contains("out-of-range") Then
+                    ElseIf ex.Message.ToLower.Contains("smalldatetime") And ex.Message.ToLower.Contains("out-of-range") Then
                         ' Only a date outside smalldatetime's range (1900-01-01 to 2079-06-06) takes
                         ' the year 2078; a null or valid date keeps its text.
                         clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid," & _

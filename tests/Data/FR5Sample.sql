@@ -180,7 +180,8 @@ INSERT INTO AccountMaster VALUES
     (5, 'Beta Wholesale', 3, 3, 'Northland', 3, '9 Market Lane', '', '', '555-0300', '', '', 15, 0, 1, -1),
     (6, 'VAT Payable', NULL, NULL, NULL, 3, NULL, NULL, NULL, NULL, NULL, NULL, 0, NULL, 0, -1),
     (7, 'City Bank', 2, 2, 'Northland', 1, 'Bank Street', '', '', '', '', '', 0, NULL, 0, -1),
-    (8, 'John Carter', 2, 2, 'Northland', 1, '12 Elm Street', '', '', '555-0400', '', '', 0, NULL, 1, -1);
+    (8, 'John Carter', 2, 2, 'Northland', 1, '12 Elm Street', '', '', '555-0400', '', '', 0, NULL, 1, -1),
+    (9, 'Gamma Traders', NULL, NULL, NULL, 9, NULL, NULL, NULL, NULL, NULL, NULL, 0, NULL, 0, -1);
 
 CREATE TABLE ModeOfPayment (
     ModeOfPaymentID int NOT NULL PRIMARY KEY,
@@ -191,7 +192,8 @@ CREATE TABLE ModeOfPayment (
     IsBankNameReq int,
     CRMPoints decimal(18,4)
 );
-INSERT INTO ModeOfPayment VALUES (1, 'Cash', 1, 0, 0, 0, 0), (2, 'Card', 7, 0, 1, 1, 0), (3, 'SO Adjust', 1, 0, 0, 0, 0);
+INSERT INTO ModeOfPayment VALUES (1, 'Cash', 1, 0, 0, 0, 0), (2, 'Card', 7, 0, 1, 1, 0), (3, 'SO Adjust', 1, 0, 0, 0, 0),
+    (5, 'Cheque', 1, 0, 1, 1, 0);
 
 CREATE TABLE ModeOfPaymentChild (
     ModeOfPaymentId int NOT NULL,
@@ -199,7 +201,8 @@ CREATE TABLE ModeOfPaymentChild (
     DenominationValue decimal(18,4),
     DenominationPicture nvarchar(255) COLLATE NOCASE
 );
-INSERT INTO ModeOfPaymentChild VALUES (1, 'Hundred', 100, ''), (1, 'Fifty', 50, '');
+INSERT INTO ModeOfPaymentChild VALUES (1, 'Hundred', 100, ''), (1, 'Fifty', 50, ''),
+    (5, 'Leaf', 1, '');
 
 -- Category 4 customer, 2 principal company, 32 sales person.
 CREATE TABLE Entity (
@@ -238,7 +241,9 @@ INSERT INTO Entity VALUES
     (3, 2, 'Global Brands Ltd', '', 'PC01', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-01 00:00:00', 0, 0),
     (4, 2, 'Prime Foods', '', 'PC02', NULL, NULL, NULL, NULL, NULL, NULL, NULL, NULL, '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-01 00:00:00', 0, 0),
     (5, 32, 'Sam Seller', '', 'SP01', 'SS', NULL, NULL, NULL, NULL, NULL, NULL, NULL, '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-01 00:00:00', 2, 0),
-    (6, 32, 'Tina Trader', '', 'SP02', 'TT', NULL, NULL, NULL, NULL, NULL, NULL, NULL, '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-01 00:00:00', 1.5, 10);
+    (6, 32, 'Tina Trader', '', 'SP02', 'TT', NULL, NULL, NULL, NULL, NULL, NULL, NULL, '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-01 00:00:00', 1.5, 10),
+    (7, 4, 'Bob Late', '', 'C003', 'Mr.', 1, NULL, NULL, NULL, NULL, '1985-07-04 00:00:00', '2095-01-01 00:00:00', '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-04 00:00:00', 0, 0),
+    (8, 4, 'Ann Early', '', 'C004', 'Mrs.', 1, NULL, NULL, NULL, NULL, NULL, '2090-06-01 00:00:00', '', '', '', '', '', '', '', '', '', '', '', '', '2026-01-05 00:00:00', 0, 0);
 
 CREATE TABLE CRMPointRedeem (
     EntityCode int NOT NULL,
@@ -311,7 +316,8 @@ CREATE TABLE SubGroup (
 INSERT INTO SubGroup VALUES
     (1, '[NONE]', 1, 1, 1, 0, 0, '000'),
     (2, 'Soft Drinks', 2, 1, 2, 0, 0, '110'),
-    (3, 'Formal Shirts', 3, 2, 3, NULL, 0, '010');
+    (3, 'Formal Shirts', 3, 2, 3, NULL, 0, '010'),
+    (4, 'Caps', 0, 0, NULL, 0, 0, '000');
 
 CREATE TABLE Units (
     UnitID int NOT NULL PRIMARY KEY,
@@ -358,7 +364,10 @@ CREATE TABLE ProductMaster (
 INSERT INTO ProductMaster VALUES
     ('P001', 'Cola 500ml', 'Cola', 2, 2, 1, 2, 2, 2, 1, '8900001', 1, '', '', 5, 2, 10, 1, 0, 0, 0, 'Chilled', 0, 40, 'COLA', '110', 1, 1, 1, 0),
     ('P002', 'Lemon Soda', 'Lemon Soda', 3, 2, 1, 2, 2, 2, 1, '8900002', 1, '', '', 5, 2, 10, 1, 0, 0, 1, '', 0, 28, 'SODA', '100', 2, 1, 0, 0),
-    ('P003', 'White Shirt', 'White Shirt', 2, 3, 2, 3, 3, 3, 1, '8900003', 0, '', '', 2, 1, 5, 1, 5, 1, 0, '', 1, 300, 'SHIRT', '010', 0, 0, 0, 0);
+    ('P003', 'White Shirt', 'White Shirt', 2, 3, 2, 3, 3, 3, 1, '8900003', 0, '', '', 2, 1, 5, 1, 5, 1, 0, '', 1, 300, 'SHIRT', '010', 0, 0, 0, 0),
+    ('P004', 'Basmati Rice', NULL, 3, 2, 1, 2, 2, 2, 2, NULL, 0, '', '', 0, 0, 0, 0, 0, 0, 0, '', 0, 90, 'RICE', '000', 0, 0, 0, 0),
+    ('P010', 'Orange Juice', NULL, 3, NULL, 1, 2, 2, 2, 2, '8900001', 0, '', '', 0, 0, 0, 0, 0, 0, 0, '', 0, 20, '', '000', 0, 0, 0, 0),
+    ('P011', 'Lemon Soda', 'Soda Tin', 3, NULL, 1, 2, 2, 2, 2, '8900011', 0, '', '', 0, 0, 0, 0, 0, 0, 0, '', 0, 25, '', '000', 0, 0, 0, 0);
 
 CREATE TABLE ProductTypeMaster (
     ProductTypeID int NOT NULL PRIMARY KEY,
@@ -462,7 +471,7 @@ CREATE TABLE RestForcedQuestionChild (
     ForcedQuestionID int NOT NULL,
     ProductID nvarchar(20) COLLATE NOCASE
 );
-INSERT INTO RestForcedQuestionChild VALUES (1, 'P001'), (1, 'P002'), (2, 'P003');
+INSERT INTO RestForcedQuestionChild VALUES (1, 'P001'), (1, 'P002'), (2, 'P003'), (2, 'P004'), (2, 'P005'), (2, 'P006'), (2, 'P007'), (2, 'P008');
 
 CREATE TABLE RestTableMaster (
     TableId int NOT NULL PRIMARY KEY,
@@ -511,7 +520,7 @@ CREATE TABLE productRecipe (
     Qty decimal(18,4),
     RateTypeID int
 );
-INSERT INTO productRecipe VALUES ('P002', 'P001', 0.5, 2), ('P002', 'P003', 1, 2);
+INSERT INTO productRecipe VALUES ('P002', 'P001', 0.5, 2), ('P002', 'P003', 1, 2), ('P003', 'P009', 1, 2), ('P009', 'P001', 1, 2);
 
 -- ---------------------------------------------------------------------------------------------
 -- Accounts transactions. 'Opening' becomes 'Opening Balance'; 'Cash Receipt' is the new
@@ -588,7 +597,8 @@ CREATE TABLE RefChild (
 INSERT INTO RefChild VALUES
     (1, 1, 2, 'SL/26/C/1', '2026-02-10 00:00:00', 2, 8, 2, 0, 300, -1),
     (2, 2, 3, 'ADV-1', '2026-03-15 00:00:00', 4, 8, 2, 0, 200, -1),
-    (3, 3, 3, 'OLD-1', '2026-03-20 00:00:00', 6, 4, 1, 70, 0, 1);
+    (3, 3, 3, 'OLD-1', '2026-03-20 00:00:00', 6, 4, 1, 70, 0, 1),
+    (4, 4, 1, 'ADV-2', '2026-03-15 00:00:00', 4, 8, 1, NULL, 0, -1);
 
 -- ---------------------------------------------------------------------------------------------
 -- Purchase orders, purchases, purchase returns. SerialNumber is n.wwww, wwww the warehouse.
@@ -611,7 +621,8 @@ CREATE TABLE PurchaseOrderHeader (
 );
 INSERT INTO PurchaseOrderHeader VALUES
     (101.0001, 'PO/26/C/1', 1, '2026-01-10 00:00:00', 4, 3, 'Q-1', '2026-01-10 00:00:00', '0001', 'CLERK1', '0001', -1),
-    (102.0001, '2', 2, '2026-02-15 00:00:00', 5, 3, 'Q-2', '2026-02-15 00:00:00', '0001', 'CLERK2', '0001', -1);
+    (102.0001, '2', 2, '2026-02-15 00:00:00', 5, 3, 'Q-2', '2026-02-15 00:00:00', '0001', 'CLERK2', '0001', -1),
+    (101.0002, 'PO/3', 3, '2026-01-20 00:00:00', 4, 3, 'Q-3', '2026-01-20 00:00:00', '0002', 'CLERK1', '0001', -1);
 
 CREATE TABLE PurchaseOrderDetail (
     SerialNumber decimal(18,4) NOT NULL,
@@ -625,7 +636,8 @@ CREATE TABLE PurchaseOrderDetail (
 INSERT INTO PurchaseOrderDetail VALUES
     (101.0001, 'P001', '001', 10, 30, 40, -1),
     (101.0001, 'P002', '001', 5, 20, 28, -1),
-    (102.0001, 'P003', '001', 4, 200, 300, -1);
+    (102.0001, 'P003', '001', 4, 200, 300, -1),
+    (101.0002, 'P002', '001', 2, 40, 56, -1);
 
 CREATE TABLE PurchaseOrderFooter (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -659,7 +671,8 @@ CREATE TABLE PurchaseOrderFooter (
 );
 INSERT INTO PurchaseOrderFooter VALUES
     (101.0001, 0, 0, 0, 0, 0, 0, 0, 420, 2, 5, 20, 6, NULL, NULL, NULL, 5, 0, 0, 0, 20, 0, 0, 0, 0, 0, '2026-02-10 00:00:00', -1),
-    (102.0001, 0, 0, 0, 0, 0, 0, 0, 840, 2, 5, 40, 6, NULL, NULL, NULL, 5, 0, 0, 0, 40, 0, 0, 0, 0, 0, NULL, -1);
+    (102.0001, 0, 0, 0, 0, 0, 0, 0, 840, 2, 5, 40, 6, NULL, NULL, NULL, 5, 0, 0, 0, 40, 0, 0, 0, 0, 0, NULL, -1),
+    (101.0002, 0, 0, 0, 0, 0, 0, 0, 90, 3, -12.5, 10, 6, NULL, NULL, NULL, 12.5, 0, 0, 0, 10, 0, 0, 0, 0, 0, NULL, -1);
 
 CREATE TABLE PurchaseHeader (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -683,7 +696,8 @@ INSERT INTO PurchaseHeader VALUES
     (202.0001, 'OPENING', 0, '2026-01-01 00:00:00', 5, 3, 'OPEN', '2026-01-01 00:00:00', '', '2026-01-01 00:00:00', '0001', 'Admin', '2026-01-01 00:00:00', '0001', -1),
     (203.0001, '7', 7, '2026-03-05 00:00:00', 5, 3, 'INV-B7', '2026-03-05 00:00:00', '', NULL, '0001', 'CLERK2', '2026-03-05 00:00:00', '0001', -1),
     (204.0001, '8', 8, '2026-03-06 00:00:00', 5, 3, 'INV-B8', '2026-03-06 00:00:00', '', NULL, '0001', 'CLERK2', '2026-03-06 00:00:00', '0001', 1),
-    (205.0001, '9', 9, '2025-12-10 00:00:00', 4, 3, 'INV-A0', '2025-12-10 00:00:00', '', NULL, '0001', 'CLERK1', '2025-12-10 00:00:00', '0001', -1);
+    (205.0001, '9', 9, '2025-12-10 00:00:00', 4, 3, 'INV-A0', '2025-12-10 00:00:00', '', NULL, '0001', 'CLERK1', '2025-12-10 00:00:00', '0001', -1),
+    (201.0002, 'PB/5', 5, '2026-01-20 00:00:00', 4, 3, 'INV-A2', '2026-01-20 00:00:00', '', NULL, '0002', 'CLERK1', '2026-01-20 00:00:00', '0001', -1);
 
 CREATE TABLE PurchaseDetail (
     SerialNumber decimal(18,4) NOT NULL,
@@ -705,7 +719,8 @@ INSERT INTO PurchaseDetail VALUES
     (202.0001, 3, 'P003', '001', 5, '0001', 200, 300, 'Opening stock', NULL, 0, -1),
     (203.0001, 4, 'P001', '001', 12, '0001', 30, 40, '', NULL, 0, -1),
     (204.0001, 5, 'P002', '001', 1, '0001', 20, 28, '', NULL, 0, 1),
-    (205.0001, 6, 'P001', '001', 1, '0001', 30, 40, '', NULL, 0, -1);
+    (205.0001, 6, 'P001', '001', 1, '0001', 30, 40, '', NULL, 0, -1),
+    (201.0002, 7, 'P002', '001', 2, '0002', 40, 56, '', NULL, 0, -1);
 
 CREATE TABLE PurchaseFooter (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -741,7 +756,8 @@ INSERT INTO PurchaseFooter VALUES
     (202.0001, 1000, 0, NULL, 1, 0, 0, NULL, NULL, NULL, NULL, 0, 0, 0, 0, 0, 0, 0, 0, 1000, 0, 0, 0, 0, 0, 0, -1),
     (203.0001, 378, 0, NULL, 2, 5, 18, 6, NULL, NULL, NULL, 5, 0, 0, 0, 18, 0, 0, 0, 360, 0, 0, 0, 0, 0, 0, -1),
     (204.0001, 21, 0, NULL, 2, 5, 1, 6, NULL, NULL, NULL, 5, 0, 0, 0, 1, 0, 0, 0, 20, 0, 0, 0, 0, 0, 0, 1),
-    (205.0001, 31.5, 0, NULL, 2, 5, 1.5, 6, NULL, NULL, NULL, 5, 0, 0, 0, 1.5, 0, 0, 0, 30, 0, 0, 0, 0, 0, 0, -1);
+    (205.0001, 31.5, 0, NULL, 2, 5, 1.5, 6, NULL, NULL, NULL, 5, 0, 0, 0, 1.5, 0, 0, 0, 30, 0, 0, 0, 0, 0, 0, -1),
+    (201.0002, 90, 0, NULL, 3, -12.5, 10, 6, NULL, NULL, NULL, 12.5, 0, 0, 0, 10, 0, 0, 0, 80, 0, 0, 0, 0, 0, 0, -1);
 
 CREATE TABLE PurchaseHeaderReturn (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -758,7 +774,8 @@ CREATE TABLE PurchaseHeaderReturn (
 );
 INSERT INTO PurchaseHeaderReturn VALUES
     (301.0001, 'PR/26/C/1', 1, '2026-02-01 00:00:00', 4, 3, '0001', 'CLERK1', '2026-02-01 00:00:00', '0001', -1),
-    (302.0001, '2', 2, '2026-03-10 00:00:00', 5, 3, '0001', 'CLERK2', '2026-03-10 00:00:00', '0001', -1);
+    (302.0001, '2', 2, '2026-03-10 00:00:00', 5, 3, '0001', 'CLERK2', '2026-03-10 00:00:00', '0001', -1),
+    (301.0002, 'PR/3', 3, '2026-02-05 00:00:00', 4, 3, '0002', 'CLERK1', '2026-02-05 00:00:00', '0001', -1);
 
 CREATE TABLE PurchaseDetailReturn (
     SerialNumber decimal(18,4) NOT NULL,
@@ -771,7 +788,8 @@ CREATE TABLE PurchaseDetailReturn (
 );
 INSERT INTO PurchaseDetailReturn VALUES
     (301.0001, 'P001', '001', 2, 30, 0, -1),
-    (302.0001, 'P003', '001', 1, 200, 0, -1);
+    (302.0001, 'P003', '001', 1, 200, 0, -1),
+    (301.0002, 'P002', '001', 1, 40, 0, -1);
 
 CREATE TABLE PurchaseFooterReturn (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -804,7 +822,8 @@ CREATE TABLE PurchaseFooterReturn (
 );
 INSERT INTO PurchaseFooterReturn VALUES
     (301.0001, 63, 0, NULL, 2, 5, 3, 6, NULL, NULL, NULL, 5, 0, 0, 0, 3, 0, 0, 0, 60, 0, 0, 0, 0, 0, 0, -1),
-    (302.0001, 210, 0, NULL, 2, 5, 10, 6, NULL, NULL, NULL, 5, 0, 0, 0, 10, 0, 0, 0, 200, 0, 0, 0, 0, 0, 0, -1);
+    (302.0001, 210, 0, NULL, 2, 5, 10, 6, NULL, NULL, NULL, 5, 0, 0, 0, 10, 0, 0, 0, 200, 0, 0, 0, 0, 0, 0, -1),
+    (301.0002, 45, 0, NULL, 3, -12.5, 5, 6, NULL, NULL, NULL, 12.5, 0, 0, 0, 5, 0, 0, 0, 40, 0, 0, 0, 0, 0, 0, -1);
 
 -- ---------------------------------------------------------------------------------------------
 -- Sale orders, sales and sale returns (the same columns in each family). CustomerCode and
@@ -826,7 +845,8 @@ CREATE TABLE SaleOrderHeader (
 );
 INSERT INTO SaleOrderHeader VALUES
     (401.0001, 'SO/26/C/1', 1, '2026-02-20 00:00:00', '10:30:00', '0001', 1, 2, 'CLERK1', '0001', -1),
-    (402.0001, '5', 5, '2026-04-02 00:00:00', '11:00:00', '0001', 0, 2, 'CLERK2', '0001', -1);
+    (402.0001, '5', 5, '2026-04-02 00:00:00', '11:00:00', '0001', 0, 2, 'CLERK2', '0001', -1),
+    (401.0002, 'SO/7', 7, '2026-02-21 00:00:00', '11:00:00', '0001', 0, 2, 'CLERK1', '0001', -1);
 
 CREATE TABLE SaleOrderDetail (
     SerialNumber decimal(18,4) NOT NULL,
@@ -867,7 +887,8 @@ CREATE TABLE SaleOrderDetail (
 );
 INSERT INTO SaleOrderDetail VALUES
     (401.0001, 0, 'P001', '001', '', 2, 45, 40, 0, 0, 0, 0, 0, 0, 84, 40, 0, 0, 5, 4, 0, 0, 0, 4, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1),
-    (402.0001, 0, 'P003', '001', 'Gift', 1, 350, 300, 0, 0, 0, 0, 0, 0, 315, 300, 0, 0, 6, 15, 0, 0, 0, 15, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1);
+    (402.0001, 0, 'P003', '001', 'Gift', 1, 350, 300, 0, 0, 0, 0, 0, 0, 315, 300, 0, 0, 6, 15, 0, 0, 0, 15, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1),
+    (401.0002, 0, 'P002', '001', '', 1, 30, 28, 0, 0, 0, 0, 0, 0, 28, 28, 0, 0, 5, 1.4, 0, 0, 0, 1.4, 2, 6, NULL, NULL, NULL, -5, 5, 0, 0, 0, -1);
 
 CREATE TABLE SaleOrderFooter (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -884,7 +905,8 @@ CREATE TABLE SaleOrderFooter (
 );
 INSERT INTO SaleOrderFooter VALUES
     (401.0001, 1, 84, 84, 100, 16, 0, NULL, 80, 0, -1),
-    (402.0001, 2, 315, 315, 315, 0, 0, NULL, 300, 0, -1);
+    (402.0001, 2, 315, 315, 315, 0, 0, NULL, 300, 0, -1),
+    (401.0002, 1, 28, 28, 28, 0, 0, NULL, 28, 0, -1);
 
 CREATE TABLE SaleOrderPayment (
     SerialNumber decimal(18,4) NOT NULL,
@@ -896,7 +918,9 @@ CREATE TABLE SaleOrderPayment (
 );
 INSERT INTO SaleOrderPayment VALUES
     (401.0001, 1, 84, '', '', -1),
-    (402.0001, 2, 315, 'CARD-402', 'City Bank', -1);
+    (402.0001, 2, 315, 'CARD-402', 'City Bank', -1),
+    (401.0001, 2, 16, 'CARD-401', 'City Bank', -1),
+    (401.0002, 1, 28, '', '', -1);
 
 CREATE TABLE SaleHeader (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -1008,7 +1032,9 @@ CREATE TABLE SaleHeaderReturn (
 );
 INSERT INTO SaleHeaderReturn VALUES
     (601.0001, 'SR/26/C/1', 1, '2026-03-10 00:00:00', '10:00:00', '0001', 1, 2, 'CLERK1', '0001', -1),
-    (602.0001, '3', 3, '2026-04-12 00:00:00', '15:20:00', '0001', 0, 2, 'CLERK2', '0001', -1);
+    (602.0001, '3', 3, '2026-04-12 00:00:00', '15:20:00', '0001', 0, 2, 'CLERK2', '0001', -1),
+    (601.0002, 'SR/4', 0, '2026-03-11 00:00:00', '11:00:00', '0001', 0, 2, 'CLERK1', '0001', -1),
+    (603.0001, '3', 1, '2026-04-13 00:00:00', '12:00:00', '0001', 0, 2, 'CLERK2', '0001', -1);
 
 CREATE TABLE SaleDetailReturn (
     SerialNumber decimal(18,4) NOT NULL,
@@ -1052,7 +1078,9 @@ CREATE TABLE SaleDetailReturn (
 );
 INSERT INTO SaleDetailReturn VALUES
     (601.0001, 0, 'P001', '001', 'Damaged', 1, 45, 40, 0, 5, 2, 0, 0, 0, 0, 0, 0, 42, 40, 0, 0, 5, 2, 0, 0, 0, 2, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1),
-    (602.0001, 0, 'P002', '001', '', 1, 30, 28, 0, 5, 1.4, 0, 0, 0, 0, 0, 0, 29.4, 28, 0, 0, 6, 1.4, 0, 0, 0, 1.4, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1);
+    (602.0001, 0, 'P002', '001', '', 1, 30, 28, 0, 5, 1.4, 0, 0, 0, 0, 0, 0, 29.4, 28, 0, 0, 6, 1.4, 0, 0, 0, 1.4, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1),
+    (601.0002, 0, 'P002', '001', '', 1, 30, 28, 0, 5, 1.4, 0, 0, 0, 0, 0, 0, 28, 28, 0, 0, 6, 1.4, 0, 0, 0, 1.4, 2, 6, NULL, NULL, NULL, -5, 5, 0, 0, 0, -1),
+    (603.0001, 0, 'P001', '001', '', 1, 45, 40, 0, 5, 2, 0, 0, 0, 0, 0, 0, 42, 40, 0, 0, 5, 2, 0, 0, 0, 2, 2, 6, NULL, NULL, NULL, 5, 5, 0, 0, 0, -1);
 
 CREATE TABLE SaleFooterReturn (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -1069,7 +1097,9 @@ CREATE TABLE SaleFooterReturn (
 );
 INSERT INTO SaleFooterReturn VALUES
     (601.0001, 1, 42, 42, 42, 0, 0, NULL, 40, 0, -1),
-    (602.0001, 2, 29.4, 29.4, 29.4, 0, 0, NULL, 28, 0, -1);
+    (602.0001, 2, 29.4, 29.4, 29.4, 0, 0, NULL, 28, 0, -1),
+    (601.0002, 1, 28, 28, 28, 0, 0, NULL, 28, 0, -1),
+    (603.0001, 2, 42, 42, 42, 0, 0, NULL, 40, 0, -1);
 
 CREATE TABLE SalePaymentReturn (
     SerialNumber decimal(18,4) NOT NULL,
@@ -1081,7 +1111,9 @@ CREATE TABLE SalePaymentReturn (
 );
 INSERT INTO SalePaymentReturn VALUES
     (601.0001, 1, 42, '', '', -1),
-    (602.0001, 1, 29.4, '', '', -1);
+    (602.0001, 1, 29.4, '', '', -1),
+    (601.0002, 1, 28, '', '', -1),
+    (603.0001, 1, 42, '', '', -1);
 
 -- ---------------------------------------------------------------------------------------------
 -- Stock vouchers, dues and credit notes
@@ -1140,7 +1172,8 @@ CREATE TABLE Production (
 INSERT INTO Production VALUES
     (801.0001, 'PC/26/C/1', '2026-04-05 00:00:00', 1, '', 'P002', '001', 10, '0001', 'PRO', 'Soda batch', 20, 28, 'CLERK1', '', '2026-04-05 00:00:00', '09:00:00', '0001', -1),
     (801.0001, 'PC/26/C/1', '2026-04-05 00:00:00', 1, '', 'P001', '001', 5, '0001', 'CON', 'Soda batch', 30, 40, 'CLERK1', '', '2026-04-05 00:00:00', '09:00:00', '0001', -1),
-    (802.0001, '3', '2026-05-05 00:00:00', 2, '', 'P002', '001', 4, '0001', 'PRO', 'Second batch', 20, 28, 'CLERK2', '', '2026-05-05 00:00:00', '10:00:00', '0001', -1);
+    (802.0001, '3', '2026-05-05 00:00:00', 2, '', 'P002', '001', 4, '0001', 'PRO', 'Second batch', 20, 28, 'CLERK2', '', '2026-05-05 00:00:00', '10:00:00', '0001', -1),
+    (801.0002, 'PC/2', '2026-04-06 00:00:00', 3, '', 'P002', '001', 2, '0001', 'PRO', 'Small batch', 20, 28, 'CLERK1', '', '2026-04-06 00:00:00', '09:30:00', '0001', -1);
 
 CREATE TABLE TransferMaster (
     SerialNumber decimal(18,4) NOT NULL PRIMARY KEY,
@@ -1199,4 +1232,5 @@ CREATE TABLE CreditNote (
 );
 INSERT INTO CreditNote VALUES
     (1, 'CN/1', 50, 'Issued', '2026-03-12 00:00:00', 1, '0001', -1),
-    (1, 'CN/2', 30, 'Adjusted', '2026-03-20 00:00:00', 2, '0001', -1);
+    (1, 'CN/2', 30, 'Adjusted', '2026-03-20 00:00:00', 2, '0001', -1),
+    (1, 'CN/0', 20, 'Issued', '2026-03-01 00:00:00', 1, '0001', -1);

@@ -34,6 +34,12 @@ Public Class FrmMainTests
             Assert.Equal(2, Count("RateTypeMaster"))
             Assert.Equal(1, Count("statemaster s JOIN countrymaster c ON s.CountryID=c.CountryID WHERE s.StateName='North State' AND c.CountryName='Northland'"))
             Assert.Equal(1, Count("productmaster WHERE productid='P003' AND productname='White Shirt'"))
+            ' Products keep matrix, tax and unit; a null print name or barcode and an account's
+            ' missing group, like a sixth forced-question child, do not stop the transfer.
+            Assert.Equal(1, Count("productmaster p JOIN matrixmaster m ON p.MatrixID=m.MatrixID JOIN taxmaster t ON p.TaxIDSale=t.TaxID WHERE p.productid='P003' AND m.MatrixName='Size-Colour' AND t.TaxName='VAT 12.5% Incl'"))
+            Assert.Equal(1, Count("productmaster p JOIN unitmaster u ON p.UnitID=u.UnitID WHERE p.productid='P004' AND u.UnitName='Kg' AND p.printname='' AND p.upcean IS NULL"))
+            Assert.Equal(1, Count("accountmaster WHERE accountname='Gamma Traders' AND groupid=1"))
+            Assert.Equal(1, Count("ForcedQuestionMaster WHERE ForcedQuestionName='Gift Wrap?'"))
             Assert.Equal(2, Count("TaxChild"))
             Assert.Equal(3, Count("ProductChildMaster"))
             Dim child As DataRow = Db.Query(Target, "SELECT p.ProductID, m.MatrixName, a.AccountName, p.SellingPrice, p.MRP, p.Discount FROM ProductChildMaster p " &
@@ -61,6 +67,10 @@ Public Class FrmMainTests
                 program.Answer("OK")
                 Assert.Contains("UserMaster", program.Answer("OK"))
                 Assert.True(program.WaitFor(Function() program.Find(Of TextBox)("TextBox3").Text <> ""))
+                ' A second press after the error opens both connections again.
+                Transfer(program)
+                Assert.StartsWith("Delete process complete", program.Answer("OK"))
+                Assert.Contains("UserMaster", program.Answer("OK"))
             End Using
         Finally
             Db.Query("FR5Data", "SELECT * INTO UserMaster FROM UserMasterKept; DROP TABLE UserMasterKept")

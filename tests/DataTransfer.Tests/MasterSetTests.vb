@@ -18,6 +18,8 @@ Public Class MasterSetRun
     Public Sub New()
         Using wizard As New Wizard()
             wizard.StartNewMigration(Target)
+            ' A designation the target already has: users of it keep it.
+            Db.Query(Target, "insert into DesignationMaster(DesignationID,DesignationName) values(2,'Cashier')")
             For stage As Integer = 0 To 2
                 If stage > 0 Then NextStage(wizard, stage)
                 Migrate(wizard)
@@ -89,12 +91,16 @@ Public Class MasterSetTests
     <Fact>
     Public Sub MasterSet2CopiesAccountsCustomersAndProductMasters()
         Dim t As String = m_Run.Target
-        Assert.Equal({"Green 8", "Green 3", "Green 2", "Green 7", "Green 2", "Green 1", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2", "Green 2"}, m_Run.Rows(1))
-        Assert.Equal("Acme Supplies/Local Suppliers/Alpha City/Store; Beta Wholesale/Sundry Creditors/Beta Town/[None]; VAT Payable/Sundry Creditors/[None]/[None]; City Bank/Sundry Debtors/Alpha City/[None]; John Carter/Sundry Debtors/Alpha City/[None]",
+        Assert.Equal({"Green 9", "Green 4", "Green 3", "Green 9", "Green 2", "Green 1", "Green 2", "Green 2", "Green 2", "Green 2", "Green 3", "Green 2", "Green 2"}, m_Run.Rows(1))
+        Assert.Equal("Acme Supplies/Local Suppliers/Alpha City/Store; Beta Wholesale/Sundry Creditors/Beta Town/[None]; VAT Payable/Sundry Creditors/[None]/[None]; City Bank/Sundry Debtors/Alpha City/[None]; John Carter/Sundry Debtors/Alpha City/[None]; Gamma Traders/Assets/[None]/[None]",
                      Rows(t, "select a.AccountName, g.GroupName, c.CityName, m.CostCenterName from AccountMaster a join GroupMaster g on g.GroupID = a.GroupID join CityMaster c on c.CityID = a.CityID join CostCenterMaster m on m.CostCenterID = a.CostCenter where a.IsFixed = 0 order by a.AccountID"))
-        Assert.Equal("Cash/Cash; Card/City Bank; SO Adjust/Advance Against Sale Order", Rows(t, "select m.MOPName, a.AccountName from ModeOfPayment m join AccountMaster a on a.AccountID = m.AccountID order by m.MOPID"))
-        Assert.Equal("00002/John Carter/Gold/John Carter; 00003/Mary Stone/Silver/Cash", Rows(t, "select c.CustomerID, c.FirstName, k.CardTypeName, a.AccountName from CustomerMaster c join CardTypeMaster k on k.CardTypeID = c.CardTypeID join AccountMaster a on a.AccountID = c.AccountID where c.IsFixed = 0 order by c.CustomerID"))
-        Assert.Equal("Soft Drinks/Beverages/Grocery/[None]/VAT 5%; Formal Shirts/Shirts/Clothing/Size-Colour/VAT 12.5% Incl",
+        Assert.Equal("Cash/Cash; Card/City Bank; SO Adjust/Advance Against Sale Order; Cheque/Cash", Rows(t, "select m.MOPName, a.AccountName from ModeOfPayment m join AccountMaster a on a.AccountID = m.AccountID order by m.MOPID"))
+        ' Denominations follow their mode's new id.
+        Assert.Equal("Cash/Fifty; Cash/Hundred; Cheque/Leaf", Rows(t, "select m.MOPName, c.DenominationName from ModeOfPaymentChild c join ModeOfPayment m on m.MOPID = c.MOPID order by 1, 2"))
+        ' Only an out-of-range date takes the year 2078, and a null one stops no customer.
+        Assert.Equal("00004/1985/2078; 00005/1900/2078", Rows(t, "select CustomerID, year(BirthDate), year(AnniversaryDate) from CustomerMaster where CustomerID in ('00004', '00005') order by CustomerID"))
+        Assert.Equal("00002/John Carter/Gold/John Carter; 00003/Mary Stone/Silver/Cash; 00004/Bob Late/Silver/Cash; 00005/Ann Early/Silver/Cash", Rows(t, "select c.CustomerID, c.FirstName, k.CardTypeName, a.AccountName from CustomerMaster c join CardTypeMaster k on k.CardTypeID = c.CardTypeID join AccountMaster a on a.AccountID = c.AccountID where c.IsFixed = 0 order by c.CustomerID"))
+        Assert.Equal("Soft Drinks/Beverages/Grocery/[None]/VAT 5%; Formal Shirts/Shirts/Clothing/Size-Colour/VAT 12.5% Incl; Caps/[None]/[None]/[None]/[None]",
                      Rows(t, "select s.SubGroupName, g.ProductGroupName, d.DepartmentName, m.MatrixName, x.TaxName from SubGroupMaster s join ProductGroupMaster g on g.ProductGroupID = s.ProductGroupID join DepartmentMaster d on d.DepartmentID = g.DepartmentID join MatrixMaster m on m.MatrixID = s.MatrixID join TaxMaster x on x.TaxID = s.TaxIDSale where s.IsFixed = 0 order by s.SubGroupID"))
     End Sub
 
@@ -103,11 +109,20 @@ Public Class MasterSetTests
         Dim t As String = m_Run.Target
         Assert.All(m_Run.Rows(2), Sub(row) Assert.StartsWith("Green ", row))
         Assert.Equal(11, m_Run.Rows(2).Length)
-        Assert.Equal({"Green 3", "Green 3", "Green 2", "Green 2"}, m_Run.Rows(2).Take(4))
-        Assert.Equal("P001/Cola 500ml/Sunny/Soft Drinks/VAT 5%; P002/Lemon Soda/Fresh/Soft Drinks/VAT 5%; P003/White Shirt/Sunny/Formal Shirts/VAT 12.5% Incl",
+        Assert.Equal({"Green 6", "Green 3", "Green 2", "Green 2"}, m_Run.Rows(2).Take(4))
+        ' A null print name or barcode stops no product; a barcode or name that is taken keeps the unit, and the name's retry the barcode.
+        Assert.Equal("P004//Kg; P010//Kg; P011/Soda Tin/Kg", Rows(t, "select p.ProductID, p.PrintName, u.UnitName from ProductMaster p join UnitMaster u on u.UnitID = p.UnitID where p.ProductID in ('P004', 'P010', 'P011') order by p.ProductID"))
+        Assert.Equal("8900011", Rows(t, "select UPCEAN from ProductMaster where ProductID = 'P011'"))
+        Assert.Matches("^P001/Cola 500ml/Sunny/Soft Drinks/VAT 5%; P002/Lemon Soda/Fresh/Soft Drinks/VAT 5%; P003/White Shirt/Sunny/Formal Shirts/VAT 12\.5% Incl; P004/Basmati Rice/Fresh/Soft Drinks/VAT 5%; P010/Orange Juice/Fresh/Soft Drinks/VAT 5%; P011/[0-9A-Z]{5}/Fresh/Soft Drinks/VAT 5%$",
                      Rows(t, "select p.ProductID, p.ProductName, b.BrandName, s.SubGroupName, x.TaxName from ProductMaster p join BrandMaster b on b.BrandID = p.BrandID join SubGroupMaster s on s.SubGroupID = p.SubGroupID join TaxMaster x on x.TaxID = p.TaxIDSale order by p.ProductID"))
         Assert.Equal("P001/Acme Supplies//; P002/Cash//; P003/Beta Wholesale/Small/Blue",
                      Rows(t, "select c.ProductID, a.AccountName, l1.DataName, l2.DataName from ProductChildMaster c join AccountMaster a on a.AccountID = c.AccountID left join MatrixListMaster l1 on l1.DataID = c.MatrixListID1 left join MatrixListMaster l2 on l2.DataID = c.MatrixListID2 order by c.ProductID"))
+        ' A menu item takes no earlier item's modifier or forced questions.
+        Assert.Equal("Apparel/White Shirt///; Drinks/Cola 500ml/Extra Ice/With Ice?/; Drinks/Lemon Soda/Extra Ice//",
+                     Rows(t, "select m.MenuName, p.ProductName, x.ModifierName, q1.ForcedQuestionName, q2.ForcedQuestionName from RestMenuChild c join RestMenuMaster m on m.MenuID = c.MenuID join ProductMaster p on p.ProductID = c.ProductID left join RestModifierMaster x on x.ModifierID = c.ModifierID left join ForcedQuestionMaster q1 on q1.ForcedQuestionID = c.ForcedQuestionID1 left join ForcedQuestionMaster q2 on q2.ForcedQuestionID = c.ForcedQuestionID2 order by 1, 2"))
+        ' A forced question with more than five child products goes in.
+        Assert.Equal("With Ice?; Gift Wrap?", Rows(t, "select ForcedQuestionName from ForcedQuestionMaster order by ForcedQuestionID"))
+        Assert.Equal("Admin/Administrator; Clerk One/Cashier; Clerk Two/Administrator", Rows(t, "select u.UserName, d.DesignationName from UserMaster u join DesignationMaster d on d.DesignationID = u.DesignationID order by u.UserID"))
         Assert.Equal("Hall/1/H1; Hall/2/H2; Hall/4/H4; Terrace/1/T1; Terrace/2/T2", Rows(t, "select m.LayoutName, c.Position, c.TableName from LayoutChild c join LayoutMaster m on m.LayoutID = c.LayoutID order by m.LayoutName, c.Position"))
         Assert.Equal("Extra Ice/Cola 500ml; Extra Ice/Lemon Soda; No Sugar/Cola 500ml", Rows(t, "select m.ModifierName, p.ProductName from RestModifierChild c join RestModifierMaster m on m.ModifierID = c.ModifierID join ProductMaster p on p.ProductID = c.ProductID order by 1, 2"))
         Assert.Equal("Lemon Soda/Cola 500ml; Lemon Soda/White Shirt", Rows(t, "select p.ProductName, r.ProductName from ProductRecipeMaster x join ProductMaster p on p.ProductID = x.ProductID join ProductMaster r on r.ProductID = x.RecipeProductID order by 2"))

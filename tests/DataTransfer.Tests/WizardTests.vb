@@ -31,29 +31,37 @@ Public Class WizardTests
     <Fact>
     Public Sub ANewTargetIsMadeFromTheTemplateAndTheFirstStagePageListsTheSource()
         Db.Query("FR5Data", "delete from ProductChild")
+        ' A source table that is missing counts 0; the table is kept aside and put back afterwards.
+        Db.Query("FR5Data", "SELECT * INTO CRMSchemeMasterKept FROM CRMSchemeMaster; DROP TABLE CRMSchemeMaster")
         Dim target As String = Db.NewName("New")
-        Using w As New Wizard()
-            Dim server As ComboBoxEdit = w.Find(Of ComboBoxEdit)("cbServer")
-            Assert.True(w.WaitFor(Function() server.Text <> ""), "no server was chosen")
-            Assert.Equal(Environment.MachineName, w.Run(Function() server.Text))
-            w.OpenServerPage()
-            Assert.Contains(Wizard.Source, Items(w, "cbSDatabase"))
-            Assert.False(w.Run(Function() w.Find(Of Control)("Panel2").Visible))
+        Try
+            Using w As New Wizard()
+                Dim server As ComboBoxEdit = w.Find(Of ComboBoxEdit)("cbServer")
+                Assert.True(w.WaitFor(Function() server.Text <> ""), "no server was chosen")
+                Assert.Equal(Environment.MachineName, w.Run(Function() server.Text))
+                w.OpenServerPage()
+                Assert.Contains(Wizard.Source, Items(w, "cbSDatabase"))
+                Assert.False(w.Run(Function() w.Find(Of Control)("Panel2").Visible))
 
-            w.NameTarget(target)
-            Assert.True(w.WaitForPage("wpProcess", 120), "the first stage page did not show")
-            Assert.True(File.Exists(DataFile(target)))
-            Assert.Equal(1L, CLng(Db.Scalar(target, "select count(*) from Server")))
-            Assert.Equal("P003001 Small Blue", Db.Query("FR5Data", "select ProductChildID + ' ' + Field1 + ' ' + Field2 from ProductChild where ProductID='P003'").Rows(0)(0))
-            ' Each FR5 grid shows a source table's count; each FR6 grid starts blue.
-            For Each g In {("m1", 1, ""), ("m2", 2, ""), ("m3", 2, ""), ("T", 1, " where TempID<>1"), ("T2", 2, " where TempID<>1")}
-                Dim fr5 = w.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)("fgFR5" & g.Item1)
-                Dim table As String = w.Run(Function() fr5(g.Item2, 1).ToString())
-                Assert.Equal(CInt(Db.Scalar("FR5Data", "select count(*) from " & table & g.Item3)), CInt(w.Run(Function() fr5(g.Item2, 2))))
-                Assert.Equal("Blue", w.RowStatus("fgFR6" & g.Item1, 1))
-            Next
-            Assert.Contains("ServerName : " & Environment.MachineName & vbCrLf & "FR5 DatabaseName : Fr5data" & vbCrLf & "FR6 DatabaseName : " & target, File.ReadAllText(Path.Combine(Application.StartupPath, "Migration_Stat.log")))
-        End Using
+                w.NameTarget(target)
+                Assert.True(w.WaitForPage("wpProcess", 120), "the first stage page did not show")
+                Assert.True(File.Exists(DataFile(target)))
+                Assert.Equal(1L, CLng(Db.Scalar(target, "select count(*) from Server")))
+                Assert.Equal("P003001 Small Blue", Db.Query("FR5Data", "select ProductChildID + ' ' + Field1 + ' ' + Field2 from ProductChild where ProductID='P003'").Rows(0)(0))
+                ' Each FR5 grid shows a source table's count; each FR6 grid starts blue.
+                For Each g In {("m1", 1, ""), ("m2", 2, ""), ("m3", 2, ""), ("T", 1, " where TempID<>1"), ("T2", 2, " where TempID<>1")}
+                    Dim fr5 = w.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)("fgFR5" & g.Item1)
+                    Dim table As String = w.Run(Function() fr5(g.Item2, 1).ToString())
+                    Assert.Equal(CInt(Db.Scalar("FR5Data", "select count(*) from " & table & g.Item3)), CInt(w.Run(Function() fr5(g.Item2, 2))))
+                    Assert.Equal("Blue", w.RowStatus("fgFR6" & g.Item1, 1))
+                Next
+                Dim master1 = w.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)("fgFR5m1")
+                Assert.Equal("Crmschememaster 0", w.Run(Function() master1(3, 1).ToString() & " " & master1(3, 2).ToString()))
+                Assert.Contains("ServerName : " & Environment.MachineName & vbCrLf & "FR5 DatabaseName : Fr5data" & vbCrLf & "FR6 DatabaseName : " & target, File.ReadAllText(Path.Combine(Application.StartupPath, "Migration_Stat.log")))
+            End Using
+        Finally
+            Db.Query("FR5Data", "SELECT * INTO CRMSchemeMaster FROM CRMSchemeMasterKept; DROP TABLE CRMSchemeMasterKept")
+        End Try
     End Sub
 
     <Fact>
