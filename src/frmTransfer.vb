@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Runtime.InteropServices
 Imports System.Threading
-Imports Microsoft.SqlServer.Management.smo
+Imports Microsoft.SqlServer.Management.Smo
 Imports DataTransfer.DBOpration
 Imports System.Threading.Thread
 
