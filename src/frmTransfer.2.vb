@@ -209,13 +209,11 @@ Partial Public Class frmTransfer
 
     Public Function FindServers() As Object
         Try
-            Dim servers As DataTable
             ' With True, SMO lists only local SQL Server instances.
-            servers = Microsoft.SqlServer.Management.Smo.SmoApplication.EnumAvailableSqlServers(True)
-            Return servers
+            Return Microsoft.SqlServer.Management.Smo.SmoApplication.EnumAvailableSqlServers(True)
         Catch ex As Exception
             ' After the message, callers get Nothing instead of a table.
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
             Return Nothing
         End Try
     End Function
@@ -239,13 +237,13 @@ Partial Public Class frmTransfer
                 Try
                     ' Any database that fails here is left out of the list without a message, for
                     ' example on a login failure or a missing server table.
-                    ConnectConfig(cbServer.Text, txtUserName.Text, txtPassword.Text, drdr.GetString(0).ToString, "")
+                    ConnectConfig(cbServer.Text, txtUserName.Text, txtPassword.Text, drdr.GetString(0), "")
                     Dim con As New SqlClient.SqlDataAdapter("select * from server where serverclient='Server' or  serverclient='Client'", SQLConn)
                     Dim dset As New DataSet
                     con.Fill(dset)
                     con.Dispose()
                     If dset.Tables(0).Rows.Count > 0 Then
-                        m_cbDatabase.Properties.Items.Add(drdr.GetString(0).ToString)
+                        m_cbDatabase.Properties.Items.Add(drdr.GetString(0))
                     End If
                 Catch ex2 As Exception
                 End Try
@@ -253,7 +251,7 @@ Partial Public Class frmTransfer
         Catch ex As Exception
             ' Any failure outside a single database shows the error; the wizard stays open, so the
             ' sign-in can be corrected.
-            XtraMessageBox.Show(Me, ex.Message.ToString, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            XtraMessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 

@@ -891,9 +891,9 @@ Partial Public Class frmTransfer
             clsDataAccess.ExecuteDataSet("Truncate table Activitylog", FR6Conn)
             ' Single quotes in the database name are doubled so the name stays inside the N'...'
             ' literal.
-            clsDataAccess.ExecuteDataSet("DBCC SHRINKDATABASE(N'" & CStr(m_FR6Data).Replace("'", "''") & "')", FR6Conn)
+            clsDataAccess.ExecuteDataSet("DBCC SHRINKDATABASE(N'" & m_FR6Data.Replace("'", "''") & "')", FR6Conn)
             ' "]" is doubled so the database name stays inside its bracketed identifier.
-            clsDataAccess.ExecuteDataSet("BACKUP LOG [" & CStr(m_FR6Data).Replace("]", "]]") & "] WITH TRUNCATE_ONLY", FR6Conn)
+            clsDataAccess.ExecuteDataSet("BACKUP LOG [" & m_FR6Data.Replace("]", "]]") & "] WITH TRUNCATE_ONLY", FR6Conn)
             ' In SQL Server, file id 1 is the primary data file and file id 2 is the first log
             ' file. TRUNCATEONLY releases only the free space at the end of each file.
             clsDataAccess.ExecuteDataSet("DBCC SHRINKFILE (1, TRUNCATEONLY)", FR6Conn)

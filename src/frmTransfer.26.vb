@@ -79,9 +79,7 @@ Partial Public Class frmTransfer
         ' new master by name. Example: ("AccountMaster", "T", "A5", "A6") gives " LEFT JOIN
         ' AccountMaster AS A5 ON T.AccountCode = A5.AccountCode LEFT JOIN
         ' <m_FR6Data>..AccountMaster AS A6 ON A5.Name = A6.AccountName ".
-        Dim strJoinQueryString As String = " LEFT JOIN " & FR5TableName & " AS " & strFR5Tag & " ON " & strTableTag & "." & FR5TagTableFieldName & " = " & strFR5Tag & "." & strFR5Field & " LEFT JOIN " & m_FR6Data & ".." & strAllQueryString & " ON " & strName & " = " & strFR6Name & " "
-
-        Return strJoinQueryString
+        Return " LEFT JOIN " & FR5TableName & " AS " & strFR5Tag & " ON " & strTableTag & "." & FR5TagTableFieldName & " = " & strFR5Tag & "." & strFR5Field & " LEFT JOIN " & m_FR6Data & ".." & strAllQueryString & " ON " & strName & " = " & strFR6Name & " "
     End Function
 
     Private Sub EnableDisableLog(ByVal bEnable As Boolean)
@@ -154,13 +152,9 @@ Partial Public Class frmTransfer
             objSQLCommand.CommandTimeout = 0
             objSQLCommand.Connection = SQLConnection
 
-            Dim objSQLDataReader As SqlClient.SqlDataReader
-
             ' The caller must close the reader; the connection cannot run other commands while it
             ' is open.
-            objSQLDataReader = objSQLCommand.ExecuteReader()
-
-            Return objSQLDataReader
+            Return objSQLCommand.ExecuteReader()
 
         End Function
 
