@@ -148,25 +148,25 @@ Partial Public Class frmTransfer
         strLastNumber = mysqlcommand.ExecuteScalar()
         If strLastNumber = "" Then
             Select Case iNoOfChar
-                Case 1
+                Case NoOfChar.OneDigit
                     strLastNumber = "0"
-                Case 2
+                Case NoOfChar.TwoDigit
                     strLastNumber = "00"
-                Case 3
+                Case NoOfChar.ThreeDigit
                     strLastNumber = "000"
-                Case 4
+                Case NoOfChar.FourDigit
                     strLastNumber = "0000"
-                Case 5
+                Case NoOfChar.FiveDigit
                     strLastNumber = "00000"
-                Case 6
+                Case NoOfChar.SixDigit
                     strLastNumber = "000000"
-                Case 7
+                Case NoOfChar.SevenDigit
                     strLastNumber = "0000000"
-                Case 8
+                Case NoOfChar.EightDigit
                     strLastNumber = "00000000"
-                Case 9
+                Case NoOfChar.NineDigit
                     strLastNumber = "000000000"
-                Case 10
+                Case NoOfChar.TenDigit
                     strLastNumber = "0000000000"
             End Select
         End If
@@ -404,7 +404,6 @@ Partial Public Class frmTransfer
     Public Shared Function GenerateSerialNumber(ByVal SQLConnection As SqlConnection, ByVal strTableName As String, ByVal strFieldName As String, ByVal iLocationID As Integer, ByVal mytransaction As SqlTransaction) As Double
         Dim mysqlcommand As SqlCommand = Nothing
         Dim sql As System.Text.StringBuilder
-        Dim lngnewID As Double = 0
         Dim strSaleInvoiceNumber As String = ""
         Dim iLocation As String = ""
         Dim lngLastNumber As Integer = 0
@@ -433,8 +432,7 @@ Partial Public Class frmTransfer
         ' The counter is the integer part and the four-digit location is the fraction. Counter 125
         ' at location 7 gives 125.0007. Location 10 gives 125.001, because trailing zeros are lost
         ' in a Double.
-        lngnewID = lngLastNumber + ("." & iLocation)
-        Return lngnewID
+        Return lngLastNumber + ("." & iLocation)
     End Function
 
 
