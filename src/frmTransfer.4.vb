@@ -401,13 +401,13 @@ Partial Public Class frmTransfer
             Me.PartialMigraion.Visible = False
             wc1.SelectedPage = wpProcess
         End If
-        ' When t is Nothing the Abort call throws; the catch still clears t, so t ends as Nothing
+        ' When threadGenerateList is Nothing the Abort call throws; the catch still clears threadGenerateList, so threadGenerateList ends as Nothing
         ' either way.
         Try
-            t.Abort()
-            t = Nothing
+            threadGenerateList.Abort()
+            threadGenerateList = Nothing
         Catch ex As Exception
-            t = Nothing
+            threadGenerateList = Nothing
         End Try
     End Sub
     Function DeleteDB(ByVal LocCode As String) As Boolean

@@ -271,9 +271,9 @@ Partial Public Class frmTransfer
             e.Handled = True
             PictureEdit1.Visible = True
             CheckForIllegalCrossThreadCalls = False
-            t = New Thread(New ThreadStart(AddressOf GenerateList))
-            t.IsBackground = True
-            t.Start()
+            threadGenerateList = New Thread(New ThreadStart(AddressOf GenerateList))
+            threadGenerateList.IsBackground = True
+            threadGenerateList.Start()
         End If
 
     End Sub

@@ -89,12 +89,12 @@ Partial Public Class frmTransfer
     Public ProcCount As Integer = 0
     Public ProcRow As Integer = 1
     ''' <summary>
-    ''' Code running on this thread, or on t below, must not touch form controls directly; the
+    ''' Code running on this thread, or on threadGenerateList below, must not touch form controls directly; the
     ''' controls belong to the UI thread.
     ''' </summary>
     Public threadTransfer As Threading.Thread
 
-    Public t As Threading.Thread
+    Public threadGenerateList As Threading.Thread
     Dim SaleOrderSuccess As Boolean = False
     Dim SaleOrderRowAffected As Integer = 0
     Dim M1Migrate As Boolean = False
