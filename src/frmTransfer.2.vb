@@ -238,10 +238,10 @@ Partial Public Class frmTransfer
                     ' Any database that fails here is left out of the list without a message, for
                     ' example on a login failure or a missing server table.
                     ConnectConfig(cbServer.Text, txtUserName.Text, txtPassword.Text, drdr.GetString(0), "")
-                    Dim con As New SqlClient.SqlDataAdapter("select * from server where serverclient='Server' or  serverclient='Client'", SQLConn)
+                    Dim Da As New SqlClient.SqlDataAdapter("select * from server where serverclient='Server' or  serverclient='Client'", SQLConn)
                     Dim dset As New DataSet
-                    con.Fill(dset)
-                    con.Dispose()
+                    Da.Fill(dset)
+                    Da.Dispose()
                     If dset.Tables(0).Rows.Count > 0 Then
                         m_cbDatabase.Properties.Items.Add(drdr.GetString(0))
                     End If

@@ -19,8 +19,8 @@ Partial Public Class frmTransfer
     ''' </summary>
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
-        Dim Hr As Int32 = 0
-        Dim Min As Int32 = 0
+        Dim Minutes As Int32 = 0
+        Dim Hours As Int32 = 0
 
         If wc1.SelectedPage.Name = "PartialMigraion" Then
             Button1.Visible = False
@@ -169,14 +169,14 @@ Partial Public Class frmTransfer
         ' DateDiff under the current culture. For 135 elapsed minutes the labels read "2 : 15
         ' Hrs".
         If Not Time.Text = "" Then
-            Hr = DateDiff(DateInterval.Minute, CDate(StartTime), Now)
-            Min = Math.Floor(Hr / 60)
-            Hr = Hr Mod 60
-            Duration.Text = Min & " : " & Hr & " Hrs"
-            Duration1.Text = Min & " : " & Hr & " Hrs"
-            Duration2.Text = Min & " : " & Hr & " Hrs"
-            Duration3.Text = Min & " : " & Hr & " Hrs"
-            Duration4.Text = Min & " : " & Hr & " Hrs"
+            Minutes = DateDiff(DateInterval.Minute, CDate(StartTime), Now)
+            Hours = Math.Floor(Minutes / 60)
+            Minutes = Minutes Mod 60
+            Duration.Text = Hours & " : " & Minutes & " Hrs"
+            Duration1.Text = Hours & " : " & Minutes & " Hrs"
+            Duration2.Text = Hours & " : " & Minutes & " Hrs"
+            Duration3.Text = Hours & " : " & Minutes & " Hrs"
+            Duration4.Text = Hours & " : " & Minutes & " Hrs"
         End If
 
 
@@ -322,7 +322,7 @@ Partial Public Class frmTransfer
     Private Function ReturnRecCount(ByVal m_TableName As String, ByVal TempId As Integer, Optional ByVal Tries As Integer = 1)
 
         Dim cmd As SqlClient.SqlCommand
-        Dim DR As SqlClient.SqlDataAdapter
+        Dim Da As SqlClient.SqlDataAdapter
         Dim ds As DataSet
         Dim intResult As Integer = 0
         Dim SqlQuery As String = ""
@@ -340,17 +340,17 @@ Partial Public Class frmTransfer
                 SqlQuery = "select count(*) from " & m_TableName & ""
             End If
             cmd = New SqlClient.SqlCommand(SqlQuery, Conn)
-            DR = New SqlClient.SqlDataAdapter
+            Da = New SqlClient.SqlDataAdapter
 
             cmd.CommandTimeout = 0
             cmd.CommandType = CommandType.Text
             cmd.ExecuteNonQuery()
 
-            DR.SelectCommand = cmd
+            Da.SelectCommand = cmd
 
             ds = New DataSet
-            DR.Fill(ds)
-            DR.Dispose()
+            Da.Fill(ds)
+            Da.Dispose()
             intResult = CInt(ds.Tables(0).Rows(0).Item(0))
             Conn.Close()
             ds = Nothing
@@ -370,7 +370,7 @@ Partial Public Class frmTransfer
     ''' </summary>
     Private Function ReturnFR6Count(ByVal m_TableName As String) As Long
 
-        Dim DR As SqlClient.SqlDataAdapter
+        Dim Da As SqlClient.SqlDataAdapter
         Dim ds As DataSet
         Dim intResult As Integer = 0
         Dim SqlQuery As String = ""
@@ -380,11 +380,11 @@ Partial Public Class frmTransfer
             Conn = New SqlConnection("data source=" & m_FR6Server & ";initial catalog=" & m_FR6Data & ";" & LoginText())
             Conn.Open()
             SqlQuery = "select count(*) from " & m_TableName & ""
-            DR = New SqlClient.SqlDataAdapter(SqlQuery, Conn)
+            Da = New SqlClient.SqlDataAdapter(SqlQuery, Conn)
 
             ds = New DataSet
-            DR.Fill(ds)
-            DR.Dispose()
+            Da.Fill(ds)
+            Da.Dispose()
             intResult = CInt(ds.Tables(0).Rows(0).Item(0))
             Conn.Close()
             Return intResult
@@ -403,17 +403,17 @@ Partial Public Class frmTransfer
     Private Function CheckFr5Data() As Boolean
 
         Dim cmd As SqlClient.SqlCommand
-        Dim DR As SqlClient.SqlDataAdapter
+        Dim Da As SqlClient.SqlDataAdapter
         Dim SqlQuery As String
         Dim dt As DataTable
         Try
             SqlQuery = "Select * from sysPrinterMaster"
             dt = New DataTable
-            DR = New SqlClient.SqlDataAdapter
+            Da = New SqlClient.SqlDataAdapter
             cmd = New SqlClient.SqlCommand(SqlQuery, FR5Conn)
 
-            DR.SelectCommand = cmd
-            DR.Fill(dt)
+            Da.SelectCommand = cmd
+            Da.Fill(dt)
 
             If dt.Rows.Count >= 0 Then
                 Return True

@@ -137,18 +137,18 @@ Partial Public Class frmTransfer
     Private Function CheckVersion() As Boolean
         Dim Com As SqlCommand
         Dim Da As SqlDataAdapter
-        Dim Ds As DataTable
+        Dim Dt As DataTable
         Try
             Dim strSql As String = "Select DatabaseVersion from Server"
-            Ds = New DataTable
+            Dt = New DataTable
             Da = New SqlDataAdapter
             Com = New SqlCommand(strSql, FR5Conn)
             Da.SelectCommand = Com
-            Da.Fill(Ds)
+            Da.Fill(Dt)
             ' Only the first row of Server counts. An empty table throws on Rows(0) and a
             ' non-numeric value throws on the comparison; both return False, the same as a version
             ' below 215.
-            If Ds.Rows(0)(0) >= 215 Then
+            If Dt.Rows(0)(0) >= 215 Then
                 Return True
             End If
             Return False
@@ -159,18 +159,18 @@ Partial Public Class frmTransfer
     Private Function CheckServer() As Boolean
         Dim Com As SqlCommand
         Dim Da As SqlDataAdapter
-        Dim Ds As DataTable
+        Dim Dt As DataTable
         Try
 
             Dim strSql As String = "Select ServerClient from Server"
-            Ds = New DataTable
+            Dt = New DataTable
             Da = New SqlDataAdapter
             Com = New SqlCommand(strSql, FR5Conn)
             Da.SelectCommand = Com
-            Da.Fill(Ds)
+            Da.Fill(Dt)
             ' Compared in lower case, so "Server" and "SERVER" both pass. Any other value, an
             ' empty table or a failed query returns False.
-            If Ds.Rows(0)(0).ToString.ToLower = "server" Then
+            If Dt.Rows(0)(0).ToString.ToLower = "server" Then
                 Return True
             End If
             Return False
@@ -181,20 +181,20 @@ Partial Public Class frmTransfer
     Private Function CheckFr6Data(ByVal TableName As String, ByVal FieldName As String) As Int64
         Dim Com As SqlCommand
         Dim Da As SqlDataAdapter
-        Dim Ds As DataTable
+        Dim Dt As DataTable
         Try
             ' The names are pasted unquoted into the SQL text, so they must be plain table and
             ' column names. MAX always yields one row, holding DBNull when the table is empty.
             ' Converting DBNull to Int64 throws, so an empty table returns 1, and so does any
             ' query error.
             Dim strSql As String = "Select cast(max(" & FieldName & ")as int) from " & TableName
-            Ds = New DataTable
+            Dt = New DataTable
             Da = New SqlDataAdapter
             Com = New SqlCommand(strSql, FR6Conn)
             Da.SelectCommand = Com
-            Da.Fill(Ds)
-            If Ds.Rows.Count > 0 Then
-                Return Ds.Rows(0)(0)
+            Da.Fill(Dt)
+            If Dt.Rows.Count > 0 Then
+                Return Dt.Rows(0)(0)
             Else
                 Return 1
             End If
@@ -205,20 +205,20 @@ Partial Public Class frmTransfer
     Private Function CheckFr6CountData() As Boolean
         Dim Com As SqlCommand
         Dim Da As SqlDataAdapter
-        Dim Ds As DataTable
+        Dim Dt As DataTable
         Try
             ' The cross join returns rows only when both OPOSMaster and Server have rows, and
             ' LocationID is read from the first of them.
             Dim strSql As String = "Select * from OPOSMaster,Server"
-            Ds = New DataTable
+            Dt = New DataTable
             Da = New SqlDataAdapter
             Com = New SqlCommand(strSql, FR6Conn)
             Da.SelectCommand = Com
-            Da.Fill(Ds)
+            Da.Fill(Dt)
             ' This count test passes for every result. An empty join therefore reaches Rows(0),
             ' which throws, and the method returns False without setting CurrentLocationID.
-            If Ds.Rows.Count > -1 Then
-                CurrentLocationID = Ds.Rows(0)("LocationID")
+            If Dt.Rows.Count > -1 Then
+                CurrentLocationID = Dt.Rows(0)("LocationID")
                 Return True
             End If
             Return False
