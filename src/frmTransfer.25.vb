@@ -208,24 +208,24 @@ Partial Public Class frmTransfer
     Public Function RandomNumber() As String
         Dim Str_Base As String() = New String() {"0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M", "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"}
         Dim Index As Integer = 0
-        Dim Temp As String = ""
+        Dim Str_OriginalNum As String = ""
         Dim Str_NewNum As String
         Dim Str_LocalNum As String
         Dim bBase As Base
         bBase = Base.ThirtySix
         Str_LocalNum = UserNumber
         Str_NewNum = ""
-        Temp = Str_LocalNum
+        Str_OriginalNum = Str_LocalNum
         Str_LocalNum = Strings.Right(Str_LocalNum, 1)
         If (Str_LocalNum >= Str_Base(bBase - 1)) Then
-            Str_NewNum = ReturnNewNumber(Strings.Left(Temp, Temp.Length - 1), bBase) & Str_Base(0)
+            Str_NewNum = ReturnNewNumber(Strings.Left(Str_OriginalNum, Str_OriginalNum.Length - 1), bBase) & Str_Base(0)
             UserNumber = Str_NewNum
             Return Str_NewNum
         Else
             Do Until (Str_Base(Index) = Str_LocalNum) Or Index >= UBound(Str_Base)
                 Index = Index + 1
             Loop
-            If Index < UBound(Str_Base) Then Str_NewNum = Strings.Left(Temp, Temp.Length - 1) & Str_Base(Index + 1)
+            If Index < UBound(Str_Base) Then Str_NewNum = Strings.Left(Str_OriginalNum, Str_OriginalNum.Length - 1) & Str_Base(Index + 1)
             UserNumber = Str_NewNum
             Return Str_NewNum
         End If
@@ -405,10 +405,10 @@ Partial Public Class frmTransfer
         Dim mysqlcommand As SqlCommand = Nothing
         Dim sql As System.Text.StringBuilder
         Dim strSaleInvoiceNumber As String = ""
-        Dim iLocation As String = ""
-        Dim lngLastNumber As Integer = 0
+        Dim strLocation As String = ""
+        Dim intLastNumber As Integer = 0
 
-        iLocation = iLocationID
+        strLocation = iLocationID
         sql = New System.Text.StringBuilder
         ' The update and select run as one batch inside mytransaction. The counter is increased
         ' and read in the same unit of work.
@@ -419,20 +419,20 @@ Partial Public Class frmTransfer
         mysqlcommand.Parameters.AddWithValue("@FieldName", If(strFieldName, ""))
         mysqlcommand.CommandTimeout = 600
         mysqlcommand.Transaction = mytransaction
-        lngLastNumber = mysqlcommand.ExecuteScalar()
+        intLastNumber = mysqlcommand.ExecuteScalar()
         ' Locations of four or more digits are kept as they are.
-        Select Case iLocation.Length
+        Select Case strLocation.Length
             Case 1
-                iLocation = "000" & iLocation
+                strLocation = "000" & strLocation
             Case 2
-                iLocation = "00" & iLocation
+                strLocation = "00" & strLocation
             Case 3
-                iLocation = "0" & iLocation
+                strLocation = "0" & strLocation
         End Select
         ' The counter is the integer part and the four-digit location is the fraction. Counter 125
         ' at location 7 gives 125.0007. Location 10 gives 125.001, because trailing zeros are lost
         ' in a Double.
-        Return lngLastNumber + ("." & iLocation)
+        Return intLastNumber + ("." & strLocation)
     End Function
 
 
