@@ -52,12 +52,10 @@ Partial Public Class frmTransfer
             ' Only rows of company '0001' marked 'Adjusted' are read, grouped so that each memo,
             ' date, user and type gives one row with its summed amount.
             ds(0) = clsDataAccess.ExecuteDataSet("Select Type,isnull(MemoID,'') as MemoID,sum(amount) as Amount,isnull(Remarks,'') as Remarks,isnull(MemoDate,'') as MemoDate,isnull(UserID,1) as UserID from CreditNote where CompanyCode='0001' AND remarks='Adjusted' group by MemoID,Remarks,MemoDate,UserID,Type", FR5Conn)
-            Dim Trans_CreditNote As String = ""
             ' AutoNumber is reset from CheckFr6Data before GenerateSerialNumber runs, so the
             ' serial number drawn next continues from what that call reports for
             ' TransactionMaster.
-            Trans_CreditNote = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
-            clsDataAccess.ExecuteDataSet(Trans_CreditNote, FR6Conn)
+            clsDataAccess.ExecuteDataSet("Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'", FR6Conn)
             PaymentSerialNo = GenerateSerialNumber(FR6Conn, "TransactionMaster", "SerialNumber", 1, Nothing)
             ' If no credit note matches, the loop never runs, no voucher is written and ErrCount
             ' stays 0, so the method still returns True.
