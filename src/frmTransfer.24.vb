@@ -221,7 +221,7 @@ Partial Public Class frmTransfer
         End If
         Sleep(2000)
 
-        rValue = TransferStateMaster()
+        rValue = TransferCityMaster()
         If rValue = True Then
             Me.gblImageId = 1
         Else
@@ -462,7 +462,7 @@ Partial Public Class frmTransfer
         Sleep(2000)
 
 
-        rValue = TransferProc30()
+        rValue = TransferForcedQuestionChildMaster()
         If rValue = True Then
             Me.gblImageId = 1
         Else
@@ -480,7 +480,7 @@ Partial Public Class frmTransfer
         End If
         Sleep(2000)
 
-        rValue = TransferProc32()
+        rValue = TransferLayoutChildMaster()
         If rValue = True Then
             Me.gblImageId = 1
         Else

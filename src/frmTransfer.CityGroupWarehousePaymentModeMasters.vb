@@ -13,7 +13,7 @@ Partial Public Class frmTransfer
 
 #End Region
 
-    Private Function TransferStateMaster() As Boolean
+    Private Function TransferCityMaster() As Boolean
         Try
             ' Close is a no-op on a closed SqlConnection, so Close then Open always leaves a
             ' freshly opened connection, whatever state an earlier step left it in.

@@ -384,7 +384,7 @@ Partial Public Class frmTransfer
         Return blnError
     End Function
 
-    Private Function TransferProc30() As Boolean
+    Private Function TransferForcedQuestionChildMaster() As Boolean
         Try
             FR5Conn.Close()
             FR5Conn.Open()
@@ -476,7 +476,7 @@ Partial Public Class frmTransfer
         End Try
         Return blnError
     End Function
-    Private Function TransferProc32() As Boolean
+    Private Function TransferLayoutChildMaster() As Boolean
         Try
             FR5Conn.Close()
             FR5Conn.Open()
