@@ -23,7 +23,7 @@ Partial Public Class frmTransfer
 
             ds(0) = Nothing : gblImageId = 0 : ProcRow = 1 : ProcCount = 0
             ' Mode 0 skips the transfer but still reports success.
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ' The isnull defaults keep DBNull out of the values concatenated into the insert. The
             ' LEFT JOINs keep accounts that have no city, state or group row.

@@ -30,7 +30,7 @@ Partial Public Class frmTransfer
 
             ' With MigrationMode 0 the progress fields are still reset, but the step reports
             ' success without reading or writing either database.
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -86,7 +86,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             Me.ProcRow = 10
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -173,7 +173,7 @@ Partial Public Class frmTransfer
             gblImageId = 0
             Me.ProcRow = 11
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -275,7 +275,7 @@ Partial Public Class frmTransfer
             gblImageId = 0
             Me.ProcRow = 2
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -305,10 +305,10 @@ Partial Public Class frmTransfer
                     Try
                         ' "SO Adjust" is written with type SalesOrderAdjust and account 9. Every
                         ' other mode gets type 1 and the resolved account.
-                        clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & DSROW("ModeOfPaymentName").ToString.Replace("'", "''") & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, 1) & "," & "" & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
+                        clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & DSROW("ModeOfPaymentName").ToString.Replace("'", "''") & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, MopType.Cash) & "," & "" & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
                     Catch Ex As Exception
                         If Ex.Message.ToLower.Contains("unique") And Ex.Message.Contains("duplicate key") Then
-                            clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & RandomNumber() & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, 1) & "," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
+                            clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & RandomNumber() & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, MopType.Cash) & "," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
                             CreateLog("TransferAccountMaster --  MopName Change to " & UserNumber)
                         Else
                             CreateLog("TransferAccountMaster -- " & Ex.Message)
@@ -344,7 +344,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             Me.ProcRow = 3
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
             ds(0) = clsDataAccess.ExecuteDataSet("select * from ModeOfPaymentChild ", FR5Conn)

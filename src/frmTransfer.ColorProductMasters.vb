@@ -28,7 +28,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
             ' With MigrationMode 0 the step reports success without copying anything, but only
             ' after both connections have been reopened.
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
             ' Only the two spellings shown of the NONE placeholder are excluded; any other casing
@@ -78,7 +78,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             ProcRow = 1
             ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
             Dim intError As Integer = 0

@@ -54,7 +54,7 @@ Partial Public Class frmTransfer
 
             ' Mode 0 returns True before anything is read, although both connections have already
             ' been reopened.
-            If Module1.MigrationMode = 0 Then
+            If Module1.MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -400,7 +400,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
 
             ' Mode 0 returns True before the brand table is read.
-            If Module1.MigrationMode = 0 Then
+            If Module1.MigrationMode = Migration.No Then
                 Return True
             End If
 

@@ -25,7 +25,7 @@ Partial Public Class frmTransfer
 
             ' Mode 0 skips the transfer but still reports success, after connections and counters
             ' are reset.
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ds(0) = ExecuteDataSet("select matrixdescription from matrixmaster where matrixdescription not in('[NONE]','[None')", FR5Conn)
             I = 1
@@ -78,7 +78,7 @@ Partial Public Class frmTransfer
             ProcRow = 7
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ' isnull gives 0 so the unquoted AreaAllotted value in the insert is never empty.
             ds(0) = ExecuteDataSet("select departmentname,isnull(AreaAllotted,0) as AreaAllotted from department where departmentname not in('[NONE]','[None')", FR5Conn)
@@ -137,7 +137,7 @@ Partial Public Class frmTransfer
             ProcRow = 8
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ds(0) = ExecuteDataSet("select pg.GroupName,pg.DepartmentID,d.DepartmentName,isNull(pg.AreaAllotted,0) as AreaAllotted from productgroup pg JOIN Department d ON pg.DepartmentID = d.DepartmentID where groupname not in('[NONE]','[None')", FR5Conn)
             I = 1
@@ -203,7 +203,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
             gblImageId = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             vbError = 0
 
@@ -274,7 +274,7 @@ Partial Public Class frmTransfer
             ProcRow = 10
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             Dim strSelect As String = "SELECT tc.*,tm.TaxName,am.[Name] FROM TaxChild tc JOIN TaxMaster tm ON tc.TaxID = tm.TaxID JOIN AccountMaster am ON tc.AccountCode=am.AccountCode"
 
@@ -345,7 +345,7 @@ Partial Public Class frmTransfer
             ProcRow = 11
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ' These are set to 1 again for each row and only overwritten when a lookup succeeds,
             ' so a row whose tax, group or matrix is not found in the source gets 1.
@@ -435,7 +435,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
             gblImageId = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ' Units are not filtered for [NONE] rows, unlike the other tables.
             ds(0) = ExecuteDataSet("select unitname from units ", FR5Conn)

@@ -27,7 +27,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
             ' With MigrationMode 0 the progress row is still reset, but nothing is copied and the
             ' step counts as a success.
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             Dim intError As Integer
             Dim drow As DataRow
@@ -156,7 +156,7 @@ Partial Public Class frmTransfer
             gblImageId = 0
             ProcRow = 10
             ProcCount = 0
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             Dim intError As Integer
 
@@ -305,7 +305,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             ProcRow = 11
             ProcCount = 0
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             Dim intError As Integer
             Dim drow As DataRow

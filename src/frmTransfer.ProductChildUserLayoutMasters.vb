@@ -33,7 +33,7 @@ Partial Public Class frmTransfer
             s = "" : rowerror = 0
             x = ""
 
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 ' In mode 0 only variants that appear in purchases, purchase orders or production
                 ' within GblDateRange are moved. The match is on ProductID and ChildID joined into
                 ' one string.
@@ -129,7 +129,7 @@ Partial Public Class frmTransfer
 
                         s = ""
 
-                        If MigrationMode = 0 Then
+                        If MigrationMode = Migration.No Then
                             ' In mode 0 the existing row with the same suffixed ID is deleted
                             ' first, so a rerun replaces the row instead of hitting the key. The
                             ' "001" suffix matches the one used in the insert, e.g. "A12" becomes
@@ -191,7 +191,7 @@ Partial Public Class frmTransfer
 
             ' Users, cancellation reasons, forced questions and layouts are moved only when
             ' MigrationMode is not 0. In mode 0 these steps return True at once.
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             rowerror = 0 : s = ""
 
@@ -276,7 +276,7 @@ Partial Public Class frmTransfer
             ProcRow = 4
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             ' The '[NONE]' and '[None]' placeholder rows are not moved. The three flag columns are
             ' inserted without quotes, as they come.
@@ -330,7 +330,7 @@ Partial Public Class frmTransfer
             ProcRow = 5
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             s = ""
 
@@ -397,7 +397,7 @@ Partial Public Class frmTransfer
             fgFR6m3(6, 1) = I
             ds(0) = Nothing
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             blnError = True
         Catch ex As Exception
@@ -421,7 +421,7 @@ Partial Public Class frmTransfer
             ProcRow = 7
             ProcCount = 0
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             s = ""
             MasterLayout = ""
@@ -490,7 +490,7 @@ Partial Public Class frmTransfer
 
             ds(0) = Nothing
 
-            If MigrationMode = 0 Then Return True
+            If MigrationMode = Migration.No Then Return True
 
             blnError = True
         Catch ex As Exception
