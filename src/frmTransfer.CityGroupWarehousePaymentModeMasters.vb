@@ -74,7 +74,7 @@ Partial Public Class frmTransfer
     Private Function TransferGroupMaster() As Boolean
         Dim ParentGroupID As String
         Dim ParentGroupDescription As String
-        Dim GroupDescription As String
+        Dim ExistingGroupID As String
         Try
             FR5Conn.Close()
             FR5Conn.Open()
@@ -116,11 +116,11 @@ Partial Public Class frmTransfer
                 End If
                 ' This holds the target ID of a group with the same name. A value above 0 means
                 ' the group already exists; it is skipped and not counted.
-                GroupDescription = ReturnFieldIdFromFR6(dsRow("GroupDescription").ToString, "GroupMaster", "GroupName", "GroupID")
+                ExistingGroupID = ReturnFieldIdFromFR6(dsRow("GroupDescription").ToString, "GroupMaster", "GroupName", "GroupID")
 
                 FR5Conn.Open()
                 FR6Conn.Open()
-                If GroupDescription > 0 Then
+                If ExistingGroupID > 0 Then
                 Else
                     Try
                         clsDataAccess.InsTableData("insert into GroupMaster(GroupName,ParentGroupID,GroupTypeID) values('" & dsRow("GroupDescription").ToString.Replace("'", "''") & "'," & ParentGroupID & "," & dsRow("GroupType") & ")")
@@ -142,8 +142,7 @@ Partial Public Class frmTransfer
 
             ' This runs after all inserts. Every non-fixed group whose parent ID is 4 or lower
             ' becomes its own parent, which includes rows that fell back to a type code above.
-            Dim strSql As String = "update GroupMaster set ParentGroupID=GroupID where ParentGroupID<=4 and isFixed=0"
-            clsDataAccess.ExecuteDataSet(strSql, FR6Conn)
+            clsDataAccess.ExecuteDataSet("update GroupMaster set ParentGroupID=GroupID where ParentGroupID<=4 and isFixed=0", FR6Conn)
 
             ds(0) = Nothing
 

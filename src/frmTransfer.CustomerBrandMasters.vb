@@ -24,18 +24,18 @@ Partial Public Class frmTransfer
         Dim CustomerTypeID As Integer
         Dim CardTypeID As String
         Dim AccountID As String
-        Dim strLinkID As Integer
+        Dim intLinkID As Integer
         Dim PriceListId As Integer
         Dim CityId As String
         Dim StateID As String
         Dim CountryId As String
 
         Dim strCardTypeNames As String
-        Dim strAccountIds As String
+        Dim strAccountNames As String
         Dim strCityNames As String
         Dim strStateNames As String
         Dim strCountryNames As String
-        Dim CardIssueDate As String
+        Dim LinkNo As String
         Dim blnFailed As Boolean = False
 
         'Transfer Customer Master
@@ -90,18 +90,18 @@ Partial Public Class frmTransfer
                 CustomerTypeID = 1
                 CardTypeID = 1
                 AccountID = 1
-                strLinkID = 1
+                intLinkID = 1
                 PriceListId = 1
                 ' This value is written to the linkid column. The CardIssueDate column takes the
                 ' source Today value instead.
-                CardIssueDate = clsDataAccess.FormatNo(I)
+                LinkNo = clsDataAccess.FormatNo(I)
                 CountryId = 1
 
                 CityId = 1
                 StateID = 1
 
                 strCardTypeNames = ""
-                strAccountIds = ""
+                strAccountNames = ""
                 strCityNames = ""
                 strStateNames = ""
                 strCountryNames = ""
@@ -154,9 +154,9 @@ Partial Public Class frmTransfer
                 'To get AccountName from FR5
                 If Not IsDBNull(row0.Item("AccountCode")) Then
                     If ReturnFieldNameFromFR5(row0.Item("AccountCode"), "AccountMaster", "AccountCode").Rows.Count > 0 Then
-                        strAccountIds = ReturnFieldNameFromFR5(row0.Item("AccountCode"), "AccountMaster", "AccountCode").Rows(0).Item("Name").ToString
+                        strAccountNames = ReturnFieldNameFromFR5(row0.Item("AccountCode"), "AccountMaster", "AccountCode").Rows(0).Item("Name").ToString
                         'Return FieldId Of Account
-                        AccountID = ReturnFieldIdFromFR6(strAccountIds, "AccountMaster", "AccountName", "AccountID")
+                        AccountID = ReturnFieldIdFromFR6(strAccountNames, "AccountMaster", "AccountName", "AccountID")
                         If AccountID = -1 Then
                             AccountID = 1
                         End If
@@ -215,7 +215,7 @@ Partial Public Class frmTransfer
                     ' SqlText.
                     clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid," & _
                                                 "BirthDate,AnniversaryDate,SpouseName,Address1,Address2,Address3,PinCode,Phone,Mobile,Fax,Email,Website,Remarks,POSRemarks,CardIssueDate,OpeningPoint,AllowCreditSale) " & _
-                                                "values('" & FR6CustNo & "'," & TitleId & ",'" & SqlText(strFirstName) & "','" & SqlText(LTrim(strLastName)) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & CardIssueDate & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
+                                                "values('" & FR6CustNo & "'," & TitleId & ",'" & SqlText(strFirstName) & "','" & SqlText(LTrim(strLastName)) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & LinkNo & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
                                                 "'" & row0.Item("DOB").ToString & "','" & row0.Item("DOA").ToString & "','" & SqlText(row0.Item("SpouseName").ToString) & "','" & SqlText(row0.Item("Add1").ToString) & "','" & SqlText(row0.Item("Add2").ToString) & "','" & SqlText(row0.Item("Add3").ToString) & "'," & _
                                                 "'" & SqlText(row0.Item("PinCode").ToString) & "','" & SqlText(row0.Item("Phone_O").ToString) & "','" & SqlText(row0.Item("MobileNo").ToString) & "','" & SqlText(row0.Item("Fax").ToString) & "'," & _
                                                 "'" & SqlText(row0.Item("Email").ToString) & "','" & SqlText(row0.Item("Website").ToString) & "','" & SqlText(row0.Item("OtherInfo").ToString) & "','" & SqlText(row0.Item("SaleNotes").ToString) & "','" & row0.Item("Today").ToString & "'," & row0.Item("OpeningPoints").ToString & "," & _
@@ -230,7 +230,7 @@ Partial Public Class frmTransfer
                         ' loop.
                         clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid," & _
                                     "BirthDate,AnniversaryDate,SpouseName,Address1,Address2,Address3,PinCode,Phone,Mobile,Fax,Email,Website,Remarks,POSRemarks,CardIssueDate,OpeningPoint,AllowCreditSale) " & _
-                                    "values('" & FR6CustNo & "',82,'" & RandomNumber() & "','" & SqlText(strLastName) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & CardIssueDate & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
+                                    "values('" & FR6CustNo & "',82,'" & RandomNumber() & "','" & SqlText(strLastName) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & LinkNo & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
                                     "'" & row0.Item("DOB").ToString & "','" & row0.Item("DOA").ToString & "','" & SqlText(row0.Item("SpouseName").ToString) & "','" & SqlText(row0.Item("Add1").ToString) & "','" & SqlText(row0.Item("Add2").ToString) & "','" & SqlText(row0.Item("Add3").ToString) & "'," & _
                                     "'" & SqlText(row0.Item("PinCode").ToString) & "','" & SqlText(row0.Item("Phone_O").ToString) & "','" & SqlText(row0.Item("MobileNo").ToString) & "','" & SqlText(row0.Item("Fax").ToString) & "'," & _
                                     "'" & SqlText(row0.Item("Email").ToString) & "','" & SqlText(row0.Item("Website").ToString) & "','" & SqlText(row0.Item("OtherInfo").ToString) & "','" & SqlText(row0.Item("SaleNotes").ToString) & "','" & row0.Item("Today").ToString & "'," & row0.Item("OpeningPoints").ToString & "," & _
@@ -242,7 +242,7 @@ Partial Public Class frmTransfer
                         ' the year 2078; a null or valid date keeps its text.
                         clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid," & _
                                     "BirthDate,AnniversaryDate,SpouseName,Address1,Address2,Address3,PinCode,Phone,Mobile,Fax,Email,Website,Remarks,POSRemarks,CardIssueDate,OpeningPoint,AllowCreditSale) " & _
-                                    "values('" & FR6CustNo & "',82,'" & SqlText(strFirstName) & "','" & SqlText(strLastName) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & CardIssueDate & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
+                                    "values('" & FR6CustNo & "',82,'" & SqlText(strFirstName) & "','" & SqlText(strLastName) & "','" & SqlText(strCompanyName) & "','" & SqlText(strCardId) & "'," & CustomerTypeID & "," & CardTypeID & "," & AccountID & ",'" & LinkNo & "',1," & CityId & "," & StateID & "," & CountryId & "," & _
                                     "'" & If(IsDBNull(row0.Item("DOB")) OrElse (row0.Item("DOB") >= #1/1/1900# AndAlso row0.Item("DOB") < #6/7/2079#), row0.Item("DOB").ToString, Replace(row0.Item("DOB").ToString, DatePart(DateInterval.Year, row0.Item("DOB")), "2078")) & "','" & If(IsDBNull(row0.Item("DOA")) OrElse (row0.Item("DOA") >= #1/1/1900# AndAlso row0.Item("DOA") < #6/7/2079#), row0.Item("DOA").ToString, Replace(row0.Item("DOA").ToString, DatePart(DateInterval.Year, row0.Item("DOA")), "2078")) & "','" & SqlText(row0.Item("SpouseName").ToString) & "','" & SqlText(row0.Item("Add1").ToString) & "','" & SqlText(row0.Item("Add2").ToString) & "','" & SqlText(row0.Item("Add3").ToString) & "'," & _
                                     "'" & SqlText(row0.Item("PinCode").ToString) & "','" & SqlText(row0.Item("Phone_O").ToString) & "','" & SqlText(row0.Item("MobileNo").ToString) & "','" & SqlText(row0.Item("Fax").ToString) & "'," & _
                                     "'" & SqlText(row0.Item("Email").ToString) & "','" & SqlText(row0.Item("Website").ToString) & "','" & SqlText(row0.Item("OtherInfo").ToString) & "','" & SqlText(row0.Item("SaleNotes").ToString) & "','" & row0.Item("Today").ToString & "'," & row0.Item("OpeningPoints").ToString & "," & _
@@ -381,8 +381,6 @@ Partial Public Class frmTransfer
     ''' PrincipalCompanyId stays 1.
     ''' </summary>
     Private Function TransferBrandMaster() As Boolean
-        Dim StrQuery As String
-
         Dim strEntNames As String
         Dim PrincipalCompanyId As String = 1
 
@@ -408,10 +406,8 @@ Partial Public Class frmTransfer
             strEntNames = ""
 
             'Brand Master Query
-            StrQuery = "select BrandID,BrandName,isNull(EntityCode,1) as EntityCode ,isNull(Commission,0) as Commission ,isNull(AreaAllotted,0) as AreaAllotted " & _
-                        "from brand where brandname not in('[NONE]','[None')"
-
-            ds(0) = clsDataAccess.ExecuteDataSet(StrQuery, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet("select BrandID,BrandName,isNull(EntityCode,1) as EntityCode ,isNull(Commission,0) as Commission ,isNull(AreaAllotted,0) as AreaAllotted " & _
+                        "from brand where brandname not in('[NONE]','[None')", FR5Conn)
 
             ' Brand progress restarts at 1 and is shown in grid row 5.
             I = 1

@@ -276,9 +276,7 @@ Partial Public Class frmTransfer
 
             If MigrationMode = Migration.No Then Return True
 
-            Dim strSelect As String = "SELECT tc.*,tm.TaxName,am.[Name] FROM TaxChild tc JOIN TaxMaster tm ON tc.TaxID = tm.TaxID JOIN AccountMaster am ON tc.AccountCode=am.AccountCode"
-
-            ds(0) = ExecuteDataSet(strSelect, FR5Conn)
+            ds(0) = ExecuteDataSet("SELECT tc.*,tm.TaxName,am.[Name] FROM TaxChild tc JOIN TaxMaster tm ON tc.TaxID = tm.TaxID JOIN AccountMaster am ON tc.AccountCode=am.AccountCode", FR5Conn)
             I = 1
 
             For Each dr As DataRow In ds(0).Tables(0).Rows
@@ -287,7 +285,7 @@ Partial Public Class frmTransfer
                 ' characters. TaxID stays 0 when the tax name is not found in the target, and the
                 ' row is still inserted with it.
                 Dim TaxID As Integer = 0
-                Dim AccountCode As Integer = 0
+                Dim AccountID As Integer = 0
 
                 ds(1) = ExecuteDataSet("select taxid,taxname from taxmaster where taxname='" & Mid(dr("TaxName").ToString, 1, 25).Replace("'", "''") & "'", FR6Conn)
 
@@ -301,17 +299,17 @@ Partial Public Class frmTransfer
 
                 If ds(1).Tables(0).Rows.Count > 0 Then
 
-                    AccountCode = CInt(ds(1).Tables(0).Rows(0)("accountid"))
+                    AccountID = CInt(ds(1).Tables(0).Rows(0)("accountid"))
                 Else
                     ' Accounts not found by name fall back to AccountID 1.
-                    AccountCode = 1
+                    AccountID = 1
                 End If
 
                 ds(1) = Nothing
 
                 ' dr(3) and dr(4) are positions in tc.*, so they depend on the column order of the
                 ' source TaxChild table. Both values are stored as absolute values.
-                InsTableData("insert into TaxChild(TaxID,AccountID,TaxValue,UserInputValue) values(" & TaxID & "," & AccountCode & "," & Math.Abs(dr(3)) & "," & Math.Abs(dr(4)) & ")")
+                InsTableData("insert into TaxChild(TaxID,AccountID,TaxValue,UserInputValue) values(" & TaxID & "," & AccountID & "," & Math.Abs(dr(3)) & "," & Math.Abs(dr(4)) & ")")
 
                 ProcRow = 10
                 fgFR6m2.Item(10, 1) = I
@@ -333,7 +331,7 @@ Partial Public Class frmTransfer
 
     ' Function for Transfer of SubGroup Table
     Private Function TransferSubGroupMaster() As Boolean
-        Dim vstrSelect, vTaxID, vTaxName, vProductGroupID, vGroupName, vMatrix, vMatrixName As String
+        Dim vTaxID, vTaxName, vProductGroupID, vGroupName, vMatrix, vMatrixName As String
         Try
 
             FR5Conn.Close()
@@ -356,9 +354,7 @@ Partial Public Class frmTransfer
             vMatrix = 1
             vMatrixName = ""
 
-            vstrSelect = "select subgroupname,GroupID,MatrixID,isNull(TaxID,0) as TaxID,isnull(Commission,0) as Commission,isnull(AreaAllotted,0) as AreaAllotted from subgroup where subgroupname not in('[NONE]','[None')"
-
-            ds(0) = ExecuteDataSet(vstrSelect, FR5Conn)
+            ds(0) = ExecuteDataSet("select subgroupname,GroupID,MatrixID,isNull(TaxID,0) as TaxID,isnull(Commission,0) as Commission,isnull(AreaAllotted,0) as AreaAllotted from subgroup where subgroupname not in('[NONE]','[None')", FR5Conn)
             I = 1
 
             For Each dr As DataRow In ds(0).Tables(0).Rows

@@ -34,7 +34,7 @@ Partial Public Class frmTransfer
             Dim drow2 As DataRow
             Dim KotPrinterName, NewKotID As String
             Dim ModifierId, ProductId As String
-            Dim MatchModifierID, MatchProductID As String
+            Dim MatchModifierName, MatchProductName As String
             intError = 0
             ' The '[NONE]' and '[None]' placeholder rows are not copied as master names.
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT ModifierName FROM RestModifier where ModifierName not in('[NONE]','[None]')", FR5Conn)
@@ -50,9 +50,9 @@ Partial Public Class frmTransfer
 
             ds(1) = Nothing
             ModifierId = 1
-            MatchModifierID = ""
+            MatchModifierName = ""
             ProductId = 1
-            MatchProductID = ""
+            MatchProductName = ""
             NewKotID = 1
             KotPrinterName = ""
             ds(1) = clsDataAccess.ExecuteDataSet("Select * from RestModifier ", FR5Conn)
@@ -64,8 +64,8 @@ Partial Public Class frmTransfer
                 ' between the databases and only names match. Both shared connections stay closed
                 ' during these lookups and are reopened before the next query or insert.
                 If ReturnFieldNameFromFR5(drow("ModifierID"), "RestModifier", "ModifierId").Rows.Count > 0 Then
-                    MatchModifierID = ReturnFieldNameFromFR5(drow("ModifierID"), "RestModifier", "ModifierId").Rows(0).Item("ModifierName").ToString
-                    ModifierId = ReturnFieldIdFromFR6(MatchModifierID, "RestModifierMaster", "ModifierName", "ModifierID")
+                    MatchModifierName = ReturnFieldNameFromFR5(drow("ModifierID"), "RestModifier", "ModifierId").Rows(0).Item("ModifierName").ToString
+                    ModifierId = ReturnFieldIdFromFR6(MatchModifierName, "RestModifierMaster", "ModifierName", "ModifierID")
                 End If
                 FR6Conn.Open()
                 FR5Conn.Open()
@@ -88,8 +88,8 @@ Partial Public Class frmTransfer
                     FR6Conn.Close()
                     FR5Conn.Close()
                     If ReturnFieldNameFromFR5(drow2("ProductId"), "ProductMaster", "ProductId").Rows.Count > 0 Then
-                        MatchProductID = ReturnFieldNameFromFR5(drow2("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
-                        ProductId = ReturnFieldIdFromFR6(MatchProductID, "ProductMaster", "ProductName", "ProductID")
+                        MatchProductName = ReturnFieldNameFromFR5(drow2("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
+                        ProductId = ReturnFieldIdFromFR6(MatchProductName, "ProductMaster", "ProductName", "ProductID")
                     End If
 
                     If ReturnFieldNameFromFR5(drow2("PrinterID"), "sysPrinterMaster", "PrinterID").Rows.Count > 0 Then
@@ -164,8 +164,8 @@ Partial Public Class frmTransfer
             Dim drow2 As DataRow
             Dim MenuName, KotPrinterName As String
             Dim MenuID, ProductId, ModifierId, ForcedQuestionId1, ForcedQuestionId2, NewKotID As String
-            Dim MatchForcedQuestionId1, MatchForcedQuestionId2 As String
-            Dim MatchModifierID, MatchProductID As String
+            Dim MatchForcedQuestionName1, MatchForcedQuestionName2 As String
+            Dim MatchModifierName, MatchProductName As String
             intError = 0
 
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT MenuName,MenuColorId,MenuItemColorId FROM RestMenu where MenuName not in('[NONE]','[None]')", FR5Conn)
@@ -182,13 +182,13 @@ Partial Public Class frmTransfer
             MenuID = 1
             MenuName = ""
             ProductId = 1
-            MatchProductID = ""
+            MatchProductName = ""
             ModifierId = 1
-            MatchModifierID = ""
+            MatchModifierName = ""
             ForcedQuestionId1 = 1
-            MatchForcedQuestionId1 = ""
+            MatchForcedQuestionName1 = ""
             ForcedQuestionId2 = 1
-            MatchForcedQuestionId2 = ""
+            MatchForcedQuestionName2 = ""
             KotPrinterName = ""
             NewKotID = 1
             ' Unlike the modifier transfer, the counter is set once here, so grid row 10 shows a
@@ -228,28 +228,28 @@ Partial Public Class frmTransfer
                     End If
 
                     If ReturnFieldNameFromFR5(drow2("ProductId"), "ProductMaster", "ProductId").Rows.Count > 0 Then
-                        MatchProductID = ReturnFieldNameFromFR5(drow2("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
-                        ProductId = ReturnFieldIdFromFR6(MatchProductID, "ProductMaster", "ProductName", "ProductID")
+                        MatchProductName = ReturnFieldNameFromFR5(drow2("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
+                        ProductId = ReturnFieldIdFromFR6(MatchProductName, "ProductMaster", "ProductName", "ProductID")
                     End If
 
                     ' A product with no modifier or forced question in the old database gets 0, the
                     ' value RestMenuChild holds for none.
                     ModifierId = 0
                     If ReturnFieldNameFromFR5(drow2("ModifierId"), "RestModifier", "ModifierId").Rows.Count > 0 Then
-                        MatchModifierID = ReturnFieldNameFromFR5(drow2("ModifierId"), "RestModifier", "ModifierId").Rows(0).Item("ModifierName").ToString
-                        ModifierId = ReturnFieldIdFromFR6(MatchModifierID, "RestModifierMaster", "ModifierName", "ModifierID")
+                        MatchModifierName = ReturnFieldNameFromFR5(drow2("ModifierId"), "RestModifier", "ModifierId").Rows(0).Item("ModifierName").ToString
+                        ModifierId = ReturnFieldIdFromFR6(MatchModifierName, "RestModifierMaster", "ModifierName", "ModifierID")
                     End If
 
                     ForcedQuestionId1 = 0
                     If ReturnFieldNameFromFR5(drow2("ForcedQuestion1ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows.Count > 0 Then
-                        MatchForcedQuestionId1 = ReturnFieldNameFromFR5(drow2("ForcedQuestion1ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows(0).Item("ForcedQuestionName").ToString
-                        ForcedQuestionId1 = ReturnFieldIdFromFR6(MatchForcedQuestionId1, "ForcedQuestionMaster", "ForcedQuestionName", "ForcedQuestionID")
+                        MatchForcedQuestionName1 = ReturnFieldNameFromFR5(drow2("ForcedQuestion1ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows(0).Item("ForcedQuestionName").ToString
+                        ForcedQuestionId1 = ReturnFieldIdFromFR6(MatchForcedQuestionName1, "ForcedQuestionMaster", "ForcedQuestionName", "ForcedQuestionID")
                     End If
 
                     ForcedQuestionId2 = 0
                     If ReturnFieldNameFromFR5(drow2("ForcedQuestion2ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows.Count > 0 Then
-                        MatchForcedQuestionId2 = ReturnFieldNameFromFR5(drow2("ForcedQuestion2ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows(0).Item("ForcedQuestionName").ToString
-                        ForcedQuestionId2 = ReturnFieldIdFromFR6(MatchForcedQuestionId2, "ForcedQuestionMaster", "ForcedQuestionName", "ForcedQuestionID")
+                        MatchForcedQuestionName2 = ReturnFieldNameFromFR5(drow2("ForcedQuestion2ID"), "RestForcedQuestionMaster", "ForcedQuestionID").Rows(0).Item("ForcedQuestionName").ToString
+                        ForcedQuestionId2 = ReturnFieldIdFromFR6(MatchForcedQuestionName2, "ForcedQuestionMaster", "ForcedQuestionName", "ForcedQuestionID")
                     End If
 
                     FR6Conn.Open()
@@ -309,7 +309,7 @@ Partial Public Class frmTransfer
 
             Dim intError As Integer
             Dim drow As DataRow
-            Dim RecipeProductName, MatchProductID, NewRecipeProductId, NewProductId As String
+            Dim RecipeProductName, MatchProductName, NewRecipeProductId, NewProductId As String
             ProcRow = 11
             ProcCount = 0
             intError = 0
@@ -330,8 +330,8 @@ Partial Public Class frmTransfer
                 ' keeping the previous row's.
                 NewProductId = ""
                 If ReturnFieldNameFromFR5(drow("ProductId"), "ProductMaster", "ProductId").Rows.Count > 0 Then
-                    MatchProductID = ReturnFieldNameFromFR5(drow("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
-                    NewProductId = ReturnFieldIdFromFR6(MatchProductID, "ProductMaster", "ProductName", "ProductID")
+                    MatchProductName = ReturnFieldNameFromFR5(drow("ProductId"), "ProductMaster", "ProductId").Rows(0).Item("ProductDescription").ToString
+                    NewProductId = ReturnFieldIdFromFR6(MatchProductName, "ProductMaster", "ProductName", "ProductID")
                 End If
 
                 NewRecipeProductId = ""

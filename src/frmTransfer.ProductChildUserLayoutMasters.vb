@@ -8,7 +8,7 @@ Partial Public Class frmTransfer
 
    
     Private Function TransferProductChildMaster() As Boolean
-        Dim s, x, ProductId, ChildId, ProductChildId, MatrixDesc, ProductDesc, ProductTypeDesc, AccountDesc, WarehouseDesc, LocationCode, MatrixListId1, MatrixListId2 As String
+        Dim s, sSelect, ProductId, ChildId, ProductChildId, MatrixDesc, ProductDesc, ProductTypeDesc, AccountDesc, WarehouseDesc, LocationCode, MatrixListId1, MatrixListId2 As String
         Dim MatrixId, AccountId As Integer
         Dim rowerror As Integer
         Dim ProductRetailPrice, Markup, Margin, Discount, PurchasePrice, MinusPercentage, PlusPercentage As Double
@@ -31,13 +31,13 @@ Partial Public Class frmTransfer
             Dim PurchaseCost As Double, SalePrice As Double
 
             s = "" : rowerror = 0
-            x = ""
+            sSelect = ""
 
             If MigrationMode = Migration.No Then
                 ' In mode 0 only variants that appear in purchases, purchase orders or production
                 ' within GblDateRange are moved. The match is on ProductID and ChildID joined into
                 ' one string.
-                x = " INNER JOIN " & _
+                sSelect = " INNER JOIN " & _
                         " (SELECT DISTINCT ProductID, ChildID FROM (" & _
                         "SELECT D.ProductID, D.ChildID " & _
                         "FROM PurchaseHeader AS H INNER JOIN PurchaseDetail AS D ON H.SerialNumber = D.SerialNumber " & _
@@ -54,13 +54,13 @@ Partial Public Class frmTransfer
 
             ' The lookups below match the target by name. The descriptions are taken from the
             ' joined source masters, not from their IDs.
-            x = "SELECT distinct pc.*,mm.MatrixDescription,pm.ProductDescription,ptm.ProducttypeName,am.[Name], wm.WarehouseName FROM ProductChild pc " & x & "LEFT JOIN ProductMaster pm ON pc.ProductID = pm.ProductID " & _
+            sSelect = "SELECT distinct pc.*,mm.MatrixDescription,pm.ProductDescription,ptm.ProducttypeName,am.[Name], wm.WarehouseName FROM ProductChild pc " & sSelect & "LEFT JOIN ProductMaster pm ON pc.ProductID = pm.ProductID " & _
            "LEFT JOIN ProductTypeMaster ptm ON pc.ProductTypeID=ptm.ProductTypeID " & _
            "LEFT JOIN AccountMaster am ON pc.AccountID=am.AccountCode " & _
            "LEFT JOIN WarehouseMaster wm ON pc.WarehouseID=wm.WarehouseID " & _
            "LEFT JOIN MatrixMaster mm ON pc.MatrixID=mm.Id"
 
-            ds(0) = clsDataAccess.ExecuteDataSet(x, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet(sSelect, FR5Conn)
             I = 1
             For Each dr As DataRow In ds(0).Tables(0).Rows
                 ChildId = dr("childid").ToString
@@ -316,7 +316,7 @@ Partial Public Class frmTransfer
 
     Private Function TransferForcedQuestionMaster() As Boolean
         'This procedure will transfer all the forced questions and its associated items.
-        Dim s, ForcedQuestionDesc(), ForcedQuestionMasterDesc As String
+        Dim s, Answers(), ForcedQuestionMasterDesc As String
         Dim EnforceAnswer, NoOfChoices As Integer
 
         Try
@@ -340,11 +340,11 @@ Partial Public Class frmTransfer
             ' Five answer slots match Answer1 to Answer5. Each is reset to a single space for
             ' every question, so unused slots are stored as " ". Child products after the fifth
             ' have no slot and are not stored.
-            ReDim ForcedQuestionDesc(4)
+            ReDim Answers(4)
 
             For Each dr As DataRow In ds(0).Tables(0).Rows
 
-                ForcedQuestionDesc(0) = " " : ForcedQuestionDesc(1) = " " : ForcedQuestionDesc(2) = " " : ForcedQuestionDesc(3) = " " : ForcedQuestionDesc(4) = " "
+                Answers(0) = " " : Answers(1) = " " : Answers(2) = " " : Answers(3) = " " : Answers(4) = " "
                 s = "SELECT rfq.ForcedQuestionID,rfq.ForcedQuestionName,rfq.EnforceAnAnswer,rfq.NumberOfChoices,rfqc.ProductID " & _
                     "FROM RestForcedQuestionMaster rfq LEFT JOIN RestForcedQuestionChild rfqc ON rfq.ForcedQuestionID=rfqc.ForcedQuestionID " & _
                     "where rfq.ForcedQuestionID=" & dr(0) & ""
@@ -364,13 +364,13 @@ Partial Public Class frmTransfer
 
                     ' Through the LEFT JOIN, a question with no child rows yields one row whose
                     ' empty ProductID goes into slot 0.
-                    If I <= 5 Then ForcedQuestionDesc(I - 1) = dr1("ProductID").ToString
+                    If I <= 5 Then Answers(I - 1) = dr1("ProductID").ToString
 
                     ProcRow = 5
                     fgFR6m3(5, 1) = I : I = I + 1
                 Next
 
-                clsDataAccess.InsTableData("insert into ForcedQuestionMaster(ForcedQuestionName,EnforceAnswer,NoOfChoice,Answer1,Answer2,Answer3,Answer4,Answer5) values('" & Replace(ForcedQuestionMasterDesc, "'", "''") & "'," & EnforceAnswer & "," & NoOfChoices & ",'" & Replace(ForcedQuestionDesc(0), "'", "''") & "','" & Replace(ForcedQuestionDesc(1), "'", "''") & "','" & Replace(ForcedQuestionDesc(2), "'", "''") & "','" & Replace(ForcedQuestionDesc(3), "'", "''") & "','" & Replace(ForcedQuestionDesc(4), "'", "''") & "')")
+                clsDataAccess.InsTableData("insert into ForcedQuestionMaster(ForcedQuestionName,EnforceAnswer,NoOfChoice,Answer1,Answer2,Answer3,Answer4,Answer5) values('" & Replace(ForcedQuestionMasterDesc, "'", "''") & "'," & EnforceAnswer & "," & NoOfChoices & ",'" & Replace(Answers(0), "'", "''") & "','" & Replace(Answers(1), "'", "''") & "','" & Replace(Answers(2), "'", "''") & "','" & Replace(Answers(3), "'", "''") & "','" & Replace(Answers(4), "'", "''") & "')")
 
                 ds(1) = Nothing
             Next
