@@ -20,14 +20,14 @@ Partial Public Class frmTransfer
     ''' Codes are 1 for green, 2 for red and 3 for loading. Any other value leaves the current
     ''' image.
     ''' </summary>
-    Public Sub ChangeImageToRow(ByRef fgGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByVal Row As Integer, ByVal success As Integer)
+    Public Sub ChangeImageToRow(ByRef fgGrid As C1.Win.C1FlexGrid.C1FlexGrid, ByVal Row As Integer, ByVal ImageId As Integer)
 
 
-        If success = 1 Then
+        If ImageId = 1 Then
             fgGrid.SetCellImage(Row, 2, My.Resources.Green)
-        ElseIf success = 2 Then
+        ElseIf ImageId = 2 Then
             fgGrid.SetCellImage(Row, 2, My.Resources.Red)
-        ElseIf success = 3 Then
+        ElseIf ImageId = 3 Then
             fgGrid.SetCellImage(Row, 2, My.Resources.loading)
         End If
 
