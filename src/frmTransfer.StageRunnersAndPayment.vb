@@ -219,7 +219,7 @@ Partial Public Class frmTransfer
         End If
         Sleep(2000)
 
-        rValue = TransferStateMaster()
+        rValue = TransferCityMaster()
         If rValue = True Then
             Me.gblImageId = 1
         Else
@@ -460,7 +460,7 @@ Partial Public Class frmTransfer
         Sleep(2000)
 
 
-        rValue = TransferProc30()
+        rValue = TransferForcedQuestionChildMaster()
         If rValue = True Then
             Me.gblImageId = 1
         Else
@@ -478,7 +478,7 @@ Partial Public Class frmTransfer
         End If
         Sleep(2000)
 
-        rValue = TransferProc32()
+        rValue = TransferLayoutChildMaster()
         If rValue = True Then
             Me.gblImageId = 1
         Else

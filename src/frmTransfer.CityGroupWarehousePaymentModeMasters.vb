@@ -13,7 +13,7 @@ Partial Public Class frmTransfer
 
 #End Region
 
-    Private Function TransferStateMaster() As Boolean
+    Private Function TransferCityMaster() As Boolean
         Try
             ' Close is a no-op on a closed SqlConnection, so Close then Open always leaves a
             ' freshly opened connection, whatever state an earlier step left it in.
@@ -30,7 +30,7 @@ Partial Public Class frmTransfer
 
             ' With MigrationMode 0 the progress fields are still reset, but the step reports
             ' success without reading or writing either database.
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -74,7 +74,7 @@ Partial Public Class frmTransfer
     Private Function TransferGroupMaster() As Boolean
         Dim ParentGroupID As String
         Dim ParentGroupDescription As String
-        Dim GroupDescription As String
+        Dim ExistingGroupID As String
         Try
             FR5Conn.Close()
             FR5Conn.Open()
@@ -86,7 +86,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             Me.ProcRow = 10
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -116,11 +116,11 @@ Partial Public Class frmTransfer
                 End If
                 ' This holds the target ID of a group with the same name. A value above 0 means
                 ' the group already exists; it is skipped and not counted.
-                GroupDescription = ReturnFieldIdFromFR6(dsRow("GroupDescription").ToString, "GroupMaster", "GroupName", "GroupID")
+                ExistingGroupID = ReturnFieldIdFromFR6(dsRow("GroupDescription").ToString, "GroupMaster", "GroupName", "GroupID")
 
                 FR5Conn.Open()
                 FR6Conn.Open()
-                If GroupDescription > 0 Then
+                If ExistingGroupID > 0 Then
                 Else
                     Try
                         clsDataAccess.InsTableData("insert into GroupMaster(GroupName,ParentGroupID,GroupTypeID) values('" & dsRow("GroupDescription").ToString.Replace("'", "''") & "'," & ParentGroupID & "," & dsRow("GroupType") & ")")
@@ -142,8 +142,7 @@ Partial Public Class frmTransfer
 
             ' This runs after all inserts. Every non-fixed group whose parent ID is 4 or lower
             ' becomes its own parent, which includes rows that fell back to a type code above.
-            Dim strSql As String = "update GroupMaster set ParentGroupID=GroupID where ParentGroupID<=4 and isFixed=0"
-            clsDataAccess.ExecuteDataSet(strSql, FR6Conn)
+            clsDataAccess.ExecuteDataSet("update GroupMaster set ParentGroupID=GroupID where ParentGroupID<=4 and isFixed=0", FR6Conn)
 
             ds(0) = Nothing
 
@@ -173,7 +172,7 @@ Partial Public Class frmTransfer
             gblImageId = 0
             Me.ProcRow = 11
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -275,7 +274,7 @@ Partial Public Class frmTransfer
             gblImageId = 0
             Me.ProcRow = 2
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
 
@@ -305,10 +304,10 @@ Partial Public Class frmTransfer
                     Try
                         ' "SO Adjust" is written with type SalesOrderAdjust and account 9. Every
                         ' other mode gets type 1 and the resolved account.
-                        clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & DSROW("ModeOfPaymentName").ToString.Replace("'", "''") & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, 1) & "," & "" & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
+                        clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & DSROW("ModeOfPaymentName").ToString.Replace("'", "''") & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, MopType.Cash) & "," & "" & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
                     Catch Ex As Exception
                         If Ex.Message.ToLower.Contains("unique") And Ex.Message.Contains("duplicate key") Then
-                            clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & RandomNumber() & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, 1) & "," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
+                            clsDataAccess.InsTableData("insert into ModeOfPayment(MopName,MopTypeId,AccountId,CustomerInfo,DocumentNumber,BankName,CRMPoints) values('" & RandomNumber() & "'," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", MopType.SalesOrderAdjust, MopType.Cash) & "," & IIf(DSROW("ModeOfPaymentName").ToString = "SO Adjust", 9, AccountID) & "," & DSROW("isCustomerInfoReq") & "," & DSROW("isDocNoReq") & "," & DSROW("IsBankNameReq") & "," & DSROW("CRMPoints") & ")")
                             CreateLog("TransferAccountMaster --  MopName Change to " & UserNumber)
                         Else
                             CreateLog("TransferAccountMaster -- " & Ex.Message)
@@ -344,7 +343,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             Me.ProcRow = 3
             Me.ProcCount = 0
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 Return True
             End If
             ds(0) = clsDataAccess.ExecuteDataSet("select * from ModeOfPaymentChild ", FR5Conn)
