@@ -12,7 +12,7 @@ Partial Public Class frmTransfer
 
 #Region "Tranfer Accounts Transaction Data"
 
-    Private Function TransferProc36Old() As Boolean
+    Private Function TransferAccountsTransactionWithoutLocations() As Boolean
         Dim ContraCode, AccountID, CostCentreCode, ChqNo As String
         Dim fixStep As Double
         Dim strVoucherID As Integer

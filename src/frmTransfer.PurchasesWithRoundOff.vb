@@ -11,7 +11,7 @@ Partial Public Class frmTransfer
     ''' row per source line, then posts them to accounts. Returns True only when no row set isError;
     ''' an exception outside the per-row handling returns False.
     ''' </summary>
-    Private Function TransferProc3Old8() As Boolean
+    Private Function TransferPurchaseTransactionWithRoundOff() As Boolean
 
         Dim ErrorPurchaseSrlNo As Double
         Dim OLDPLNBLSTRNS As Double
