@@ -14,13 +14,13 @@ Partial Public Class frmTransfer
 
     Private Function TransferAccountsTransactionWithoutLocations() As Boolean
         Dim ContraCode, AccountID, CostCentreCode, ChqNo As String
-        Dim fixStep As Double
-        Dim strVoucherID As Integer
+        Dim PreviousSerial As Double
+        Dim intRefType As Integer
         Dim StrVoucherIDNo, VchType As String
         Dim rno As Integer
         Dim Flag As Integer
-        Dim Str As String
-        Dim intTempFlag As Integer
+        Dim strSQL As String
+        Dim intMasterFound As Integer
         Dim strVoucherYMD As String
         Try
 
@@ -44,8 +44,8 @@ Partial Public Class frmTransfer
             StrVoucherIDNo = 1
             CostCentreCode = 1
             Flag = 0
-            strVoucherID = 0
-            fixStep = 0
+            intRefType = 0
+            PreviousSerial = 0
             rno = 1
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT T.SerialNumber, Isnull(T.VoucherDate,'') as VoucherDate, T.VoucherNumber, (CASE WHEN V6.VoucherID = 3 OR V6.VoucherID = 4 THEN 5 ELSE V6.VoucherID END) AS VoucherID,IsNull(T.Narration,'') as Narration FROM TransactionMaster AS T " & ReturnQueryString("VoucherMaster", "T", "V", "V6", "") & " WHERE T.TempID = -1 and T.VoucherID not in (3,4,10,11) AND T.VoucherDate " & Module1.GblDateRange & " Order By T.SerialNumber", FR5Conn)
             For Each row As DataRow In ds(0).Tables(0).Rows
@@ -81,9 +81,9 @@ Partial Public Class frmTransfer
 
             ds(0) = Nothing
             rno = 1
-            Str = ""
+            strSQL = ""
 
-            Str = "SELECT TC.SerialNumber, TC.SerialNo, TC.ToBy, isNull(A6.AccountID,1) as AccountCode, IsNull(CC6.CostCenterID,1) as CostCentreCode, isNull(C6.AccountID,1) as ContraCode, TC.DebitAmount,TC.CreditAmount,IsNull(TC.ReconciliationDate,'') as ReconciliationDate " & _
+            strSQL = "SELECT TC.SerialNumber, TC.SerialNo, TC.ToBy, isNull(A6.AccountID,1) as AccountCode, IsNull(CC6.CostCenterID,1) as CostCentreCode, isNull(C6.AccountID,1) as ContraCode, TC.DebitAmount,TC.CreditAmount,IsNull(TC.ReconciliationDate,'') as ReconciliationDate " & _
                                          "FROM TransactionChild TC " & _
                                             "INNER JOIN TransactionMaster TM ON TM.SerialNumber=TC.MasterSno " & _
                                             ReturnQueryString("AccountMaster", "TC", "C", "C6", "ContraCode") & _
@@ -91,7 +91,7 @@ Partial Public Class frmTransfer
                                             ReturnQueryString("CostCentre", "TC", "CC", "CC6", "CostCentreCode") & _
                                             " WHERE TC.TempID = -1 and TM.TempID<>1  and TM.VoucherID not in (3,4,10,11) AND TM.VoucherDate " & _
                                             Module1.GblDateRange & " ORDER BY TC.SerialNumber"
-            ds(0) = clsDataAccess.ExecuteDataSet(Str, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet(strSQL, FR5Conn)
 
             For Each row As DataRow In ds(0).Tables(0).Rows
                 FR5Conn.Close()
@@ -107,11 +107,11 @@ Partial Public Class frmTransfer
                     CreateLog("TransferAccountsTransaction -- Unable To Insert Data Into TransactionChild because AccountID or ContraID is not Specify where Serial Number : " & row("SerialNumber").ToString)
                 Else
                     Try
-                        If Module1.MigrationMode = 0 Then
-                            If fixStep <> CDbl(row("SerialNumber").ToString + ".0001") Then
+                        If Module1.MigrationMode = Migration.No Then
+                            If PreviousSerial <> CDbl(row("SerialNumber").ToString + ".0001") Then
                                 clsDataAccess.InsTableData("Delete from TransactionChild where SerialNumber=" + row("SerialNumber").ToString + ".0001")
                             End If
-                            fixStep = CDbl(row("SerialNumber").ToString + ".0001")
+                            PreviousSerial = CDbl(row("SerialNumber").ToString + ".0001")
                         End If
                         clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & row("SerialNumber").ToString + ".0001" & "'," & IIf(row("ToBy") = 1, 43, 42) & "," & "" & AccountID & "," & CostCentreCode & ", " & ContraCode & "," & Convert.ToString(row("DebitAmount"), Globalization.CultureInfo.InvariantCulture) & "," & Convert.ToString(row("CreditAmount"), Globalization.CultureInfo.InvariantCulture) & ",'" & CStr(row("ReconciliationDate")).Replace("'", "''") & "')")
                         StrVoucherIDNo += 1
@@ -123,12 +123,12 @@ Partial Public Class frmTransfer
                     End Try
                 End If
             Next
-            fixStep = 0
+            PreviousSerial = 0
             ds(0) = Nothing
             rno = 1
             ChqNo = ""
             AccountID = 1
-            intTempFlag = 1
+            intMasterFound = 1
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT Rc.SerialNo, Rc.RefType, isNull(Rc.RefName,'') as RefName, IsNull(Rc.RefDate,'') as RefDate, Rc.MasterVNo, isNull(A6.AccountID,0) as AccountCode, Rc.ToBy, Rc.DrAmt, Rc.CrAmt" & _
                                                  " FROM RefChild RC" & _
                                                     " INNER JOIN TransactionMaster TM ON TM.SerialNumber=RC.MasterVno " & _
@@ -141,38 +141,38 @@ Partial Public Class frmTransfer
                 AccountID = row("AccountCode")
 
                 If ReturnFieldNameFromFR5(row("MAsterVNo"), "TransactionMaster", "SerialNumber").Rows.Count > 0 Then
-                    intTempFlag = 1
+                    intMasterFound = 1
                 Else
-                    intTempFlag = 0
+                    intMasterFound = 0
                 End If
 
                 FR5Conn.Open()
                 FR6Conn.Open()
 
                 If row("RefType") = 1 Then
-                    strVoucherID = 44
+                    intRefType = RefType.Advance
                 ElseIf row("RefType") = 2 Then
-                    strVoucherID = 45
+                    intRefType = RefType.AgainstRef
                 ElseIf row("RefType") = 3 Then
-                    strVoucherID = 46
+                    intRefType = RefType.NewRef
                 ElseIf row("RefType") = 4 Then
-                    strVoucherID = 47
+                    intRefType = RefType.OnAccount
                 Else
-                    strVoucherID = 0
+                    intRefType = 0
                 End If
 
                 If CDbl(AccountID) = -1 Then
                     CreateLog("TransferAccountsTransaction -- Unable To Insert Data Into RefMaster because AccountID is not Specify where  Serial Number : " & row("SerialNo").ToString)
                 Else
                     Try
-                        If intTempFlag = 1 Then
-                            If Module1.MigrationMode = 0 Then
-                                If fixStep <> CDbl(row("MAsterVNo").ToString + ".0001") Then
+                        If intMasterFound = 1 Then
+                            If Module1.MigrationMode = Migration.No Then
+                                If PreviousSerial <> CDbl(row("MAsterVNo").ToString + ".0001") Then
                                     clsDataAccess.InsTableData("Delete from RefMaster where SerialNumber=" + CStr(CDbl(row("MAsterVNo").ToString + ".0001")) + "")
                                 End If
-                                fixStep = CDbl(row("MAsterVNo").ToString + ".0001")
+                                PreviousSerial = CDbl(row("MAsterVNo").ToString + ".0001")
                             End If
-                            clsDataAccess.InsTableData("insert into RefMaster(SerialNumber, AccountID, ToBy,RefType, RefName, RefDate, DebitAmount, CreditAmount)values('" & row("MAsterVNo").ToString + ".0001" & "'," & AccountID & "," & IIf(row("ToBy") = 1, 43, 42) & "," & strVoucherID & "," & "'" & row("RefName").ToString.Replace("'", "''") & "','" & row("RefDate").ToString.Replace("'", "''") & "'," & row("DrAmt") & "," & row("CrAmt") & ")")
+                            clsDataAccess.InsTableData("insert into RefMaster(SerialNumber, AccountID, ToBy,RefType, RefName, RefDate, DebitAmount, CreditAmount)values('" & row("MAsterVNo").ToString + ".0001" & "'," & AccountID & "," & IIf(row("ToBy") = 1, 43, 42) & "," & intRefType & "," & "'" & row("RefName").ToString.Replace("'", "''") & "','" & row("RefDate").ToString.Replace("'", "''") & "'," & row("DrAmt") & "," & row("CrAmt") & ")")
                         End If
                         StrVoucherIDNo += 1
                         ProcRow = 3
