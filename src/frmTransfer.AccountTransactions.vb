@@ -36,7 +36,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
             ' In this mode a failed account check ends the transfer before any row moves. The flag
             ' is set, True is returned and ShrinkDB is skipped.
-            If MigrationMode = 0 Then
+            If MigrationMode = Migration.No Then
                 If CheckAccountsData() = False Then
                     isCheckAccountAtPartialMigration = True
                     Return True
@@ -57,18 +57,18 @@ Partial Public Class frmTransfer
             ' under these masters.
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT T.SerialNumber, Isnull(T.VoucherDate,'') as VoucherDate, T.VoucherNumber, (CASE WHEN V6.VoucherID = 3 OR V6.VoucherID = 4 THEN 5 ELSE V6.VoucherID END) AS VoucherID,IsNull(T.Narration,'') as Narration " & _
                                      "FROM TransactionMaster AS T " & ReturnQueryString("VoucherMaster", "T", "V", "V6", "") & " WHERE T.TempID = -1 and T.VoucherID not in (3,4,10,11) AND T.CompanyCode='0001' AND T.VoucherDate " & GblDateRange & " Order By T.SerialNumber", FR5Conn)
-            For Each dstTsHId As DataRow In ds(0).Tables(0).Rows
+            For Each dstTransMaster As DataRow In ds(0).Tables(0).Rows
                 FR5Conn.Close()
                 FR6Conn.Close()
-                VoucherID = dstTsHId("VoucherID")
+                VoucherID = dstTransMaster("VoucherID")
                 FR5Conn.Open()
                 FR6Conn.Open()
 
-                VchIdYMD = GetYMD(CDate(dstTsHId("VoucherDate").ToString), "Daily")
+                VchIdYMD = GetYMD(CDate(dstTransMaster("VoucherDate").ToString), "Daily")
                 Try
                     clsDataAccess.InsTableData("insert into TransactionMaster" & _
                                                "(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,CreateLocationID,LocationID,ModifyLocationID)" & _
-                                               "values('" & dstTsHId("SerialNumber").ToString & IIf(CurrentLocationID < 10, ".000", ".00") & CurrentLocationID & "','" & dstTsHId("VoucherDate").ToString & "'," & "'" & VchIdYMD & "'," & InsertSerialNo & ", " & VoucherID & ",'" & dstTsHId("Narration").ToString.Replace("'", "''") & "', " & CurrentLocationID & ", " & CurrentLocationID & ", " & CurrentLocationID & ")")
+                                               "values('" & dstTransMaster("SerialNumber").ToString & IIf(CurrentLocationID < 10, ".000", ".00") & CurrentLocationID & "','" & dstTransMaster("VoucherDate").ToString & "'," & "'" & VchIdYMD & "'," & InsertSerialNo & ", " & VoucherID & ",'" & dstTransMaster("Narration").ToString.Replace("'", "''") & "', " & CurrentLocationID & ", " & CurrentLocationID & ", " & CurrentLocationID & ")")
 
                     ' This counter feeds VchNumber. A master that went through the duplicate retry
                     ' does not advance it.
@@ -86,15 +86,15 @@ Partial Public Class frmTransfer
                         Try
                             clsDataAccess.InsTableData("insert into TransactionMaster" & _
                                                        "(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,CreateLocationID,LocationID,ModifyLocationID)" & _
-                                                       "values('" & dstTsHId("SerialNumber").ToString & IIf(CurrentLocationID < 10, ".000", ".00") & CurrentLocationID & "','" & dstTsHId("VoucherDate").ToString & "'," & "'" & RandomNumber() & "'," & InsertSerialNo & ", " & VoucherID & ",'" & dstTsHId("Narration").ToString.Replace("'", "''") & "', " & CurrentLocationID & ", " & CurrentLocationID & ", " & CurrentLocationID & ")")
+                                                       "values('" & dstTransMaster("SerialNumber").ToString & IIf(CurrentLocationID < 10, ".000", ".00") & CurrentLocationID & "','" & dstTransMaster("VoucherDate").ToString & "'," & "'" & RandomNumber() & "'," & InsertSerialNo & ", " & VoucherID & ",'" & dstTransMaster("Narration").ToString.Replace("'", "''") & "', " & CurrentLocationID & ", " & CurrentLocationID & ", " & CurrentLocationID & ")")
 
                             CreateLog("TransferAccountsTransaction --  TransactionMaster Change to " & UserNumber)
                         Catch ex1 As Exception
-                            CreateLog("TransferAccountsTransaction --  " & ex1.Message & "TransactionMaster Serial Number : " & dstTsHId("SerialNumber").ToString)
+                            CreateLog("TransferAccountsTransaction --  " & ex1.Message & "TransactionMaster Serial Number : " & dstTransMaster("SerialNumber").ToString)
                             k = 1
                         End Try
                     Else
-                        CreateLog("TransferAccountsTransaction --  " & ex.Message & "TransactionMaster Serial Number : " & dstTsHId("SerialNumber").ToString)
+                        CreateLog("TransferAccountsTransaction --  " & ex.Message & "TransactionMaster Serial Number : " & dstTransMaster("SerialNumber").ToString)
                         ' Any other master failure marks the run as failed but the loop continues.
                         k = 1
                     End If
@@ -167,13 +167,13 @@ Partial Public Class frmTransfer
                 FR6Conn.Open()
                 ' RefType 1 to 4 maps to 44 to 47, and any other value maps to 0.
                 If dstRefChild("RefType") = 1 Then
-                    ReceiptType = 44
+                    ReceiptType = Module1.RefType.Advance
                 ElseIf dstRefChild("RefType") = 2 Then
-                    ReceiptType = 45
+                    ReceiptType = Module1.RefType.AgainstRef
                 ElseIf dstRefChild("RefType") = 3 Then
-                    ReceiptType = 46
+                    ReceiptType = Module1.RefType.NewRef
                 ElseIf dstRefChild("RefType") = 4 Then
-                    ReceiptType = 47
+                    ReceiptType = Module1.RefType.OnAccount
                 Else
                     ReceiptType = 0
                 End If
