@@ -31,22 +31,22 @@ Partial Public Class frmTransfer
     ''' </summary>
     Private Function TransferPurchaseOrderTransaction() As Boolean
         Dim StrSql, strFR5Cmd, strFR5MchCntQuery As String
-        Dim dblVNo, dblSNoPre As Double
-        Dim dblSNo As Long
+        Dim dblFailedSerial, dblPrevSerial As Double
+        Dim lngHeaderCount As Long
 
-        Dim lngtCode, lngTrCode, lngtransId As Integer
-        Dim lngJM01 As String
-        Dim dblVchnum As String
-        Dim StrMemoId As String, StrnewMemoId, StrnewMemoId1 As String
+        Dim intSupplierID, intOperatorID, intAccountID As Integer
+        Dim strWarehouseID As String
+        Dim strAccountSerialNumber As String
+        Dim strVchPrefix As String, strVchYMD, strVchNumber As String
         Dim strDueDate As String
-        Dim intMchnueEntry As Integer
-        Dim StrVchprefix, strVchNo As String
-        Dim lngtaxCode, lngTtaxCode1, lngTtaxCode2, lngTtaxCode3, lngTtaxcode4 As Integer
-        Dim Txt As String
-        Dim intMchnue, intIncludeInRate, intCode As Integer
-        Dim StrFRCmd8T, StrFRcmd6T, DisAmt, conAmt, RowAmt, ManualTaxCalc As String
+        Dim intOpeningNo As Integer
+        Dim strProductID, strChildID As String
+        Dim intTaxID, intTaxID1, intTaxID2, intTaxID3, intTaxID4 As Integer
+        Dim strRoundOffSQL As String
+        Dim intIsOpening, intIncludeInRate, intErrorFlag As Integer
+        Dim strCompanyQuery, StrFRcmd6T, DisAmt, conAmt, RowAmt, ManualTaxCalc As String
         Dim strLocationDetail, strLocName, strLocCode, strLocationCode As String
-        Dim lngLocCode As String
+        Dim strLocationID As String
         Try
             ' Each connection is closed before it is opened, so this works whether or not it was
             ' left open by an earlier step.
@@ -62,12 +62,12 @@ Partial Public Class frmTransfer
             ProcCount = 0
             ProcRow = 6
             ProcCount = 0
-            dblSNo = 1
-            intCode = 0
+            lngHeaderCount = 1
+            intErrorFlag = 0
 
-            StrFRCmd8T = "SELECT CompanyName,UseMultiLocation FROM Companymaster "
+            strCompanyQuery = "SELECT CompanyName,UseMultiLocation FROM Companymaster "
 
-            ds(0) = clsDataAccess.ExecuteDataSet(StrFRCmd8T, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet(strCompanyQuery, FR5Conn)
             I = 1
 
             ' Only the last Companymaster row counts. A null UseMultiLocation is treated as 0,
@@ -127,20 +127,20 @@ Partial Public Class frmTransfer
                     & " ORDER BY PH.SerialNumber,PD.ProductID"
 
             ds(0) = clsDataAccess.ExecuteDataSet(strFR5Cmd, FR5Conn)
-            lngtCode = 1
-            lngtransId = 4
-            lngTrCode = 1
-            dblVchnum = 0.0001
-            lngtaxCode = 1
-            lngTtaxCode1 = 1
-            lngTtaxCode2 = 1
-            lngTtaxCode3 = 1
-            lngTtaxcode4 = 1
-            intMchnueEntry = 1
-            intMchnue = 0
+            intSupplierID = 1
+            intAccountID = 4
+            intOperatorID = 1
+            strAccountSerialNumber = 0.0001
+            intTaxID = 1
+            intTaxID1 = 1
+            intTaxID2 = 1
+            intTaxID3 = 1
+            intTaxID4 = 1
+            intOpeningNo = 1
+            intIsOpening = 0
             intIncludeInRate = 0
-            lngLocCode = 1
-            lngJM01 = 1
+            strLocationID = 1
+            strWarehouseID = 1
             strLocCode = 1
             I = 1
 
@@ -153,8 +153,8 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
 
                 If IsMultiLocation = True Then
-                    lngJM01 = 1
-                    lngLocCode = rowTransfer.Item("LocationID6")
+                    strWarehouseID = 1
+                    strLocationID = rowTransfer.Item("LocationID6")
                     strLocCode = 1
                     ' SerialNumber must contain a "." because the part after it is the warehouse
                     ' key. Without one, Split(".")(1) throws, the outer handler catches it, and
@@ -170,8 +170,8 @@ Partial Public Class frmTransfer
                         End If
                     End If
                     ' A -1 id is replaced by the default location 1.
-                    If lngLocCode = -1 Then
-                        lngLocCode = 1
+                    If strLocationID = -1 Then
+                        strLocationID = 1
                     End If
                     If strLocCode = -1 Then
                         strLocCode = 1
@@ -179,15 +179,15 @@ Partial Public Class frmTransfer
                 Else
                     ' In single-location mode the FR6 warehouse id is written on each detail line.
                     ' In multi-location mode that column is 1 and the location goes on the header.
-                    lngJM01 = rowTransfer.Item("WarehouseID6")
+                    strWarehouseID = rowTransfer.Item("WarehouseID6")
                 End If
 
 
-                lngtCode = rowTransfer.Item("SupplierCode")
-                lngtransId = rowTransfer.Item("AccountCode")
-                lngTrCode = rowTransfer.Item("OperatorCode").ToString
-                StrVchprefix = rowTransfer.Item("ProductId")
-                strVchNo = rowTransfer.Item("ChildID").ToString
+                intSupplierID = rowTransfer.Item("SupplierCode")
+                intAccountID = rowTransfer.Item("AccountCode")
+                intOperatorID = rowTransfer.Item("OperatorCode").ToString
+                strProductID = rowTransfer.Item("ProductId")
+                strChildID = rowTransfer.Item("ChildID").ToString
                 ' A negative TaxRate marks the tax as included in the rate. The detail insert
                 ' writes the absolute value of the rate.
                 If rowTransfer.Item("TaxRate") < 0 Then
@@ -199,62 +199,62 @@ Partial Public Class frmTransfer
                 ' OPENING memos are numbered 1, 2, 3… in the order they are met, have no prefix,
                 ' and are saved with isOpening = 1.
                 If rowTransfer.Item("MemoID").ToString = "OPENING" Then
-                    StrnewMemoId1 = CStr(intMchnueEntry)
-                    StrMemoId = "OPENING"
-                    StrnewMemoId = ""
-                    intMchnueEntry = intMchnueEntry + 1
-                    intMchnue = 1
+                    strVchNumber = CStr(intOpeningNo)
+                    strVchPrefix = "OPENING"
+                    strVchYMD = ""
+                    intOpeningNo = intOpeningNo + 1
+                    intIsOpening = 1
                 Else
-                    intMchnue = 0
+                    intIsOpening = 0
                     ' The last "/" segment is the voucher number. With four segments, e.g.
                     ' "A/B/C/12", the prefix is "A/B" and VchIDYMD comes from the memo date.
                     ' Otherwise everything before the last "/" is the prefix, e.g. "PO/45" gives
                     ' prefix "PO" and number 45.
                     If InStr(rowTransfer.Item("MemoID"), "/") > 0 Then
-                        Dim strType() As String = rowTransfer.Item("MemoID").ToString.Split("/")
-                        StrnewMemoId1 = strType(UBound(strType))
-                        If UBound(strType) = 3 Then
-                            StrMemoId = strType(0) & "/" & strType(1)
-                            StrnewMemoId = GetYMD(CDate(rowTransfer.Item("MemoDate").ToString), "Daily")
+                        Dim strMemoParts() As String = rowTransfer.Item("MemoID").ToString.Split("/")
+                        strVchNumber = strMemoParts(UBound(strMemoParts))
+                        If UBound(strMemoParts) = 3 Then
+                            strVchPrefix = strMemoParts(0) & "/" & strMemoParts(1)
+                            strVchYMD = GetYMD(CDate(rowTransfer.Item("MemoDate").ToString), "Daily")
                         Else
-                            StrMemoId = Mid(rowTransfer.Item("MemoID").ToString, 1, Len(rowTransfer.Item("MemoID").ToString) - Len(StrnewMemoId1) - 1)
-                            StrnewMemoId = ""
+                            strVchPrefix = Mid(rowTransfer.Item("MemoID").ToString, 1, Len(rowTransfer.Item("MemoID").ToString) - Len(strVchNumber) - 1)
+                            strVchYMD = ""
                         End If
 
                     Else
                         ' Without a "/", the whole MemoID is the number. It is inserted unquoted
                         ' into VchNumber, so it has to be numeric.
-                        StrnewMemoId1 = rowTransfer.Item("MemoID").ToString
-                        StrMemoId = ""
-                        StrnewMemoId = ""
+                        strVchNumber = rowTransfer.Item("MemoID").ToString
+                        strVchPrefix = ""
+                        strVchYMD = ""
                     End If
                 End If
 
                 ' An empty number, for example from a null MemoID, becomes number 1 under a random
                 ' VchIDYMD, and the change is logged.
-                If StrnewMemoId1 = "" Then
-                    StrnewMemoId = RandomNumber()
-                    StrnewMemoId1 = 1
+                If strVchNumber = "" Then
+                    strVchYMD = RandomNumber()
+                    strVchNumber = 1
                     CreateLog("TransferPurchaseOrderTransaction -- MemoID Converted to " & UserNumber & "/1  Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
                 End If
 
-                lngtaxCode = rowTransfer.Item("TaxID")
-                lngTtaxCode1 = rowTransfer.Item("TaxCode1")
-                lngTtaxCode2 = rowTransfer.Item("TaxCode2")
-                lngTtaxCode3 = rowTransfer.Item("TaxCode3")
-                lngTtaxcode4 = rowTransfer.Item("TaxCode4")
+                intTaxID = rowTransfer.Item("TaxID")
+                intTaxID1 = rowTransfer.Item("TaxCode1")
+                intTaxID2 = rowTransfer.Item("TaxCode2")
+                intTaxID3 = rowTransfer.Item("TaxCode3")
+                intTaxID4 = rowTransfer.Item("TaxCode4")
 
-                dblVchnum = rowTransfer.Item("VoucherNumber").ToString & ".0001"
+                strAccountSerialNumber = rowTransfer.Item("VoucherNumber").ToString & ".0001"
                 FR5Conn.Open()
                 FR6Conn.Open()
                 Try
-                    ' dblVNo holds the serial of the last failed order. The rest of that order's
+                    ' dblFailedSerial holds the serial of the last failed order. The rest of that order's
                     ' lines are skipped, and so is the round-off update for them.
-                    If dblVNo = rowTransfer.Item("SerialNumber") Then
+                    If dblFailedSerial = rowTransfer.Item("SerialNumber") Then
                         Continue For
                     End If
                     ' The header is written only on the first line of each order.
-                    If dblSNoPre <> rowTransfer.Item("SerialNumber") Then
+                    If dblPrevSerial <> rowTransfer.Item("SerialNumber") Then
                         Try
                             ' OtherDiscount is OtherDiscountAmount + BillDiscountAmount, e.g. 10 +
                             ' 5 = 15. OtherCharges is OtherCharges + PackingCharges. VoucherID is
@@ -267,18 +267,18 @@ Partial Public Class frmTransfer
                                                       " UserID,isOpening,Narration) " & _
                                                       " values(" & rowTransfer.Item("SerialNumber").ToString & _
                                                       ",'" & rowTransfer.Item("MemoDate").ToString & _
-                                                      "'," & "'" & Replace(StrMemoId, "'", "''") & "','" & StrnewMemoId & "'," & StrnewMemoId1 & _
-                                                      ", 11," & lngtCode & ",'" & Replace(Mid(rowTransfer.Item("BillNo").ToString, 1, 30), "'", "''") & _
+                                                      "'," & "'" & Replace(strVchPrefix, "'", "''") & "','" & strVchYMD & "'," & strVchNumber & _
+                                                      ", 11," & intSupplierID & ",'" & Replace(Mid(rowTransfer.Item("BillNo").ToString, 1, 30), "'", "''") & _
                                                       "'," & "'" & rowTransfer.Item("BillDate").ToString & "','" & rowTransfer.Item("DueDate").ToString & "'," & "" & _
                                                   Val(rowTransfer.Item("OtherDiscountAmount").ToString) + Val(rowTransfer.Item("BillDiscountAmount").ToString) & "," & _
                                                    Val(rowTransfer.Item("OtherCharges").ToString) + Val(rowTransfer.Item("PackingCharges").ToString) & "," & _
-                                                   "" & rowTransfer.Item("RoundOffAmount") & "," & "" & lngtransId & "," & _
-                                                   strLocCode & "," & IIf(IsMultiLocation = True, lngLocCode, 1) & "," & strLocCode & ",0," & _
-                                                   lngTrCode & "," & intMchnue & ",'Old MemoID: " & Replace(rowTransfer.Item("MemoID").ToString, "'", "''") & "')")
+                                                   "" & rowTransfer.Item("RoundOffAmount") & "," & "" & intAccountID & "," & _
+                                                   strLocCode & "," & IIf(IsMultiLocation = True, strLocationID, 1) & "," & strLocCode & ",0," & _
+                                                   intOperatorID & "," & intIsOpening & ",'Old MemoID: " & Replace(rowTransfer.Item("MemoID").ToString, "'", "''") & "')")
 
                             ProcRow = 4
-                            fgFR6T.Item(4, 1) = dblSNo
-                            dblSNo = dblSNo + 1
+                            fgFR6T.Item(4, 1) = lngHeaderCount
+                            lngHeaderCount = lngHeaderCount + 1
                         Catch ex As Exception
                             ' On a duplicate-key error the header is retried once with a random
                             ' VchIDYMD. Any other header error is logged, the order's lines are
@@ -293,22 +293,22 @@ Partial Public Class frmTransfer
                                                       " UserID,isOpening,Narration) " & _
                                                       " values(" & rowTransfer.Item("SerialNumber").ToString & _
                                                       ",'" & rowTransfer.Item("MemoDate").ToString & _
-                                                      "'," & "'" & Replace(StrMemoId, "'", "''") & "','" & RandomNumber() & "'," & StrnewMemoId1 & _
-                                                      ", 11," & lngtCode & ",'" & Replace(Mid(rowTransfer.Item("BillNo").ToString, 1, 30), "'", "''") & _
+                                                      "'," & "'" & Replace(strVchPrefix, "'", "''") & "','" & RandomNumber() & "'," & strVchNumber & _
+                                                      ", 11," & intSupplierID & ",'" & Replace(Mid(rowTransfer.Item("BillNo").ToString, 1, 30), "'", "''") & _
                                                       "'," & "'" & rowTransfer.Item("BillDate").ToString & "','" & rowTransfer.Item("DueDate").ToString & "'," & "" & _
                                                   Val(rowTransfer.Item("OtherDiscountAmount").ToString) + Val(rowTransfer.Item("BillDiscountAmount").ToString) & "," & _
                                                    Val(rowTransfer.Item("OtherCharges").ToString) + Val(rowTransfer.Item("PackingCharges").ToString) & "," & _
-                                                   "" & rowTransfer.Item("RoundOffAmount") & "," & "" & lngtransId & "," & _
-                                                   strLocCode & "," & IIf(IsMultiLocation = True, lngLocCode, 1) & "," & strLocCode & ",0," & _
-                                                   lngTrCode & "," & intMchnue & ",'Old MemoID: " & Replace(rowTransfer.Item("MemoID").ToString, "'", "''") & "')")
+                                                   "" & rowTransfer.Item("RoundOffAmount") & "," & "" & intAccountID & "," & _
+                                                   strLocCode & "," & IIf(IsMultiLocation = True, strLocationID, 1) & "," & strLocCode & ",0," & _
+                                                   intOperatorID & "," & intIsOpening & ",'Old MemoID: " & Replace(rowTransfer.Item("MemoID").ToString, "'", "''") & "')")
                                 ProcRow = 4
-                                fgFR6T.Item(4, 1) = dblSNo
-                                dblSNo = dblSNo + 1
+                                fgFR6T.Item(4, 1) = lngHeaderCount
+                                lngHeaderCount = lngHeaderCount + 1
                                 CreateLog("TransferPurchaseOrderTransaction -- PurchaseOrderHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
                             Else
                                 CreateLog("TransferPurchaseOrderTransaction --  " & ex.Message & "PurchaseOrder Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
-                                dblVNo = rowTransfer.Item("SerialNumber")
-                                intCode = 1
+                                dblFailedSerial = rowTransfer.Item("SerialNumber")
+                                intErrorFlag = 1
                                 Continue For
                             End If
                         End Try
@@ -324,12 +324,12 @@ Partial Public Class frmTransfer
                                                   "IncludeInRate, TaxID1, TaxRate1, TaxAmount1, TaxID2, TaxRate2," & _
                                                   " TaxAmount2, TaxID3, TaxRate3, TaxAmount3, TaxID4, TaxRate4, TaxAmount4)" & _
                                                   " values(" & rowTransfer.Item("SerialNumber").ToString & _
-                                                  ",'" & StrVchprefix & "', " & "'" & strVchNo & "','001'," & rowTransfer.Item("Quantity") & "," & _
+                                                  ",'" & strProductID & "', " & "'" & strChildID & "','001'," & rowTransfer.Item("Quantity") & "," & _
                                                   rowTransfer.Item("CostPrice") & "," & rowTransfer.Item("SellingPrice") & "," & "" & _
-                                                  lngJM01 & "," & lngtaxCode & "," & Math.Abs(rowTransfer.Item("TaxRate")) & "," & intIncludeInRate & "," & lngTtaxCode1 & "," & _
-                                                  Math.Abs(rowTransfer.Item("TaxRate1")) & "," & Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate1")) * rowTransfer.Item("Quantity")) / 100) & "," & "" & lngTtaxCode2 & "," & Math.Abs(rowTransfer.Item("TaxRate2")) & "," & _
-                                                  Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate2")) * rowTransfer.Item("Quantity")) / 100) & "," & lngTtaxCode3 & "," & Math.Abs(rowTransfer.Item("TaxRate3")) & "," & _
-                                                  Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate3")) * rowTransfer.Item("Quantity")) / 100) & "," & "" & lngTtaxcode4 & "," & Math.Abs(rowTransfer.Item("TaxRate4")) & "," & _
+                                                  strWarehouseID & "," & intTaxID & "," & Math.Abs(rowTransfer.Item("TaxRate")) & "," & intIncludeInRate & "," & intTaxID1 & "," & _
+                                                  Math.Abs(rowTransfer.Item("TaxRate1")) & "," & Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate1")) * rowTransfer.Item("Quantity")) / 100) & "," & "" & intTaxID2 & "," & Math.Abs(rowTransfer.Item("TaxRate2")) & "," & _
+                                                  Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate2")) * rowTransfer.Item("Quantity")) / 100) & "," & intTaxID3 & "," & Math.Abs(rowTransfer.Item("TaxRate3")) & "," & _
+                                                  Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate3")) * rowTransfer.Item("Quantity")) / 100) & "," & "" & intTaxID4 & "," & Math.Abs(rowTransfer.Item("TaxRate4")) & "," & _
                                                   Val((rowTransfer.Item("CostPrice") * Math.Abs(rowTransfer.Item("TaxRate4")) * rowTransfer.Item("Quantity")) / 100) & ")")
                     ProcRow = 5
                     fgFR6T.Item(5, 1) = I
@@ -337,30 +337,30 @@ Partial Public Class frmTransfer
 
                 Catch ex As Exception
                     ' If a line fails, its header and its lines already written are deleted and the
-                    ' serial is remembered so the order's later lines are skipped. intCode = 1
+                    ' serial is remembered so the order's later lines are skipped. intErrorFlag = 1
                     ' makes the function return False.
-                    dblVNo = rowTransfer.Item("SerialNumber")
-                    clsDataAccess.ExecuteDataSet("Delete from PurchaseOrderHeader where SerialNumber=" & dblVNo, FR6Conn)
-                    clsDataAccess.ExecuteDataSet("Delete from PurchaseOrderDetail where SerialNumber=" & dblVNo, FR6Conn)
+                    dblFailedSerial = rowTransfer.Item("SerialNumber")
+                    clsDataAccess.ExecuteDataSet("Delete from PurchaseOrderHeader where SerialNumber=" & dblFailedSerial, FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from PurchaseOrderDetail where SerialNumber=" & dblFailedSerial, FR6Conn)
                     CreateLog("TransferPurchaseOrderTransaction --  " & ex.Message & "PurchaseOrder Serial Number : " & rowTransfer.Item("SerialNumber").ToString)
-                    intCode = 1
+                    intErrorFlag = 1
                 End Try
                 ' The round-off update runs after every line, so the value left is the one
                 ' computed once the order's last line is in: BillAmount − subtotal − TaxTotal −
                 ' OtherCharges + OtherDiscount, e.g. 1000 − 900 − 90 − 20 + 15 = 5. For an order
                 ' whose header was deleted it matches no row.
-                dblSNoPre = rowTransfer.Item("SerialNumber")
-                Txt = ""
+                dblPrevSerial = rowTransfer.Item("SerialNumber")
+                strRoundOffSQL = ""
                 ' updating round off
-                Txt = "Update PurchaseOrderHeader" & _
+                strRoundOffSQL = "Update PurchaseOrderHeader" & _
                       " Set RoundOffAmt=BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)-OtherCharges+OtherDiscount" & _
-                      " where SerialNumber=" & dblSNoPre
-                clsDataAccess.ExecuteDataSet(Txt, FR6Conn)
+                      " where SerialNumber=" & dblPrevSerial
+                clsDataAccess.ExecuteDataSet(strRoundOffSQL, FR6Conn)
             Next
             ds(0) = Nothing
 
             ProcRow = 6
-            If intCode = 0 Then
+            If intErrorFlag = 0 Then
                 blnError = True
             Else
                 blnError = False
