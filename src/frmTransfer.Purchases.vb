@@ -15,24 +15,24 @@ Partial Public Class frmTransfer
     ''' only when every row went through.
     ''' </summary>
     Private Function TransferPurchaseTransaction() As Boolean
-        Dim Str As String
-        Dim PreDouble As Double, PreFromDateNew As Double
+        Dim strSQL As String
+        Dim FailedSerialNumber As Double, PreviousSerialNumber As Double
         Dim DblTaxAmount1 As Double, DblTaxAmount2 As Double, DblTaxAmount3 As Double, DblTaxAmount4 As Double
         Dim DblIgst As Double, DblCgst As Double, DblSgst As Double, DblCess As Double
         Dim ErrCode As Integer, TaxID As Integer, TaxCode1 As Integer, TaxCode2 As Integer, TaxCode3 As Integer, TaxCode4 As Integer
-        Dim DestLocationId As String
-        Dim vchNumber As String, OldMemoID As String, OldVchID As String
+        Dim WarehouseId6 As String
+        Dim vchNumber As String, VoucherPrefix As String, VoucherYMD As String
         Dim intvoucherNumber As Integer
         Dim IsOpening As Integer
-        Dim m_IsExempted As Integer
+        Dim IsExempted As Integer
         Dim SupplierCode As Integer, AccountCode As Integer, OperatorCode As Integer
         Dim CostRate As Double
         Dim ProductCode As String, BatchId As String
-        Dim WarehouseId As String
+        Dim LocationId6 As String
         Dim lngvoucherSerial As Long
         Dim SplitArray As String()
-        Dim DestWarehouseId As String, ActualWarehouseName As String
-        Dim StrIsPrimary As String
+        Dim DestLocationId As String, ActualWarehouseName As String
+        Dim AccountSerialNumber As String
         Dim SerialNumberDouble As String
         Try
             DblTaxAmount1 = 0
@@ -104,12 +104,12 @@ Partial Public Class frmTransfer
             TaxCode4 = 1
             intvoucherNumber = 1
             IsOpening = 0
-            m_IsExempted = 0
-            StrIsPrimary = 0.0001
-            WarehouseId = 1
-            DestLocationId = 1
+            IsExempted = 0
+            AccountSerialNumber = 0.0001
+            LocationId6 = 1
+            WarehouseId6 = 1
             ErrCode = 0
-            DestWarehouseId = 1
+            DestLocationId = 1
             CostRate = 0
 
             I = 1
@@ -119,9 +119,9 @@ Partial Public Class frmTransfer
                 FR5Conn.Close()
                 FR6Conn.Close()
                 If IsMultiLocation = True Then
+                    WarehouseId6 = 1
+                    LocationId6 = rowTransaction("LocationID6")
                     DestLocationId = 1
-                    WarehouseId = rowTransaction("LocationID6")
-                    DestWarehouseId = 1
 
                     ' The second dot-separated part of SerialNumber is looked up as the source
                     ' warehouse. A SerialNumber without a dot throws here, outside the per-row
@@ -129,17 +129,17 @@ Partial Public Class frmTransfer
                     If Me.ReturnFieldNameFromFR5(rowTransaction("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         ActualWarehouseName = Me.ReturnFieldNameFromFR5(rowTransaction("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         If ActualWarehouseName = "[NONE]" Then
-                            DestWarehouseId = 1
+                            DestLocationId = 1
                         Else
-                            DestWarehouseId = ReturnFieldIdFromFR6(ActualWarehouseName, "LocationMaster", "LocationName", "LocationID")
+                            DestLocationId = ReturnFieldIdFromFR6(ActualWarehouseName, "LocationMaster", "LocationName", "LocationID")
                         End If
                     End If
                     ' -1 means no match was found, so the code falls back to location 1, as it
                     ' also does for "[NONE]".
-                    If WarehouseId = -1 Then WarehouseId = 1
-                    If DestWarehouseId = -1 Then DestWarehouseId = 1
+                    If LocationId6 = -1 Then LocationId6 = 1
+                    If DestLocationId = -1 Then DestLocationId = 1
                 Else
-                    DestLocationId = rowTransaction("WarehouseID6")
+                    WarehouseId6 = rowTransaction("WarehouseID6")
                 End If
 
                 SupplierCode = rowTransaction("SupplierCode")
@@ -151,17 +151,17 @@ Partial Public Class frmTransfer
                 ' A negative TaxRate marks the row as exempt. Rates are always written as their
                 ' absolute values.
                 If Val(rowTransaction("TaxRate").ToString) < 0 Then
-                    m_IsExempted = 1
+                    IsExempted = 1
                 Else
-                    m_IsExempted = 0
+                    IsExempted = 0
                 End If
                 ' Opening rows get consecutive voucher numbers from 1, one per row in row order.
                 ' They are saved with VoucherID 8 and purchase account 52 instead of 12 and
                 ' AccountCode.
                 If rowTransaction("MemoID").ToString = "OPENING" Then
                     vchNumber = intvoucherNumber
-                    OldMemoID = "OPENING"
-                    OldVchID = ""
+                    VoucherPrefix = "OPENING"
+                    VoucherYMD = ""
 
                     intvoucherNumber = intvoucherNumber + 1
                     IsOpening = 1
@@ -176,23 +176,23 @@ Partial Public Class frmTransfer
                         vchNumber = SplitArray(UBound(SplitArray))
                         If UBound(SplitArray) = 3 Then
 
-                            OldMemoID = SplitArray(0) & "/" & SplitArray(1)
-                            OldVchID = GetYMD(rowTransaction("MemoDate").ToString, "Daily")
+                            VoucherPrefix = SplitArray(0) & "/" & SplitArray(1)
+                            VoucherYMD = GetYMD(rowTransaction("MemoDate").ToString, "Daily")
                         Else
-                            OldMemoID = Mid(rowTransaction("MemoID").ToString, 1, Len(rowTransaction("MemoID").ToString) - Len(vchNumber) - 1)
-                            OldVchID = ""
+                            VoucherPrefix = Mid(rowTransaction("MemoID").ToString, 1, Len(rowTransaction("MemoID").ToString) - Len(vchNumber) - 1)
+                            VoucherYMD = ""
                         End If
                     Else
                         vchNumber = rowTransaction("MemoID").ToString
-                        OldMemoID = ""
-                        OldVchID = ""
+                        VoucherPrefix = ""
+                        VoucherYMD = ""
                     End If
 
                 End If
                 ' An empty voucher number, such as from a MemoID ending in "/", becomes 1 with a
-                ' random OldVchID.
+                ' random VoucherYMD.
                 If vchNumber = "" Then
-                    OldVchID = RandomNumber()
+                    VoucherYMD = RandomNumber()
                     vchNumber = 1
                     CreateLog("TransferPurchaseTransaction -- MemoID Converted to " & UserNumber & "/1  Serial Number : " & rowTransaction("SerialNumber").ToString)
                 End If
@@ -201,7 +201,7 @@ Partial Public Class frmTransfer
                 TaxCode2 = rowTransaction("TaxCode2")
                 TaxCode3 = rowTransaction("TaxCode3")
                 TaxCode4 = rowTransaction("TaxCode4")
-                StrIsPrimary = rowTransaction("VoucherNumber").ToString & ".0001"
+                AccountSerialNumber = rowTransaction("VoucherNumber").ToString & ".0001"
 
 
                 FR5Conn.Open()
@@ -215,14 +215,14 @@ Partial Public Class frmTransfer
                     Try
                         ' After a line has failed and its header has been deleted, the remaining
                         ' lines of that purchase are skipped.
-                        If PreDouble = rowTransaction("SerialNumber") Then
+                        If FailedSerialNumber = rowTransaction("SerialNumber") Then
                             Continue For
 
                         End If
                         ' Runs only on the first row of each SerialNumber. The header is inserted
                         ' once, and the footer tax amounts are loaded as the remainder still to be
                         ' spread over the lines.
-                        If PreFromDateNew <> rowTransaction("SerialNumber") Then
+                        If PreviousSerialNumber <> rowTransaction("SerialNumber") Then
                             DblIgst = Val(rowTransaction("TaxAmount1"))
                             DblCgst = Val(rowTransaction("TaxAmount2"))
                             DblSgst = Val(rowTransaction("TaxAmount3"))
@@ -233,23 +233,23 @@ Partial Public Class frmTransfer
                                 clsDataAccess.InsTableData("insert into PurchaseHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, SupplierRef,SupplierRefDate, DueDate,POSerialNumber, OtherDiscount,OtherCharges, " &
                                  " BillAmount,PurchaseAccountID,CreateLocationId, " &
                                  " LocationID,ModifyLocationId,AccountSerialNumber, UserID,isOpening,Narration)  values(" & rowTransaction("SerialNumber").ToString & ",'" & Replace(rowTransaction("MemoDate").ToString, "'", "''") & "'," & _
-                                                               "'" & Replace(OldMemoID, "'", "''") & "','" & Replace(OldVchID, "'", "''") & "','" & Replace(vchNumber, "'", "''") & "'," & IIf(IsOpening = 0, 12, 8) & "," & SupplierCode & ",'" & Replace(Mid(rowTransaction("BillNo").ToString, 1, 30), "'", "''") & "', '" & Replace(rowTransaction("BillDate").ToString, "'", "''") & "','" & Replace(rowTransaction("DueDate").ToString, "'", "''") & "','" & Replace(IIf(IsDBNull(rowTransaction("POSerial").ToString), 0, IIf(IsDBNull(rowTransaction("POSerial")), 0, rowTransaction("POSerial").ToString)).ToString, "'", "''") & "'," & Val(rowTransaction("OtherDiscount").ToString) & "," & Val(rowTransaction("OtherCharges").ToString) & "," & _
-                                                                                   "" & rowTransaction("RoundOffAmount") & "," & "" & IIf(IsOpening = 0, AccountCode, 52) & "," & DestWarehouseId & "," & IIf(IsMultiLocation, WarehouseId, 1) & "," & DestWarehouseId & ",0" & "," & OperatorCode & "," & IsOpening & ",'" & "Old MemoID: " & Replace(rowTransaction("MemoID").ToString, "'", "''") & "')")
+                                                               "'" & Replace(VoucherPrefix, "'", "''") & "','" & Replace(VoucherYMD, "'", "''") & "','" & Replace(vchNumber, "'", "''") & "'," & IIf(IsOpening = 0, 12, 8) & "," & SupplierCode & ",'" & Replace(Mid(rowTransaction("BillNo").ToString, 1, 30), "'", "''") & "', '" & Replace(rowTransaction("BillDate").ToString, "'", "''") & "','" & Replace(rowTransaction("DueDate").ToString, "'", "''") & "','" & Replace(IIf(IsDBNull(rowTransaction("POSerial").ToString), 0, IIf(IsDBNull(rowTransaction("POSerial")), 0, rowTransaction("POSerial").ToString)).ToString, "'", "''") & "'," & Val(rowTransaction("OtherDiscount").ToString) & "," & Val(rowTransaction("OtherCharges").ToString) & "," & _
+                                                                                   "" & rowTransaction("RoundOffAmount") & "," & "" & IIf(IsOpening = 0, AccountCode, 52) & "," & DestLocationId & "," & IIf(IsMultiLocation, LocationId6, 1) & "," & DestLocationId & ",0" & "," & OperatorCode & "," & IsOpening & ",'" & "Old MemoID: " & Replace(rowTransaction("MemoID").ToString, "'", "''") & "')")
                                 ProcRow = 7
                                 fgFR6T.Item(7, 1) = lngvoucherSerial
                                 lngvoucherSerial = lngvoucherSerial + 1
 
                             Catch ex As Exception
                                 ' A duplicate key on the header is retried once with a random
-                                ' VchIDYMD in place of OldVchID. If the retry fails, control
+                                ' VchIDYMD in place of VoucherYMD. If the retry fails, control
                                 ' passes to the outer Catch, which deletes the header and logs the
                                 ' error.
                                 If ex.Message.ToLower().Contains("unique") And ex.Message.Contains("duplicate key") Then
                                     clsDataAccess.InsTableData("insert into PurchaseHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, SupplierRef,SupplierRefDate, DueDate,POSerialNumber, OtherDiscount,OtherCharges, " &
                                  " BillAmount,PurchaseAccountID,CreateLocationId, " &
                                  " LocationID,ModifyLocationId,AccountSerialNumber, UserID,isOpening,Narration)  values(" & rowTransaction("SerialNumber").ToString & ",'" & Replace(rowTransaction("MemoDate").ToString, "'", "''") & "'," & _
-                                                               "'" & Replace(OldMemoID, "'", "''") & "','" & Replace(RandomNumber().ToString, "'", "''") & "','" & Replace(vchNumber, "'", "''") & "'," & IIf(IsOpening = 0, 12, 8) & "," & SupplierCode & ",'" & Replace(Mid(rowTransaction("BillNo").ToString, 1, 30), "'", "''") & "', '" & Replace(rowTransaction("BillDate").ToString, "'", "''") & "','" & Replace(rowTransaction("DueDate").ToString, "'", "''") & "','" & Replace(IIf(IsDBNull(rowTransaction("POSerial").ToString), 0, IIf(IsDBNull(rowTransaction("POSerial")), 0, rowTransaction("POSerial").ToString)).ToString, "'", "''") & "'," & Val(rowTransaction("OtherDiscount").ToString) & "," & Val(rowTransaction("OtherCharges").ToString) & "," & _
-                                                                                   "" & rowTransaction("RoundOffAmount") & "," & "" & IIf(IsOpening = 0, AccountCode, 52) & "," & DestWarehouseId & "," & IIf(IsMultiLocation, WarehouseId, 1) & "," & DestWarehouseId & ",0" & "," & OperatorCode & "," & IsOpening & ",'" & "Old MemoID: " & Replace(rowTransaction("MemoID").ToString, "'", "''") & "')")
+                                                               "'" & Replace(VoucherPrefix, "'", "''") & "','" & Replace(RandomNumber(), "'", "''") & "','" & Replace(vchNumber, "'", "''") & "'," & IIf(IsOpening = 0, 12, 8) & "," & SupplierCode & ",'" & Replace(Mid(rowTransaction("BillNo").ToString, 1, 30), "'", "''") & "', '" & Replace(rowTransaction("BillDate").ToString, "'", "''") & "','" & Replace(rowTransaction("DueDate").ToString, "'", "''") & "','" & Replace(IIf(IsDBNull(rowTransaction("POSerial").ToString), 0, IIf(IsDBNull(rowTransaction("POSerial")), 0, rowTransaction("POSerial").ToString)).ToString, "'", "''") & "'," & Val(rowTransaction("OtherDiscount").ToString) & "," & Val(rowTransaction("OtherCharges").ToString) & "," & _
+                                                                                   "" & rowTransaction("RoundOffAmount") & "," & "" & IIf(IsOpening = 0, AccountCode, 52) & "," & DestLocationId & "," & IIf(IsMultiLocation, LocationId6, 1) & "," & DestLocationId & ",0" & "," & OperatorCode & "," & IsOpening & ",'" & "Old MemoID: " & Replace(rowTransaction("MemoID").ToString, "'", "''") & "')")
                                     ProcRow = 4
                                     fgFR6T.Item(7, 1) = lngvoucherSerial
                                     lngvoucherSerial = lngvoucherSerial + 1
@@ -259,8 +259,8 @@ Partial Public Class frmTransfer
                                     CreateLog("TransferPurchaseTransaction -- PurchaseHeader data not Saved where  Serial Number : " & rowTransaction("SerialNumber").ToString)
                                     ' Marks the serial as failed so its remaining lines are
                                     ' skipped, and makes the function return False.
-                                    PreFromDateNew = rowTransaction("SerialNumber")
-                                    PreDouble = rowTransaction("SerialNumber")
+                                    PreviousSerialNumber = rowTransaction("SerialNumber")
+                                    FailedSerialNumber = rowTransaction("SerialNumber")
                                     ErrCode = 1
                                     Continue For
                                 End If
@@ -314,7 +314,7 @@ Partial Public Class frmTransfer
                             End If
                         End If
 
-                        clsDataAccess.InsTableData("insert into PurchaseDetail(SerialNumber, ProductID, ChildID, LocationCode, Quantity, PurchaseCost, SellingRate, WarehouseID, TaxID, TaxRate,IncludeInRate, TaxID1, TaxRate1, TaxAmount1, TaxID2, TaxRate2, TaxAmount2, TaxID3, TaxRate3, TaxAmount3, TaxID4, TaxRate4, TaxAmount4, POSerialNumber,DiscPercent) values(" & rowTransaction("SerialNumber").ToString & ",'" & Replace(ProductCode, "'", "''") & "', " & "'" & Replace(BatchId, "'", "''") & "','001'," & rowTransaction("Quantity") & "," & rowTransaction("CostPrice") & "," & rowTransaction("SellingPrice") & "," & "" & DestLocationId & "," & TaxID & "," & Abs(rowTransaction("TaxRate")) & "," & m_IsExempted & "," & TaxCode1 & "," & Abs(rowTransaction("TaxRate1")) & "," & DblTaxAmount1 & "," & "" & TaxCode2 & "," & Abs(rowTransaction("TaxRate2")) & "," & DblTaxAmount2 & "," & TaxCode3 & "," & Abs(rowTransaction("TaxRate3")) & "," & DblTaxAmount3 & "," & "" & TaxCode4 & "," & Abs(rowTransaction("TaxRate4")) & "," & DblTaxAmount4 & ",0," & Val(rowTransaction("BillDiscountPercent")) + Val(rowTransaction("OtherDiscountPercent")) & ")")
+                        clsDataAccess.InsTableData("insert into PurchaseDetail(SerialNumber, ProductID, ChildID, LocationCode, Quantity, PurchaseCost, SellingRate, WarehouseID, TaxID, TaxRate,IncludeInRate, TaxID1, TaxRate1, TaxAmount1, TaxID2, TaxRate2, TaxAmount2, TaxID3, TaxRate3, TaxAmount3, TaxID4, TaxRate4, TaxAmount4, POSerialNumber,DiscPercent) values(" & rowTransaction("SerialNumber").ToString & ",'" & Replace(ProductCode, "'", "''") & "', " & "'" & Replace(BatchId, "'", "''") & "','001'," & rowTransaction("Quantity") & "," & rowTransaction("CostPrice") & "," & rowTransaction("SellingPrice") & "," & "" & WarehouseId6 & "," & TaxID & "," & Abs(rowTransaction("TaxRate")) & "," & IsExempted & "," & TaxCode1 & "," & Abs(rowTransaction("TaxRate1")) & "," & DblTaxAmount1 & "," & "" & TaxCode2 & "," & Abs(rowTransaction("TaxRate2")) & "," & DblTaxAmount2 & "," & TaxCode3 & "," & Abs(rowTransaction("TaxRate3")) & "," & DblTaxAmount3 & "," & "" & TaxCode4 & "," & Abs(rowTransaction("TaxRate4")) & "," & DblTaxAmount4 & ",0," & Val(rowTransaction("BillDiscountPercent")) + Val(rowTransaction("OtherDiscountPercent")) & ")")
 
                         ProcRow = 8
                         fgFR6T.Item(8, 1) = I
@@ -322,47 +322,47 @@ Partial Public Class frmTransfer
 
                     Catch ex As Exception
                         ' A failed line removes its purchase header and the lines already
-                        ' written, and a failure of those deletes is ignored. PreDouble makes the
+                        ' written, and a failure of those deletes is ignored. FailedSerialNumber makes the
                         ' loop skip the rest of that purchase.
-                        PreDouble = rowTransaction("SerialNumber")
+                        FailedSerialNumber = rowTransaction("SerialNumber")
                         Try
-                            clsDataAccess.ExecuteDataSet("Delete from PurchaseHeader where SerialNumber=" & PreDouble, FR6Conn)
-                            clsDataAccess.ExecuteDataSet("Delete from PurchaseDetail where SerialNumber=" & PreDouble, FR6Conn)
+                            clsDataAccess.ExecuteDataSet("Delete from PurchaseHeader where SerialNumber=" & FailedSerialNumber, FR6Conn)
+                            clsDataAccess.ExecuteDataSet("Delete from PurchaseDetail where SerialNumber=" & FailedSerialNumber, FR6Conn)
                         Catch ex1 As Exception
 
                         End Try
                         CreateLog("TransferPurchaseTransaction --  " & ex.Message & "Purchase Serial Number : " & rowTransaction("SerialNumber").ToString)
                         ErrCode = 1
                     End Try
-                    PreFromDateNew = rowTransaction("SerialNumber")
+                    PreviousSerialNumber = rowTransaction("SerialNumber")
                     SerialNumberDouble = ""
 
                 End If
             Next
 
-            Str = ""
+            strSQL = ""
             ' Triggers stay off through the balancing update and the posting to accounts, and are
             ' turned back on after TransferDataToAccount returns, or in the Catch below if a step
             ' fails.
-            Str = "DISABLE TRIGGER ALL ON PurchaseHeader"
-            clsDataAccess.ExecuteDataSet(Str, FR6Conn)
+            strSQL = "DISABLE TRIGGER ALL ON PurchaseHeader"
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
             ' Balances every PurchaseHeader row in the table, not only those transferred here, so
             ' that BillAmount = subtotal + TaxTotal + OtherCharges - OtherDiscount. A positive gap
             ' is added to OtherCharges and a negative one to OtherDiscount. Both SET expressions
             ' read the values from before the update. Example: BillAmount 1000, subtotal 900,
             ' TaxTotal 90, OtherCharges 5 and OtherDiscount 0 give a gap of 5, so OtherCharges
             ' becomes 10.
-            Str = "UPDATE PurchaseHeader SET OtherCharges = OtherCharges + (CASE WHEN(BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float) - OtherCharges + OtherDiscount) > 0 THEN (BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)- OtherCharges + OtherDiscount) ELSE 0 END), " &
+            strSQL = "UPDATE PurchaseHeader SET OtherCharges = OtherCharges + (CASE WHEN(BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float) - OtherCharges + OtherDiscount) > 0 THEN (BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)- OtherCharges + OtherDiscount) ELSE 0 END), " &
             "OtherDiscount = OtherDiscount + (CASE WHEN (BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)- OtherCharges + OtherDiscount) < 0 THEN ABS(BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)- OtherCharges + OtherDiscount) ELSE 0 END)"
-            clsDataAccess.ExecuteDataSet(Str, FR6Conn)
-            Str = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
-            clsDataAccess.ExecuteDataSet(Str, FR6Conn)
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
+            strSQL = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
 
 
             Footer4.Text = "Transfer Purchase to Account"
             TransferDataToAccount(TransactionEntry.Purchase)
-            Str = "ENABLE TRIGGER ALL ON PurchaseHeader"
-            clsDataAccess.ExecuteDataSet(Str, FR6Conn)
+            strSQL = "ENABLE TRIGGER ALL ON PurchaseHeader"
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
             ds(0) = Nothing
             Footer4.Text = ""
             ProcRow = 9
