@@ -14,8 +14,8 @@ Partial Public Class frmTransfer
     Private Function TransferPurchaseTransactionWithRoundOff() As Boolean
 
         Dim ErrorPurchaseSrlNo As Double
-        Dim OLDPLNBLSTRNS As Double
-        Dim VoucherID As String
+        Dim PreviousSerialNumber As Double
+        Dim VoucherPrefix As String
         Dim YMD As String
 
         Try
@@ -90,12 +90,12 @@ Partial Public Class frmTransfer
             Dim TaxID2 As Integer = 1
             Dim TaxID3 As Integer = 1
             Dim TaxID4 As Integer = 1
-            Dim OpenSaleTrnssrlNo As Integer = 1
-            Dim ProductDeclnId As String
+            Dim OpeningVoucherNo As Integer = 1
+            Dim ProductID As String
             Dim isOpening = 0
             Dim isNegative = 0
             Dim VoucherNo As String
-            Dim BAmount As String = 0.0001
+            Dim AccountSerialNumber As String = 0.0001
             Dim MlocationID As String = 1
             Dim WarehouseID As String = 1
             Dim isError As Integer = 0
@@ -133,7 +133,7 @@ Partial Public Class frmTransfer
                 supplierid = dr("SupplierCode")
                 accountid = dr("AccountCode")
                 operatorid = dr("OperatorCode").ToString
-                ProductDeclnId = dr("ProductId")
+                ProductID = dr("ProductId")
                 Dim ChildID As String = dr("ChildID").ToString
                 ' A negative source tax rate sets the IncludeInRate flag. All tax rates are
                 ' written as absolute values.
@@ -146,10 +146,10 @@ Partial Public Class frmTransfer
                 ' that starts at 1, and they use VoucherID 8 and purchase account 52 instead of 12
                 ' and accountid.
                 If dr("MemoID").ToString = "OPENING" Then 'To Create Opening Order ignore memoid 
-                    VoucherNo = OpenSaleTrnssrlNo
-                    VoucherID = "OPENING"
+                    VoucherNo = OpeningVoucherNo
+                    VoucherPrefix = "OPENING"
                     YMD = ""
-                    OpenSaleTrnssrlNo += 1
+                    OpeningVoucherNo += 1
                     isOpening = 1
 
                 Else
@@ -161,15 +161,15 @@ Partial Public Class frmTransfer
                         Dim MemoId As String() = dr("MemoID").ToString.Split("/")
                         VoucherNo = MemoId(UBound(MemoId))
                         If UBound(MemoId) = 3 Then
-                            VoucherID = MemoId(0) & "/" & MemoId(1)
+                            VoucherPrefix = MemoId(0) & "/" & MemoId(1)
                             YMD = GetYMD(dr("MemoDate").ToString, "Daily")
                         Else
-                            VoucherID = Mid(dr("MemoID").ToString, 1, Len(dr("MemoID").ToString) - (Len(VoucherNo) + 1))
+                            VoucherPrefix = Mid(dr("MemoID").ToString, 1, Len(dr("MemoID").ToString) - (Len(VoucherNo) + 1))
                             YMD = ""
                         End If
                     Else
                         VoucherNo = dr("MemoID").ToString
-                        VoucherID = ""
+                        VoucherPrefix = ""
                         YMD = ""
                     End If
                 End If
@@ -186,12 +186,12 @@ Partial Public Class frmTransfer
                 TaxID2 = dr("TaxCode2")
                 TaxID3 = dr("TaxCode3")
                 TaxID4 = dr("TaxCode4")
-                BAmount = dr("VoucherNumber").ToString & ".0001"
+                AccountSerialNumber = dr("VoucherNumber").ToString & ".0001"
                 FR5Conn.Open()
                 FR6Conn.Open()
                 ' A row without a product is logged and skipped. It still marks the whole run as
                 ' failed.
-                If ProductDeclnId = "" Or ProductDeclnId Is Nothing Then
+                If ProductID = "" Or ProductID Is Nothing Then
                     CreateLog("TransferPurchaseTransaction --  No Data found for product : " & dr("ProductId"))
                     isError = 1
                     Continue For
@@ -205,7 +205,7 @@ Partial Public Class frmTransfer
                     End If
                     ' A header is inserted only on the first row of each SerialNumber, which
                     ' depends on the query's ORDER BY.
-                    If OLDPLNBLSTRNS <> dr("SerialNumber") Then
+                    If PreviousSerialNumber <> dr("SerialNumber") Then
 
                         Try
 
@@ -213,7 +213,7 @@ Partial Public Class frmTransfer
                                                 & "SupplierRefDate, DueDate,POSerialNumber, OtherDiscount,OtherCharges,  BillAmount,PurchaseAccountID,CreateLocationId, " _
                                                 & " LocationID,ModifyLocationId,AccountSerialNumber, UserID,isOpening,Narration) " _
                                                 & " values(" & dr.Item("SerialNumber").ToString & ",'" & dr.Item("MemoDate").ToString & "'," _
-                                                & "'" & Replace(VoucherID, "'", "''") & "','" & YMD & "'," & VoucherNo & "," & IIf(isOpening = 0, 12, 8) & "," & supplierid & "," _
+                                                & "'" & Replace(VoucherPrefix, "'", "''") & "','" & YMD & "'," & VoucherNo & "," & IIf(isOpening = 0, 12, 8) & "," & supplierid & "," _
                                                 & "'" & Replace(Mid(dr.Item("BillNo").ToString, 1, 30), "'", "''") & "'," _
                                                 & "'" & dr.Item("BillDate").ToString & "','" & dr.Item("DueDate").ToString & "'," _
                                                 & "" & IIf(IsDBNull(dr.Item("POSerial").ToString), 0, IIf(IsDBNull(dr.Item("POSerial")), 0, dr.Item("POSerial").ToString)) & "," _
@@ -234,7 +234,7 @@ Partial Public Class frmTransfer
                                                    & "SupplierRefDate, DueDate,POSerialNumber, OtherDiscount,OtherCharges,  BillAmount,PurchaseAccountID,CreateLocationId, " _
                                                    & " LocationID,ModifyLocationId,AccountSerialNumber, UserID,isOpening,Narration) " _
                                                    & " values(" & dr.Item("SerialNumber").ToString & ",'" & dr.Item("MemoDate").ToString & "'," _
-                                                   & "'" & Replace(VoucherID, "'", "''") & "','" & RandomNumber() & "'," & VoucherNo & "," & IIf(isOpening = 0, 12, 8) & "," & supplierid & "," _
+                                                   & "'" & Replace(VoucherPrefix, "'", "''") & "','" & RandomNumber() & "'," & VoucherNo & "," & IIf(isOpening = 0, 12, 8) & "," & supplierid & "," _
                                                    & "'" & Replace(Mid(dr.Item("BillNo").ToString, 1, 30), "'", "''") & "'," _
                                                    & "'" & dr.Item("BillDate").ToString & "','" & dr.Item("DueDate").ToString & "'," _
                                                    & "" & IIf(IsDBNull(dr.Item("POSerial").ToString), 0, IIf(IsDBNull(dr.Item("POSerial")), 0, dr.Item("POSerial").ToString)) & "," _
@@ -265,7 +265,7 @@ Partial Public Class frmTransfer
                     ' × 9 × 2 / 100 = 32.4.
                     clsDataAccess.InsTableData("insert into PurchaseDetail(SerialNumber, ProductID, ChildID, LocationCode, Quantity, PurchaseCost, SellingRate, WarehouseID, TaxID, TaxRate," _
                                                & "IncludeInRate, TaxID1, TaxRate1, TaxAmount1, TaxID2, TaxRate2, TaxAmount2, TaxID3, TaxRate3, TaxAmount3, TaxID4, TaxRate4, TaxAmount4, POSerialNumber,DiscPercent) " _
-                                               & "values(" & dr.Item("SerialNumber").ToString & ",'" & Replace(ProductDeclnId, "'", "''") & "', " & "'" & Replace(ChildID, "'", "''") & "','001'," & dr.Item("Quantity") _
+                                               & "values(" & dr.Item("SerialNumber").ToString & ",'" & Replace(ProductID, "'", "''") & "', " & "'" & Replace(ChildID, "'", "''") & "','001'," & dr.Item("Quantity") _
                                                & "," & dr.Item("CostPrice") & "," & dr.Item("SellingPrice") & "," & "" & WarehouseID & "," & TaxID & "," & Math.Abs(dr("TaxRate")) & "," & isNegative & "," & TaxID1 & "," & Math.Abs(dr("TaxRate1")) & "," & Val((CostPriceGst * Math.Abs(dr("TaxRate1"))) * dr("Quantity") / 100) & "," & "" & TaxID2 & "," & Math.Abs(dr("TaxRate2")) & "," & Val((CostPriceGst * Math.Abs(dr("TaxRate2"))) * dr("Quantity") / 100) & "," & TaxID3 & "," & Math.Abs(dr("TaxRate3")) & "," & Val((CostPriceGst * Math.Abs(dr("TaxRate3"))) * dr("Quantity") / 100) & "," & "" & TaxID4 & "," & Math.Abs(dr("TaxRate4")) & "," & Val((CostPriceGst * Math.Abs(dr("TaxRate4"))) * dr("Quantity") / 100) & ",0," & Val(dr("BillDiscount")) + Val(dr("OtherDiscount")) & ")")
                     ProcRow = 8 : fgFR6T(8, 1) = I : I += 1
 
@@ -284,9 +284,9 @@ Partial Public Class frmTransfer
 
                 ' This runs after every line that is not skipped, so the last line of a purchase
                 ' leaves the final RoundOffAmt.
-                OLDPLNBLSTRNS = dr("SerialNumber")
+                PreviousSerialNumber = dr("SerialNumber")
                 strSql = ""
-                strSql = "Update PurchaseHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)- OtherCharges + OtherDiscount where SerialNumber=" & OLDPLNBLSTRNS
+                strSql = "Update PurchaseHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)-CAST(TaxTotal AS float)- OtherCharges + OtherDiscount where SerialNumber=" & PreviousSerialNumber
                 clsDataAccess.ExecuteDataSet(strSql, FR6Conn)
 LoopNext:
             Next
