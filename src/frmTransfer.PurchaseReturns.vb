@@ -9,22 +9,22 @@ Partial Public Class frmTransfer
     ''' is also stored in blnError.
     ''' </summary>
     Private Function TransferPurchaseReturnTransaction() As Boolean
-        Dim strChildId, strReturnVoucherNumber As String
-        Dim decErrorSlNo, decOldSlNo As Double
-        Dim decRow As Long
+        Dim strProductId, strVchIdYMD As String
+        Dim dblErrorSlNo, dblOldSlNo As Double
+        Dim lngRow As Long
         Dim strQuery As String
-        Dim intCustomerId, intLedgerId As Integer
+        Dim intSupplierId, intLedgerId As Integer
         Dim intOperatorId As Integer
         Dim lngReturnAutoId As Long
-        Dim strVoucherId As String
+        Dim strChildId As String
         Dim strConvVoucherNo() As String
-        Dim strOpenMay As String
-        Dim intCheckNegative, intIsOpening, intCheckAccount, intReturnId As Integer
-        Dim strOpenId As String
-        Dim strTempReturnVoucherNumber As String
+        Dim strVchIdPrefix As String
+        Dim intCheckNegative, intIsOpening, intErrorFlag, intOpeningNo As Integer
+        Dim strVchNumber As String
+        Dim strAccountSerialNumber As String
         Dim intTaxID1, intTaxID2, intTaxID3, intTaxID4, intTaxID5 As Integer
         Dim dblSubTotal As Double
-        Dim strLocationID6, strWHouse6LocID, strMultiLocation As String
+        Dim strLocationID6, strWHouse6LocID, strWarehouseID6 As String
         Dim strMultiWarehouseName As String
         Dim dblTaxAmt1, dblTaxAmt2, dblTaxAmt3, dblTaxAmt4 As Double
         Dim dblTaxTot1, dblTaxTot2, dblTaxTot3, dblTaxTot4 As Double
@@ -48,7 +48,7 @@ Partial Public Class frmTransfer
             ProcCount = 0
 
             lngReturnAutoId = 1
-            intCheckAccount = 0
+            intErrorFlag = 0
             ' If Companymaster has several rows, the last one decides IsMultiLocation and
             ' CompanyName.
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT CompanyName,UseMultiLocation FROM Companymaster ", FR5Conn)
@@ -100,29 +100,29 @@ Partial Public Class frmTransfer
 
             ' These defaults match the ISNULL fallbacks in the query: supplier 1, purchase account
             ' 4, operator 1.
-            intCustomerId = 1
+            intSupplierId = 1
             intLedgerId = 4
             intOperatorId = 1
-            strTempReturnVoucherNumber = 0.0001
+            strAccountSerialNumber = 0.0001
             intTaxID1 = 1 : intTaxID2 = 1 : intTaxID3 = 1 : intTaxID4 = 1 : intTaxID5 = 1
-            intReturnId = 1
+            intOpeningNo = 1
             intIsOpening = 0
             intCheckNegative = 0
             strLocationID6 = 1
-            strMultiLocation = 1
+            strWarehouseID6 = 1
             strWHouse6LocID = 1
             dblSubTotal = 0.0
-            I = 1 : decRow = 0
+            I = 1 : lngRow = 0
 
 
             For Each dataRow As System.Data.DataRow In ds(0).Tables(0).Rows
-                decRow = decRow + 1
+                lngRow = lngRow + 1
                 'Code to insert Table PurchaseReturnHeader
                 FR5Conn.Close()
                 FR6Conn.Close()
 
                 If IsMultiLocation = True Then
-                    strMultiLocation = 1
+                    strWarehouseID6 = 1
 
                     strLocationID6 = dataRow.Item("LocationID6")
                     strWHouse6LocID = 1
@@ -151,22 +151,22 @@ Partial Public Class frmTransfer
                 Else
                     ' Without multi-location, the detail WarehouseID takes the mapped warehouse
                     ' and the header locations keep their last values.
-                    strMultiLocation = dataRow.Item("WarehouseID6")
+                    strWarehouseID6 = dataRow.Item("WarehouseID6")
                 End If
 
-                intCustomerId = dataRow("SupplierCode") : intLedgerId = dataRow("AccountCode") : intOperatorId = dataRow("OperatorCode").ToString
+                intSupplierId = dataRow("SupplierCode") : intLedgerId = dataRow("AccountCode") : intOperatorId = dataRow("OperatorCode").ToString
 
-                strChildId = dataRow("ProductId")
+                strProductId = dataRow("ProductId")
 
                 ' A row without a product is logged and skipped, and the run is reported as
                 ' failed.
-                If strChildId = "" Or strChildId Is Nothing Then
+                If strProductId = "" Or strProductId Is Nothing Then
                     CreateLog("TransferPurchaseReturnTransaction --  No Data found for product : " & dataRow("ProductId"))
-                    intCheckAccount = 1
+                    intErrorFlag = 1
                     Continue For
                 End If
 
-                strVoucherId = dataRow("ChildID").ToString
+                strChildId = dataRow("ChildID").ToString
 
                 If dataRow("TaxRate") < 0 Then
                     intCheckNegative = 1
@@ -174,60 +174,60 @@ Partial Public Class frmTransfer
                     intCheckNegative = 0
                 End If
 
-                ' An "OPENING" memo is numbered in sequence from intReturnId, with the prefix
+                ' An "OPENING" memo is numbered in sequence from intOpeningNo, with the prefix
                 ' "OPENING". For a MemoID with "/", the last part is the number. With exactly four
                 ' parts, such as "PR/A/X/17", the prefix is "PR/A" and VchIDYMD comes from
                 ' MemoDate. Otherwise the prefix is everything before the last "/", so "PR/17"
                 ' gives "PR".
                 If dataRow("MemoID").ToString = "OPENING" Then
-                    strOpenId = intReturnId
-                    strOpenMay = "OPENING"
-                    strReturnVoucherNumber = ""
-                    intReturnId = intReturnId + 1
+                    strVchNumber = intOpeningNo
+                    strVchIdPrefix = "OPENING"
+                    strVchIdYMD = ""
+                    intOpeningNo = intOpeningNo + 1
                     intIsOpening = 1
                 Else
                     intIsOpening = 0
                     If InStr(dataRow("MemoID"), "/") > 0 Then
                         strConvVoucherNo = dataRow.Item("MemoID").ToString.Split("/")
-                        strOpenId = strConvVoucherNo(UBound(strConvVoucherNo))
+                        strVchNumber = strConvVoucherNo(UBound(strConvVoucherNo))
                         If UBound(strConvVoucherNo) = 3 Then
-                            strOpenMay = strConvVoucherNo(0) & "/" & strConvVoucherNo(1)
-                            strReturnVoucherNumber = GetYMD(dataRow.Item("MemoDate").ToString, "Daily")
+                            strVchIdPrefix = strConvVoucherNo(0) & "/" & strConvVoucherNo(1)
+                            strVchIdYMD = GetYMD(dataRow.Item("MemoDate").ToString, "Daily")
                         Else
-                            strOpenMay = Mid(dataRow("MemoID").ToString, 1, Len(dataRow("MemoID").ToString) - Len(strOpenId) - 1)
-                            strReturnVoucherNumber = ""
+                            strVchIdPrefix = Mid(dataRow("MemoID").ToString, 1, Len(dataRow("MemoID").ToString) - Len(strVchNumber) - 1)
+                            strVchIdYMD = ""
                         End If
                     Else
-                        strOpenId = dataRow.Item("MemoID").ToString
-                        strOpenMay = ""
-                        strReturnVoucherNumber = ""
+                        strVchNumber = dataRow.Item("MemoID").ToString
+                        strVchIdPrefix = ""
+                        strVchIdYMD = ""
                     End If
                 End If
 
                 ' An empty number becomes 1 with a random VchIDYMD, and this is logged.
-                If strOpenId = "" Then
-                    strReturnVoucherNumber = RandomNumber()
-                    strOpenId = 1
+                If strVchNumber = "" Then
+                    strVchIdYMD = RandomNumber()
+                    strVchNumber = 1
                     CreateLog("TransferPurchaseReturnTransaction -- MemoID Converted to " & UserNumber & "/1  Serial Number : " & dataRow("SerialNumber").ToString)
                 End If
 
                 intTaxID1 = dataRow("TaxID") : intTaxID2 = dataRow("TaxCode1") : intTaxID3 = dataRow("TaxCode2") : intTaxID4 = dataRow("TaxCode3") : intTaxID5 = dataRow("TaxCode4")
 
-                strTempReturnVoucherNumber = dataRow("VoucherNumber").ToString & ".0001"
+                strAccountSerialNumber = dataRow("VoucherNumber").ToString & ".0001"
 
                 ' Both connections are reopened here after being closed at the start of each row.
                 FR5Conn.Open()
                 FR6Conn.Open()
                 Try
                     ' Once any row of a return fails, its remaining rows are skipped. GoTo NextRow
-                    ' also bypasses the decOldSlNo update below.
-                    If decErrorSlNo = dataRow("SerialNumber") Then
+                    ' also bypasses the dblOldSlNo update below.
+                    If dblErrorSlNo = dataRow("SerialNumber") Then
                         GoTo NextRow
                     End If
                     ' A header is written only on the first row of each SerialNumber, which needs
                     ' the ORDER BY SerialNumber in the query. The running tax totals are reloaded
                     ' from this return's footer at the same point.
-                    If decOldSlNo <> dataRow("SerialNumber") Then
+                    If dblOldSlNo <> dataRow("SerialNumber") Then
                         dblTaxTot1 = Val(dataRow("TaxAmount1")) : dblTaxTot2 = Val(dataRow("TaxAmount2")) : dblTaxTot3 = Val(dataRow("TaxAmount3")) : dblTaxTot4 = Val(dataRow("TaxAmount4"))
                         Try
                             ' Text values have their single quotes doubled. The old MemoID is kept
@@ -235,7 +235,7 @@ Partial Public Class frmTransfer
                             clsDataAccess.InsTableData("insert into PurchaseReturnHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, POSerialNumber,OtherDiscount, OtherCharges, " & _
                           " BillAmount,PurchaseAccountID,CreateLocationId, " & _
                           " LocationID,ModifyLocationId,AccountSerialNumber, UserID,Narration) " & _
-                          " values(" & dataRow("SerialNumber").ToString & ",'" & dataRow("MemoDate").ToString & "','" & Replace(strOpenMay, "'", "''") & "','" & Replace(strReturnVoucherNumber, "'", "''") & "'," & strOpenId & ", 13," & intCustomerId & ",0," & Val(dataRow("OtherDiscount").ToString) & "," & Val(dataRow("OtherCharges").ToString) & "," & dataRow("RoundOffAmount") & "," & intLedgerId & "," & strWHouse6LocID & "," & IIf(IsMultiLocation, strLocationID6, 1) & "," & strWHouse6LocID & ",0," & intOperatorId & ",'Old MemoID: " & Replace(dataRow("MemoID").ToString, "'", "''") & "')")
+                          " values(" & dataRow("SerialNumber").ToString & ",'" & dataRow("MemoDate").ToString & "','" & Replace(strVchIdPrefix, "'", "''") & "','" & Replace(strVchIdYMD, "'", "''") & "'," & strVchNumber & ", 13," & intSupplierId & ",0," & Val(dataRow("OtherDiscount").ToString) & "," & Val(dataRow("OtherCharges").ToString) & "," & dataRow("RoundOffAmount") & "," & intLedgerId & "," & strWHouse6LocID & "," & IIf(IsMultiLocation, strLocationID6, 1) & "," & strWHouse6LocID & ",0," & intOperatorId & ",'Old MemoID: " & Replace(dataRow("MemoID").ToString, "'", "''") & "')")
                             ' Grid row 10 counts headers and row 11 counts detail lines.
                             ProcRow = 10
                             fgFR6T(10, 1) = lngReturnAutoId
@@ -248,15 +248,15 @@ Partial Public Class frmTransfer
                                 clsDataAccess.InsTableData("insert into PurchaseReturnHeader(SerialNumber, VoucherDate, VchIDPrefix,VchIDYMD,VchNumber, VoucherID, AccountID, POSerialNumber,OtherDiscount, OtherCharges, " & _
                           " BillAmount,PurchaseAccountID,CreateLocationId, " & _
                           " LocationID,ModifyLocationId,AccountSerialNumber, UserID,Narration) " & _
-                          " values(" & dataRow("SerialNumber").ToString & ",'" & dataRow("MemoDate").ToString & "','" & Replace(strOpenMay, "'", "''") & "','" & RandomNumber() & "'," & strOpenId & ", 13," & intCustomerId & ",0," & Val(dataRow("OtherDiscount").ToString) & "," & Val(dataRow("OtherCharges").ToString) & "," & dataRow("RoundOffAmount") & "," & intLedgerId & "," & strWHouse6LocID & "," & IIf(IsMultiLocation, strLocationID6, 1) & "," & strWHouse6LocID & ",0," & intOperatorId & ",'Old MemoID: " & Replace(dataRow("MemoID").ToString, "'", "''") & "')")
+                          " values(" & dataRow("SerialNumber").ToString & ",'" & dataRow("MemoDate").ToString & "','" & Replace(strVchIdPrefix, "'", "''") & "','" & RandomNumber() & "'," & strVchNumber & ", 13," & intSupplierId & ",0," & Val(dataRow("OtherDiscount").ToString) & "," & Val(dataRow("OtherCharges").ToString) & "," & dataRow("RoundOffAmount") & "," & intLedgerId & "," & strWHouse6LocID & "," & IIf(IsMultiLocation, strLocationID6, 1) & "," & strWHouse6LocID & ",0," & intOperatorId & ",'Old MemoID: " & Replace(dataRow("MemoID").ToString, "'", "''") & "')")
                                 ProcRow = 10
                                 fgFR6T(10, 1) = lngReturnAutoId
                                 lngReturnAutoId = lngReturnAutoId + 1
                                 CreateLog("TransferPurchaseReturnTransaction -- PurchaseReturnHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & dataRow("SerialNumber").ToString)
                             Else
                                 CreateLog("TransferPurchaseReturnTransaction -- PurchaseReturnHeader data not Saved where  Serial Number : " & dataRow("SerialNumber").ToString)
-                                decErrorSlNo = dataRow("SerialNumber")
-                                intCheckAccount = 1
+                                dblErrorSlNo = dataRow("SerialNumber")
+                                intErrorFlag = 1
                                 GoTo NextRow
                             End If
                         End Try
@@ -279,11 +279,11 @@ Partial Public Class frmTransfer
                     ' footer TaxAmount1 of 10.00 at rate 5 and lines of 100 and 101, the first
                     ' line gets 5.00 and the last gets the remaining 5.00 rather than 5.05.
                     If dataRow("TaxAmount") <> 0 Then
-                        ' decRow has already been incremented, so Rows(decRow) is the row after
+                        ' lngRow has already been incremented, so Rows(lngRow) is the row after
                         ' this one. If that row is missing or belongs to another SerialNumber,
                         ' this is the return's last line.
-                        If ds(0).Tables(0).Rows.Count > decRow Then
-                            If dataRow("SerialNumber") = ds(0).Tables(0).Rows(decRow).Item("SerialNumber") Then
+                        If ds(0).Tables(0).Rows.Count > lngRow Then
+                            If dataRow("SerialNumber") = ds(0).Tables(0).Rows(lngRow).Item("SerialNumber") Then
                                 dblTaxAmt1 = FormatNumber(Val(dblSubTotal * Math.Abs(dataRow("TaxRate1")) / 100), 2)
                                 dblTaxAmt2 = FormatNumber(Val(dblSubTotal * Math.Abs(dataRow("TaxRate2")) / 100), 2)
                                 dblTaxAmt3 = FormatNumber(Val(dblSubTotal * Math.Abs(dataRow("TaxRate3")) / 100), 2)
@@ -309,21 +309,21 @@ Partial Public Class frmTransfer
 
                     clsDataAccess.InsTableData("insert into PurchaseReturnDetail(SerialNumber, ProductID, ChildID, LocationCode, Quantity, PurchaseCost, SellingRate, WarehouseID, TaxID, TaxRate," & _
                     "IncludeInRate, TaxID1, TaxRate1, TaxAmount1, TaxID2, TaxRate2, TaxAmount2, TaxID3, TaxRate3, TaxAmount3, TaxID4, TaxRate4, TaxAmount4, POSerialNumber,DiscPercent) " & _
-                    "values(" & dataRow("SerialNumber").ToString & ",'" & Replace(strChildId, "'", "''") & "', " & "'" & Replace(strVoucherId, "'", "''") & "','001'," & dataRow.Item("Quantity") & "," & dataRow.Item("CostPrice") & ",0," & strMultiLocation & "," & intTaxID1 & "," & Math.Abs(dataRow.Item("TaxRate")) & "," & intCheckNegative & "," & intTaxID2 & "," & Math.Abs(dataRow.Item("TaxRate1")) & "," & dblTaxAmt1 & "," & intTaxID3 & "," & Math.Abs(dataRow.Item("TaxRate2")) & "," & dblTaxAmt2 & "," & intTaxID4 & "," & Math.Abs(dataRow.Item("TaxRate3")) & "," & dblTaxAmt3 & "," & intTaxID5 & "," & Math.Abs(dataRow.Item("TaxRate4")) & "," & dblTaxAmt4 & ",0," & Val(dataRow("BillDiscountPercent")) + Val(dataRow("OtherDiscountPercent")) & ")")
+                    "values(" & dataRow("SerialNumber").ToString & ",'" & Replace(strProductId, "'", "''") & "', " & "'" & Replace(strChildId, "'", "''") & "','001'," & dataRow.Item("Quantity") & "," & dataRow.Item("CostPrice") & ",0," & strWarehouseID6 & "," & intTaxID1 & "," & Math.Abs(dataRow.Item("TaxRate")) & "," & intCheckNegative & "," & intTaxID2 & "," & Math.Abs(dataRow.Item("TaxRate1")) & "," & dblTaxAmt1 & "," & intTaxID3 & "," & Math.Abs(dataRow.Item("TaxRate2")) & "," & dblTaxAmt2 & "," & intTaxID4 & "," & Math.Abs(dataRow.Item("TaxRate3")) & "," & dblTaxAmt3 & "," & intTaxID5 & "," & Math.Abs(dataRow.Item("TaxRate4")) & "," & dblTaxAmt4 & ",0," & Val(dataRow("BillDiscountPercent")) + Val(dataRow("OtherDiscountPercent")) & ")")
                     ProcRow = 11
                     fgFR6T(11, 1) = I
                     I = I + 1
                 Catch ex As Exception
                     ' The header and the lines already written of the failed return are deleted,
-                    ' and decErrorSlNo makes its later rows skip.
-                    decErrorSlNo = dataRow("SerialNumber")
-                    clsDataAccess.ExecuteDataSet("Delete from PurchaseReturnHeader where SerialNumber=" & decErrorSlNo, FR6Conn)
-                    clsDataAccess.ExecuteDataSet("Delete from PurchaseReturnDetail where SerialNumber=" & decErrorSlNo, FR6Conn)
+                    ' and dblErrorSlNo makes its later rows skip.
+                    dblErrorSlNo = dataRow("SerialNumber")
+                    clsDataAccess.ExecuteDataSet("Delete from PurchaseReturnHeader where SerialNumber=" & dblErrorSlNo, FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from PurchaseReturnDetail where SerialNumber=" & dblErrorSlNo, FR6Conn)
                     CreateLog("TransferPurchaseReturnTransaction --  " & ex.Message & "PurchaseReturn Serial Number : " & dataRow("SerialNumber").ToString)
-                    intCheckAccount = 1
+                    intErrorFlag = 1
                 End Try
 
-                decOldSlNo = dataRow("SerialNumber")
+                dblOldSlNo = dataRow("SerialNumber")
 NextRow:
             Next
             ds(0) = Nothing
@@ -361,8 +361,8 @@ NextRow:
             Footer4.Text = ""
 
             ProcRow = 12
-            ' Any row failure sets intCheckAccount, so the result is False.
-            If intCheckAccount = 0 Then
+            ' Any row failure sets intErrorFlag, so the result is False.
+            If intErrorFlag = 0 Then
                 blnError = True
             Else
                 blnError = False
