@@ -24,8 +24,8 @@ Partial Public Class frmTransfer
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Function TransferSaleOrderTransaction() As Boolean
-        Dim SaleOrderSerialNumber As Double
-        Dim SerialNumber As Double
+        Dim FailedSerialNumber As Double
+        Dim PreviousSerialNumber As Double
         Dim ModifierProductID As String
         Dim YMD As String
 
@@ -99,12 +99,12 @@ Partial Public Class frmTransfer
             Dim Flag As Integer = 0
             Dim IncludeInRate As Integer = 0
 
-            Dim VchNoTRNINV As String
+            Dim AccountSerialNumber As String
             Dim ProductID As String
             Dim VoucherNo As String
             Dim WarehouseName As String
 
-            VchNoTRNINV = 0.0001
+            AccountSerialNumber = 0.0001
             Dim LocationID As String = 1
             Dim WarehouseID As String = 1
             Dim ModeOfPaymentID As String = "1"
@@ -201,7 +201,7 @@ Partial Public Class frmTransfer
                 TaxID3 = DR3("TaxCode3")
                 TaxID4 = DR3("TaxCode4")
 
-                VchNoTRNINV = DR3("VoucherNumber").ToString & ".0001"
+                AccountSerialNumber = DR3("VoucherNumber").ToString & ".0001"
                 FR5Conn.Open()
                 FR6Conn.Open()
                 ' Lines without a product are logged and skipped, and nothing is inserted for
@@ -214,12 +214,12 @@ Partial Public Class frmTransfer
 
                 Try
                     ' Rows arrive one per detail line, sorted by SerialNumber, so every row of an
-                    ' order is contiguous. Once a header fails, SaleOrderSerialNumber holds its
+                    ' order is contiguous. Once a header fails, FailedSerialNumber holds its
                     ' serial and the remaining lines of that order are skipped here.
-                    If SaleOrderSerialNumber = DR3("SerialNumber") Then Continue For
+                    If FailedSerialNumber = DR3("SerialNumber") Then Continue For
                     ' The header is inserted only on the first row of each serial number; later
                     ' rows of the same order add detail lines only.
-                    If SerialNumber <> DR3("SerialNumber") Then
+                    If PreviousSerialNumber <> DR3("SerialNumber") Then
                         Try
 
 
@@ -261,8 +261,8 @@ Partial Public Class frmTransfer
                                 ' Any other header failure marks the serial as failed, so its
                                 ' remaining lines are skipped, and removes whatever header row may
                                 ' exist for it.
-                                SaleOrderSerialNumber = DR3("SerialNumber")
-                                clsDataAccess.ExecuteDataSet("Delete from SaleOrderHeader where SerialNumber=" & SaleOrderSerialNumber, FR6Conn)
+                                FailedSerialNumber = DR3("SerialNumber")
+                                clsDataAccess.ExecuteDataSet("Delete from SaleOrderHeader where SerialNumber=" & FailedSerialNumber, FR6Conn)
                                 CreateLog("TransferSaleOrderTransaction -- SaleOrderHeader data not Saved where  Serial Number : " & DR3("SerialNumber").ToString)
                                 Continue For
                             End If
@@ -300,13 +300,13 @@ Partial Public Class frmTransfer
                 Catch ex As Exception
                     ' A failed detail line deletes the order header and its lines and marks the
                     ' serial, so no more lines of that order are inserted.
-                    SaleOrderSerialNumber = DR3("SerialNumber")
-                    clsDataAccess.ExecuteDataSet("Delete from SaleOrderHeader where SerialNumber=" & SaleOrderSerialNumber, FR6Conn)
-                    clsDataAccess.ExecuteDataSet("Delete from SaleOrderDetail where SerialNumber=" & SaleOrderSerialNumber, FR6Conn)
+                    FailedSerialNumber = DR3("SerialNumber")
+                    clsDataAccess.ExecuteDataSet("Delete from SaleOrderHeader where SerialNumber=" & FailedSerialNumber, FR6Conn)
+                    clsDataAccess.ExecuteDataSet("Delete from SaleOrderDetail where SerialNumber=" & FailedSerialNumber, FR6Conn)
                     CreateLog("TransferSaleOrderTransaction --  " & ex.Message & "SaleOrder Serial Number : " & DR3("SerialNumber").ToString)
                     IsError = 1
                 End Try
-                SerialNumber = DR3("SerialNumber")
+                PreviousSerialNumber = DR3("SerialNumber")
 
             Next
 
