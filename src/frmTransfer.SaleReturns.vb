@@ -38,9 +38,9 @@ Partial Public Class frmTransfer
             Next
             ds(0) = Nothing
 
-            Dim GblStrSql As String = ""
+            Dim strSql As String = ""
             'Footer for getting Vch No 
-            GblStrSql = "SELECT SH.SerialNumber, isnull(SH.MemoID,'') as MemoID, isnull(SH.VoucherNumber,0) as VoucherNumber" _
+            strSql = "SELECT SH.SerialNumber, isnull(SH.MemoID,'') as MemoID, isnull(SH.VoucherNumber,0) as VoucherNumber" _
                         & ", isnull(SH.MemoDate,'') as MemoDate, isnull(SH.MemoTime,'') as MemoTime, isnull(SH.WarehouseID,'0001') AS LocationCode" _
                         & ", isnull(SH.IsPrinted,0) as IsPrinted, isnull(A6.AccountID,3) as AccountCode, isNull(U.UserID,'1') as OperatorCode" _
                         & ", isnull(SD.IsComplimentary,0) as IsComplimentary,SD.ProductID, SD.ChildID, isnull(SD.Remarks,'') as Remarks, SD.Quantity" _
@@ -68,7 +68,7 @@ Partial Public Class frmTransfer
                         & ReturnQueryString("WarehouseLocation", "SH", "WL5", "WL6", "") & _
                         " LEFT JOIN (SELECT PrintName, MIN(UserID) AS UserID FROM " & m_FR6Data & "..UserMaster GROUP BY PrintName) AS U ON SH.OperatorCode = U.PrintName WHERE SH.CompanyCode='0001' AND SH.TempID = -1 AND SF.TempID = -1 AND SD.TempID = -1 AND SH.MemoDate " & GblDateRange & " ORDER BY SH.SerialNumber,SD.ProductID"
 
-            ds(0) = clsDataAccess.ExecuteDataSet(GblStrSql, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet(strSql, FR5Conn)
 
             Dim CustomerCode As String = "00001"
             Dim AccountCode As Integer = 4
@@ -82,14 +82,14 @@ Partial Public Class frmTransfer
             Dim CheckVoucherNo As Integer = 0
             Dim CheckTaxRate As Integer = 0
             Dim AccountSerialNumber As String = 0.0001
-            Dim strWarehouseID As String = "1"
+            Dim strLocationID As String = "1"
             Dim WarehouseID6 As String = "1"
             Dim MOPID As String = "1"
             Dim strProductID As String = ""
             Dim strSalesPersonID As String = "1"
             Dim RateType As String = "1"
             Dim LocationID6 As String = "1"
-            Dim strLocationID As String
+            Dim strWarehouseName As String
             Dim ProductID As String
             Dim ChildID As String
             Dim ParentProductID As String
@@ -105,18 +105,18 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
                 If IsMultiLocation Then
                     WarehouseID6 = "1"
-                    strWarehouseID = row("LocationID6")
+                    strLocationID = row("LocationID6")
                     LocationID6 = 1
                     If ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
-                        strLocationID = ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
-                        If strLocationID = "[NONE]" Then
+                        strWarehouseName = ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
+                        If strWarehouseName = "[NONE]" Then
                             LocationID6 = 1
                         Else
-                            LocationID6 = ReturnFieldIdFromFR6(strLocationID, "LocationMaster", "LocationName", "LocationID")
+                            LocationID6 = ReturnFieldIdFromFR6(strWarehouseName, "LocationMaster", "LocationName", "LocationID")
                         End If
                     End If
-                    If strWarehouseID = -1 Then
-                        strWarehouseID = 1
+                    If strLocationID = -1 Then
+                        strLocationID = 1
                     End If
                     If LocationID6 = -1 Then
                         LocationID6 = 1
@@ -149,11 +149,11 @@ Partial Public Class frmTransfer
                     Else
                         CheckVoucherNo = 0
                         If InStr(row("MemoID"), "/") > 0 Then
-                            Dim tmpArray() As String
-                            tmpArray = row("MemoID").ToString.Split("/"c)
-                            oldVchNo = tmpArray(UBound(tmpArray))
-                            If UBound(tmpArray) = 3 Then
-                                oldMemoNo = tmpArray(0) & "/" & tmpArray(1)
+                            Dim MemoIDParts() As String
+                            MemoIDParts = row("MemoID").ToString.Split("/"c)
+                            oldVchNo = MemoIDParts(UBound(MemoIDParts))
+                            If UBound(MemoIDParts) = 3 Then
+                                oldMemoNo = MemoIDParts(0) & "/" & MemoIDParts(1)
                                 oldMemoNoYMD = GetYMD(row("MemoDate").ToString, "Daily")
                             Else
                                 oldMemoNo = Mid(row("MemoID").ToString, 1, Len(row("MemoID").ToString) - Len(oldVchNo) - 1)
@@ -184,16 +184,16 @@ Partial Public Class frmTransfer
                     FR6Conn.Open()
 
                     Try
-                        If ErrorSerialNumber = row("SerialNumber") Then GoTo PassValue1
+                        If ErrorSerialNumber = row("SerialNumber") Then GoTo NextRow
                         If oldSerialNumber <> row("SerialNumber") Then
                             Try
-                                frmTransfer.clsDataAccess.InsTableData("insert into SaleReturnHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID,LayoutID, DateTimeIn, CustomerID, LinkCustomerID,Narration, OtherCharges, OtherDiscount, BillAmount, CRMPoints, CRMPointsToParent, IsPrinted, SaleAccountID, AccountSerialNumber, CreateLocationID, LocationID, ModifyLocationID, UserID)  values(" & row("SerialNumber").ToString & ",'" & row("MemoDate").ToString & "'," & "'" & oldMemoNo.Replace("'", "''") & "','" & oldMemoNoYMD & "'," & oldVchNo & ",17," & RateType & "," & "'" & CDate(row("MemoDate")) + " " + row("MemoTime") & "'," & "'" & CustomerCode.Replace("'", "''") & "',1,'Old MemoID: " & row("MemoID").ToString.Replace("'", "''") & "',0," & "0," & row("RoundOffAmount") & ",0,0," & row("IsPrinted") & "," & AccountCode & "," & "0," & LocationID6 & "," & IIf(IsMultiLocation, strWarehouseID, 1) & "," & LocationID6 & "," & OperatorCode & ")")
+                                frmTransfer.clsDataAccess.InsTableData("insert into SaleReturnHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID,LayoutID, DateTimeIn, CustomerID, LinkCustomerID,Narration, OtherCharges, OtherDiscount, BillAmount, CRMPoints, CRMPointsToParent, IsPrinted, SaleAccountID, AccountSerialNumber, CreateLocationID, LocationID, ModifyLocationID, UserID)  values(" & row("SerialNumber").ToString & ",'" & row("MemoDate").ToString & "'," & "'" & oldMemoNo.Replace("'", "''") & "','" & oldMemoNoYMD & "'," & oldVchNo & ",17," & RateType & "," & "'" & CDate(row("MemoDate")) + " " + row("MemoTime") & "'," & "'" & CustomerCode.Replace("'", "''") & "',1,'Old MemoID: " & row("MemoID").ToString.Replace("'", "''") & "',0," & "0," & row("RoundOffAmount") & ",0,0," & row("IsPrinted") & "," & AccountCode & "," & "0," & LocationID6 & "," & IIf(IsMultiLocation, strLocationID, 1) & "," & LocationID6 & "," & OperatorCode & ")")
                                 ProcRow = 6
                                 fgFR6T2.Item(6, 1) = VchNo
                                 VchNo += 1
                             Catch ex As Exception
                                 If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                                    frmTransfer.clsDataAccess.InsTableData("insert into SaleReturnHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID,LayoutID, DateTimeIn, CustomerID, LinkCustomerID,Narration, OtherCharges, OtherDiscount, BillAmount, CRMPoints, CRMPointsToParent, IsPrinted, SaleAccountID, AccountSerialNumber, CreateLocationID, LocationID, ModifyLocationID, UserID)  values(" & row("SerialNumber").ToString & ",'" & row("MemoDate").ToString & "'," & "'" & oldMemoNo.Replace("'", "''") & "','" & RandomNumber() & "'," & oldVchNo & ",17," & RateType & "," & "'" & CDate(row("MemoDate")) + " " + row("MemoTime") & "'," & "'" & CustomerCode.Replace("'", "''") & "',1,'Old MemoID: " & row("MemoID").ToString.Replace("'", "''") & "',0," & "0," & row("RoundOffAmount") & ",0,0," & row("IsPrinted") & "," & AccountCode & "," & "0," & LocationID6 & "," & IIf(IsMultiLocation, strWarehouseID, 1) & "," & LocationID6 & "," & OperatorCode & ")")
+                                    frmTransfer.clsDataAccess.InsTableData("insert into SaleReturnHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID,LayoutID, DateTimeIn, CustomerID, LinkCustomerID,Narration, OtherCharges, OtherDiscount, BillAmount, CRMPoints, CRMPointsToParent, IsPrinted, SaleAccountID, AccountSerialNumber, CreateLocationID, LocationID, ModifyLocationID, UserID)  values(" & row("SerialNumber").ToString & ",'" & row("MemoDate").ToString & "'," & "'" & oldMemoNo.Replace("'", "''") & "','" & RandomNumber() & "'," & oldVchNo & ",17," & RateType & "," & "'" & CDate(row("MemoDate")) + " " + row("MemoTime") & "'," & "'" & CustomerCode.Replace("'", "''") & "',1,'Old MemoID: " & row("MemoID").ToString.Replace("'", "''") & "',0," & "0," & row("RoundOffAmount") & ",0,0," & row("IsPrinted") & "," & AccountCode & "," & "0," & LocationID6 & "," & IIf(IsMultiLocation, strLocationID, 1) & "," & LocationID6 & "," & OperatorCode & ")")
                                     ProcRow = 6
                                     fgFR6T2.Item(6, 1) = VchNo
                                     VchNo += 1
@@ -228,7 +228,7 @@ Partial Public Class frmTransfer
                     End Try
                     oldSerialNumber = row("SerialNumber")
                 End If
-PassValue1:
+NextRow:
             Next
 
             ds(0) = Nothing
@@ -264,9 +264,9 @@ PassValue1:
 
             Next
 
-            Dim GblStr As String = ""
-            GblStr = "Update SaleReturnHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
-            frmTransfer.clsDataAccess.ExecuteDataSet(GblStr, FR6Conn)
+            Dim strRoundOffSql As String = ""
+            strRoundOffSql = "Update SaleReturnHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
+            frmTransfer.clsDataAccess.ExecuteDataSet(strRoundOffSql, FR6Conn)
 
             'Transfer Sale Return Amount to account 
             Footer5.Text = "Transfer Sale Return Amount"

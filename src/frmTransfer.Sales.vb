@@ -40,9 +40,9 @@ Partial Public Class frmTransfer
             Next
             ds(0) = Nothing
 
-            Dim GblStrSql As String = ""
+            Dim strSql As String = ""
             ' One row per sale line; the footer and the lookups ride along on every line.
-            GblStrSql = "SELECT SH.SerialNumber, isnull(SH.MemoID,'') as MemoID, isnull(SH.VoucherNumber,0) as VoucherNumber" _
+            strSql = "SELECT SH.SerialNumber, isnull(SH.MemoID,'') as MemoID, isnull(SH.VoucherNumber,0) as VoucherNumber" _
                         & ", isnull(SH.MemoDate,'') as MemoDate, isnull(SH.MemoTime,'') as MemoTime, isnull(SH.WarehouseID,'0001') AS LocationCode" _
                         & ", isnull(SH.IsPrinted,0) as IsPrinted, isnull(A6.AccountID,3) as AccountCode, isNull(U.UserID,'1') as OperatorCode" _
                         & ", isnull(SD.IsComplimentary,0) as IsComplimentary,SD.ProductID, SD.ChildID, isnull(SD.Remarks,'') as Remarks, SD.Quantity" _
@@ -70,7 +70,7 @@ Partial Public Class frmTransfer
                         & ReturnQueryString("WarehouseLocation", "SH", "WL5", "WL6", "") & _
                         " LEFT JOIN (SELECT PrintName, MIN(UserID) AS UserID FROM " & m_FR6Data & "..UserMaster GROUP BY PrintName) AS U ON SH.OperatorCode = U.PrintName WHERE SH.CompanyCode='0001' AND SH.TempID = -1 AND SF.TempID = -1 AND SD.TempID = -1 AND SH.MemoDate " & GblDateRange & " ORDER BY SH.SerialNumber,SD.ProductID"
 
-            ds(0) = clsDataAccess.ExecuteDataSet(GblStrSql, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet(strSql, FR5Conn)
 
             Dim CustomerCode As String = "00001"
             Dim AccountCode As Integer = 4
@@ -82,12 +82,12 @@ Partial Public Class frmTransfer
             Dim TaxCode4 As Integer = 1
             Dim VoucherNo As Integer = 1
             Dim CheckTaxRate As Integer = 0
-            Dim strWarehouseID As String = "1"
+            Dim strLocationID As String = "1"
             Dim WarehouseID6 As String = "1"
             Dim MOPID As String = "1"
             Dim strSalesPersonID As String = "1"
             Dim LocationID6 As String = "1"
-            Dim strLocationID As String
+            Dim strWarehouseName As String
             Dim ProductID As String
             Dim ChildID As String
             Dim ParentProductID As String = ""
@@ -106,17 +106,17 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
                 If IsMultiLocation Then
                     WarehouseID6 = "1"
-                    strWarehouseID = row("LocationID6")
+                    strLocationID = row("LocationID6")
                     If ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
-                        strLocationID = ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
-                        If strLocationID = "[NONE]" Then
+                        strWarehouseName = ReturnFieldNameFromFR5(row("SerialNumber").ToString.Split("."c)(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
+                        If strWarehouseName = "[NONE]" Then
                             LocationID6 = 1
                         Else
-                            LocationID6 = ReturnFieldIdFromFR6(strLocationID, "LocationMaster", "LocationName", "LocationID")
+                            LocationID6 = ReturnFieldIdFromFR6(strWarehouseName, "LocationMaster", "LocationName", "LocationID")
                         End If
                     End If
-                    If strWarehouseID = -1 Then
-                        strWarehouseID = 1
+                    If strLocationID = -1 Then
+                        strLocationID = 1
                     End If
                     If LocationID6 = -1 Then
                         LocationID6 = 1
@@ -150,11 +150,11 @@ Partial Public Class frmTransfer
                         VoucherNo += 1
                     Else
                         If InStr(row("MemoID"), "/") > 0 Then
-                            Dim tmpArray() As String
-                            tmpArray = row("MemoID").ToString.Split("/"c)
-                            oldVchNo = tmpArray(UBound(tmpArray))
-                            If UBound(tmpArray) = 3 Then
-                                oldMemoNo = tmpArray(0) & "/" & tmpArray(1)
+                            Dim MemoIDParts() As String
+                            MemoIDParts = row("MemoID").ToString.Split("/"c)
+                            oldVchNo = MemoIDParts(UBound(MemoIDParts))
+                            If UBound(MemoIDParts) = 3 Then
+                                oldMemoNo = MemoIDParts(0) & "/" & MemoIDParts(1)
                                 oldMemoNoYMD = GetYMD(CDate(row("MemoDate")), "Daily")
                             Else
                                 oldMemoNo = Mid(row("MemoID").ToString, 1, Len(row("MemoID").ToString) - Len(oldVchNo) - 1)
@@ -189,7 +189,7 @@ Partial Public Class frmTransfer
                     FR6Conn.Open()
 
                     Try
-                        If ErrorSerialNumber = row("SerialNumber") Then GoTo PassValue1
+                        If ErrorSerialNumber = row("SerialNumber") Then GoTo NextRow
                         If oldSerialNumber <> row("SerialNumber") Then
                             ' The header goes in on the first line of each serial. AccountSerialNumber
                             ' 0 marks it as not yet posted to accounts.
@@ -198,7 +198,7 @@ Partial Public Class frmTransfer
                                     row("SerialNumber"), row("MemoDate"), oldMemoNo, oldMemoNoYMD, oldVchNo, _
                                     dtDateTimeIn, CustomerCode, "Old MemoID: " & row("MemoID").ToString, _
                                     row("RoundOffAmount"), row("IsPrinted"), AccountCode, _
-                                    CInt(LocationID6), CInt(IIf(IsMultiLocation, strWarehouseID, 1)), CInt(LocationID6), OperatorCode)
+                                    CInt(LocationID6), CInt(IIf(IsMultiLocation, strLocationID, 1)), CInt(LocationID6), OperatorCode)
                                 ProcRow = 2
                                 fgFR6T2.Item(2, 1) = VchNo
                                 fgFR6T2.Item(4, 1) = VchNo
@@ -209,7 +209,7 @@ Partial Public Class frmTransfer
                                         row("SerialNumber"), row("MemoDate"), oldMemoNo, RandomNumber(), oldVchNo, _
                                         dtDateTimeIn, CustomerCode, "Old MemoID: " & row("MemoID").ToString, _
                                         row("RoundOffAmount"), row("IsPrinted"), AccountCode, _
-                                        CInt(LocationID6), CInt(IIf(IsMultiLocation, strWarehouseID, 1)), CInt(LocationID6), OperatorCode)
+                                        CInt(LocationID6), CInt(IIf(IsMultiLocation, strLocationID, 1)), CInt(LocationID6), OperatorCode)
                                     ProcRow = 2
                                     fgFR6T2.Item(2, 1) = VchNo
                                     fgFR6T2.Item(4, 1) = VchNo
@@ -221,7 +221,7 @@ Partial Public Class frmTransfer
                                     ExecuteInsert("Delete from SaleHeader where SerialNumber=@p0", row("SerialNumber"))
                                     CreateLog("TransferSaleTransaction --  " & ex.Message & "SaleHeader Serial Number : " & row("SerialNumber").ToString)
                                     IsError = 1
-                                    GoTo PassValue1
+                                    GoTo NextRow
                                 End If
                             End Try
                         End If
@@ -259,7 +259,7 @@ Partial Public Class frmTransfer
                     End Try
                     oldSerialNumber = row("SerialNumber")
                 End If
-PassValue1:
+NextRow:
             Next
 
             ds(0) = Nothing
@@ -300,9 +300,9 @@ PassValue1:
 
             FR6Conn.Close()
             FR6Conn.Open()
-            Dim GblStr As String = ""
-            GblStr = "Update SaleHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
-            clsDataAccess.ExecuteDataSet(GblStr, FR6Conn)
+            Dim strRoundOffSql As String = ""
+            strRoundOffSql = "Update SaleHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
+            clsDataAccess.ExecuteDataSet(strRoundOffSql, FR6Conn)
 
             'Transfer Sale Amount to account 
             Footer5.Text = "Transfer Sale Amount"
