@@ -7,7 +7,7 @@ Partial Public Class frmTransfer
 
     Private Function TransferPhysicalStockTransaction() As Boolean
         Try
-            Dim lblnError As Integer
+            Dim IsError As Integer
             Dim dr As DataRow
             Dim QryStr As String
             Dim PrevReference As Double
@@ -18,8 +18,8 @@ Partial Public Class frmTransfer
 
             Dim ProductId As String
 
-            Dim Remarks2 As String
-            Dim MemoNo2() As String
+            Dim VoucherPrefix As String
+            Dim MemoIDParts() As String
             Dim IntNo As Integer
 
             Dim WareHouseNAME As String
@@ -33,7 +33,7 @@ Partial Public Class frmTransfer
             Dim Sct As Integer
             Dim Pct As Integer
 
-            Dim LocationID5 As String
+            Dim CreateLocationID As String
             Dim LocationID6 As String
             Dim WarehouseID6 As String
 
@@ -62,7 +62,7 @@ Partial Public Class frmTransfer
 
             ProcRow = 11
             ProcCount = 0
-            lblnError = 0
+            IsError = 0
 
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT CompanyName,UseMultiLocation FROM Companymaster ", FR5Conn)
 
@@ -112,7 +112,7 @@ Partial Public Class frmTransfer
             VoucherD = ""
             SellingPrice = 1
             LOID = "1"
-            LocationID5 = 1
+            CreateLocationID = 1
 
             I = 1
 
@@ -131,21 +131,21 @@ Partial Public Class frmTransfer
                     ' The part of SerialNumber after "." is looked up as WareHouseID. A serial
                     ' without "." throws here, outside the per-row Try, and ends the whole
                     ' transfer. No match leaves location 1.
-                    LocationID5 = 1
+                    CreateLocationID = 1
                     If ReturnFieldNameFromFR5(dr("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         WareHouseNAME = ReturnFieldNameFromFR5(dr("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         If WareHouseNAME = "[NONE]" Then
-                            LocationID5 = 1
+                            CreateLocationID = 1
                         Else
-                            LocationID5 = ReturnFieldIdFromFR6(WareHouseNAME, "LocationMaster", "LocationName", "LocationID")
+                            CreateLocationID = ReturnFieldIdFromFR6(WareHouseNAME, "LocationMaster", "LocationName", "LocationID")
                         End If
                     End If
 
                     If LocationID6 = -1 Then
                         LocationID6 = 1
                     End If
-                    If LocationID5 = -1 Then
-                        LocationID5 = 1
+                    If CreateLocationID = -1 Then
+                        CreateLocationID = 1
                     End If
                 Else
                     WarehouseID6 = dr("WarehouseID6")
@@ -158,7 +158,7 @@ Partial Public Class frmTransfer
                 ' A row without a product is logged and skipped, and the run is marked as failed.
                 If ProductId = "" Or ProductId Is Nothing Then
                     CreateLog("TransferPhysicalStockTransaction --  No Data found for product : " & dr("ProductId"))
-                    lblnError = 1
+                    IsError = 1
                     GoTo nextCheck
                 End If
 
@@ -166,19 +166,19 @@ Partial Public Class frmTransfer
                 ' prefix of "A/B", and a date part from MemoDate. "A/B/12" gives a prefix of "A/B"
                 ' and no date part.
                 If InStr(dr("MemoID"), "/") > 0 Then
-                    MemoNo2 = dr("MemoID").ToString.Split("/")
-                    MemoNo = MemoNo2(UBound(MemoNo2))
+                    MemoIDParts = dr("MemoID").ToString.Split("/")
+                    MemoNo = MemoIDParts(UBound(MemoIDParts))
 
-                    If UBound(MemoNo2) = 3 Then
-                        Remarks2 = MemoNo2(0) & "/" & MemoNo2(1)
+                    If UBound(MemoIDParts) = 3 Then
+                        VoucherPrefix = MemoIDParts(0) & "/" & MemoIDParts(1)
                         DateYMD = GetYMD(dr("MemoDate").ToString, "Daily")
                     Else
-                        Remarks2 = Mid$(dr("MemoID").ToString, 1, Len(dr("MemoID").ToString) - Len(MemoNo) - 1)
+                        VoucherPrefix = Mid$(dr("MemoID").ToString, 1, Len(dr("MemoID").ToString) - Len(MemoNo) - 1)
                         DateYMD = ""
                     End If
                 Else
                     MemoNo = dr("MemoID").ToString
-                    Remarks2 = ""
+                    VoucherPrefix = ""
                     DateYMD = ""
                 End If
 
@@ -207,9 +207,9 @@ Partial Public Class frmTransfer
                             "VoucherID, WarehouseID, CompareID, StatusID, CreateLocationId, " & _
                             "LocationId, ModifyLocationID, UserID, Narration " & _
                             ") values(" & dr("SerialNumber").ToString & ",'" & dr("MemoDate").ToString.Replace("'", "''") & "'," & _
-                            "'" & Remarks2.Replace("'", "''") & "','" & DateYMD & "','" & MemoNo.Replace("'", "''") & "',9," & WarehouseID6 & "," & _
-                            "75,127," & LocationID5 & "," & IIf(IsMultiLocation, LocationID6, 1) & "," & _
-                            LocationID5 & "," & OprID & ",'" & dr("Remarks").ToString.Replace("'", "''") & "')")
+                            "'" & VoucherPrefix.Replace("'", "''") & "','" & DateYMD & "','" & MemoNo.Replace("'", "''") & "',9," & WarehouseID6 & "," & _
+                            "75,127," & CreateLocationID & "," & IIf(IsMultiLocation, LocationID6, 1) & "," & _
+                            CreateLocationID & "," & OprID & ",'" & dr("Remarks").ToString.Replace("'", "''") & "')")
                             ProcRow = 10
                             ' Cell (10,1) shows the running header count, and cell (11,1) below
                             ' shows the detail count.
@@ -225,9 +225,9 @@ Partial Public Class frmTransfer
                             "VoucherID, WarehouseID, CompareID, StatusID, CreateLocationId, " & _
                             "LocationId, ModifyLocationID, UserID, Narration " & _
                             ") values(" & dr("SerialNumber").ToString & ",'" & dr("MemoDate").ToString.Replace("'", "''") & "'," & _
-                            "'" & Remarks2.Replace("'", "''") & "','" & RandomNumber() & "','" & MemoNo.Replace("'", "''") & "',9," & WarehouseID6 & "," & _
-                            "75,127," & LocationID5 & "," & IIf(IsMultiLocation, LocationID6, 1) & "," & _
-                            LocationID5 & "," & OprID & ",'" & dr("Remarks").ToString.Replace("'", "''") & "')")
+                            "'" & VoucherPrefix.Replace("'", "''") & "','" & RandomNumber() & "','" & MemoNo.Replace("'", "''") & "',9," & WarehouseID6 & "," & _
+                            "75,127," & CreateLocationID & "," & IIf(IsMultiLocation, LocationID6, 1) & "," & _
+                            CreateLocationID & "," & OprID & ",'" & dr("Remarks").ToString.Replace("'", "''") & "')")
                                 ProcRow = 10
                                 fgFR6T2.Item(10, 1) = ID
                                 ID = ID + 1
@@ -237,7 +237,7 @@ Partial Public Class frmTransfer
                                 ' Removes any header left for this serial before the row is
                                 ' skipped.
                                 clsDataAccess.ExecuteDataSet("Delete from PhysicalStockHeader where SerialNumber=" & dr("SerialNumber"), FR6Conn)
-                                lblnError = 1
+                                IsError = 1
                                 GoTo nextCheck
                             End If
                         End Try
@@ -257,7 +257,7 @@ Partial Public Class frmTransfer
                     clsDataAccess.ExecuteDataSet("Delete from PhysicalStockHeader where SerialNumber=" & dr("SerialNumber"), FR6Conn)
                     clsDataAccess.ExecuteDataSet("Delete from PhysicalStockDetail where SerialNumber=" & dr("SerialNumber"), FR6Conn)
                     CreateLog("TransferPhysicalStockTransaction --  " & ex.Message & "PhysicalStock Serial Number : " & dr("SerialNumber").ToString)
-                    lblnError = 1
+                    IsError = 1
                 End Try
 
                 ' This point is reached after a caught detail or header failure as well, so the
@@ -270,7 +270,7 @@ nextCheck:
             ds(0) = Nothing
 
             ' True means every row transferred, and False means at least one row failed.
-            If lblnError = 0 Then
+            If IsError = 0 Then
                 blnError = True
             Else
                 blnError = False
