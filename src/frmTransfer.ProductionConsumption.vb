@@ -87,15 +87,15 @@ Partial Public Class frmTransfer
 
             ds(0) = clsDataAccess.ExecuteDataSet(strSQL, FR5Conn)
 
-            Dim intDevCode As Integer = 1
-            Dim intProd As Integer = 1
-            Dim ToLocCode As String = 1
-            Dim ToWareCode As String = 1
-            Dim strToLocationCode As String = 1
+            Dim intUserID As Integer = 1
+            Dim intIsProduction As Integer = 1
+            Dim LocationID6 As String = 1
+            Dim CreateLocationID As String = 1
+            Dim strWarehouseID6 As String = 1
 
             Const strNull As String = ""
             I = 1
-            Dim dblCheckSerial As Double = 0.0
+            Dim dblFailedSerial As Double = 0.0
             Dim dblOldSerial As Double
             Dim strVchYMD As String
             For Each rowProdCons As DataRow In ds(0).Tables(0).Rows
@@ -106,36 +106,36 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
 
                 If IsMultiLocation = True Then
-                    strToLocationCode = 1
-                    ToLocCode = rowProdCons("LocationID6")
+                    strWarehouseID6 = 1
+                    LocationID6 = rowProdCons("LocationID6")
                     ' The text after the first "." of SerialNumber is used as the WareHouseID. A
                     ' serial without "." throws here, and the outer Catch ends the whole transfer.
                     ' No match leaves location 1.
-                    ToWareCode = 1
+                    CreateLocationID = 1
                     If ReturnFieldNameFromFR5(rowProdCons("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows.Count > 0 Then
                         Dim strWarehouseName As String = ReturnFieldNameFromFR5(rowProdCons("SerialNumber").ToString.Split(".")(1), "WarehouseMaster", "WareHouseID").Rows(0)("WarehouseName").ToString
                         If strWarehouseName = "[NONE]" Then
-                            ToWareCode = 1
+                            CreateLocationID = 1
                         Else
-                            ToWareCode = ReturnFieldIdFromFR6(strWarehouseName, "LocationMaster", "LocationName", "LocationID")
+                            CreateLocationID = ReturnFieldIdFromFR6(strWarehouseName, "LocationMaster", "LocationName", "LocationID")
                         End If
                     End If
 
                     ' A value of -1 from the lookups falls back to location 1.
-                    If ToLocCode = -1 Then
-                        ToLocCode = 1
+                    If LocationID6 = -1 Then
+                        LocationID6 = 1
                     End If
 
-                    If ToWareCode = -1 Then
-                        ToWareCode = 1
+                    If CreateLocationID = -1 Then
+                        CreateLocationID = 1
                     End If
                 Else
-                    strToLocationCode = rowProdCons("WarehouseID6")
+                    strWarehouseID6 = rowProdCons("WarehouseID6")
                 End If
 
                 ' The query maps OperatorCode to the lowest UserID with the same PrintName in the
                 ' new database. It falls back to '1'.
-                intDevCode = rowProdCons("OperatorCode").ToString()
+                intUserID = rowProdCons("OperatorCode").ToString()
 
                 Dim strProdID As String = rowProdCons("ProductId")
                 'Production ID
@@ -150,36 +150,36 @@ Partial Public Class frmTransfer
                     If rowProdCons("Remarks").ToString.ToUpper = "CON" Then
                         ' Remarks other than CON or PRO keep the IsProduction value of the
                         ' previous row.
-                        intProd = 0
+                        intIsProduction = 0
                     ElseIf rowProdCons("Remarks").ToString.ToUpper = "PRO" Then
-                        intProd = 1
+                        intIsProduction = 1
                     End If
 
-                    Dim LastID As String
+                    Dim VchNumber As String
                     Dim VoucherPrefix As String
                     ' For "A/B/C/12" UBound is 3, so the prefix is "A/B", the number is "12" and
                     ' the YMD comes from MemoDate. For "A/12" the prefix is "A".
                     If InStr(rowProdCons("MemoID"), "/") > 0 Then
-                        Dim str As String() = rowProdCons("MemoID").ToString().Split("/")
-                        LastID = str(UBound(str))
+                        Dim MemoIDParts As String() = rowProdCons("MemoID").ToString().Split("/")
+                        VchNumber = MemoIDParts(UBound(MemoIDParts))
 
-                        If UBound(str) = 3 Then
-                            VoucherPrefix = str(0) & "/" & str(1)
+                        If UBound(MemoIDParts) = 3 Then
+                            VoucherPrefix = MemoIDParts(0) & "/" & MemoIDParts(1)
                             strVchYMD = GetYMD(CDate(rowProdCons("MemoDate").ToString()), "Daily")
                         Else
-                            VoucherPrefix = Mid(rowProdCons("MemoID").ToString(), 1, Len(rowProdCons("MemoID").ToString()) - Len(LastID) - 1)
+                            VoucherPrefix = Mid(rowProdCons("MemoID").ToString(), 1, Len(rowProdCons("MemoID").ToString()) - Len(VchNumber) - 1)
                             strVchYMD = ""
                         End If
                     Else
-                        LastID = rowProdCons("MemoID").ToString()
+                        VchNumber = rowProdCons("MemoID").ToString()
                         VoucherPrefix = ""
                         strVchYMD = ""
                     End If
 
                     ' An empty MemoID becomes voucher number 1 with a random YMD part.
-                    If LastID = "" Then
+                    If VchNumber = "" Then
                         strVchYMD = RandomNumber()
-                        LastID = 1
+                        VchNumber = 1
                         CreateLog("TransferProdConsTransaction -- MemoID Converted to " & UserNumber & "/1  Serial Number : " & rowProdCons("SerialNumber").ToString())
                     End If
 
@@ -187,9 +187,9 @@ Partial Public Class frmTransfer
                     FR6Conn.Open()
 
                     Try
-                        ' dblCheckSerial holds the serial of a voucher that already failed. Its
+                        ' dblFailedSerial holds the serial of a voucher that already failed. Its
                         ' remaining rows arrive next and are skipped.
-                        If dblCheckSerial = rowProdCons("SerialNumber") Then
+                        If dblFailedSerial = rowProdCons("SerialNumber") Then
                             Continue For
                         ElseIf dblOldSerial <> rowProdCons("SerialNumber") Then
 
@@ -205,9 +205,9 @@ Partial Public Class frmTransfer
                                 rowProdCons("SerialNumber"), _
                                 rowProdCons("MemoDate").ToString(), _
                                 If(VoucherPrefix, ""), If(strVchYMD, ""), _
-                                If(LastID, ""), rowProdCons("UserRemarks").ToString(), _
-                                strNull & ToWareCode, IIf(IsMultiLocation, ToLocCode, 1), ToWareCode, _
-                                intDevCode)
+                                If(VchNumber, ""), rowProdCons("UserRemarks").ToString(), _
+                                strNull & CreateLocationID, IIf(IsMultiLocation, LocationID6, 1), CreateLocationID, _
+                                intUserID)
                             Catch ex As Exception
                                 ' On a duplicate key the header is inserted once more with a
                                 ' random VchIDYMD, while prefix and number stay unchanged.
@@ -218,10 +218,10 @@ Partial Public Class frmTransfer
                                     " values(@p0,@p1,@p2,@p3,@p4,10,@p5,@p6,@p7,@p8,@p9)", _
                                     rowProdCons("SerialNumber"), _
                                     rowProdCons("MemoDate").ToString(), _
-                                    If(VoucherPrefix, ""), RandomNumber().ToString(), _
-                                    If(LastID, ""), rowProdCons("UserRemarks").ToString(), _
-                                    strNull & ToWareCode, IIf(IsMultiLocation, ToLocCode, 1), ToWareCode, _
-                                    intDevCode)
+                                    If(VoucherPrefix, ""), RandomNumber(), _
+                                    If(VchNumber, ""), rowProdCons("UserRemarks").ToString(), _
+                                    strNull & CreateLocationID, IIf(IsMultiLocation, LocationID6, 1), CreateLocationID, _
+                                    intUserID)
 
                                     CreateLog("TransferProdConsTransaction -- ProdConsHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & rowProdCons("SerialNumber").ToString())
                                 Else
@@ -229,8 +229,8 @@ Partial Public Class frmTransfer
                                     ' Any other header error marks the serial as failed and
                                     ' removes its header. The serial's detail rows are then
                                     ' skipped by the check above.
-                                    dblCheckSerial = rowProdCons("SerialNumber")
-                                    clsDataAccess.ExecuteDataSet("Delete from ProdConsHeader where SerialNumber=" & dblCheckSerial, FR6Conn)
+                                    dblFailedSerial = rowProdCons("SerialNumber")
+                                    clsDataAccess.ExecuteDataSet("Delete from ProdConsHeader where SerialNumber=" & dblFailedSerial, FR6Conn)
                                     Continue For
                                 End If
                             End Try
@@ -242,11 +242,11 @@ Partial Public Class frmTransfer
                         "(SerialNumber, IsProduction, ProductID, ChildID, LocationCode, Quantity," & _
                         " PurchaseCost, SellingRate, WarehouseID ) values(" & _
                         "@p0,@p1,@p2,@p3,'001',@p4,@p5,@p6,@p7)", _
-                        rowProdCons("SerialNumber"), intProd, strProdID, _
+                        rowProdCons("SerialNumber"), intIsProduction, strProdID, _
                         strChildID, _
                         rowProdCons("Quantity"), rowProdCons("CostPrice"), _
                         rowProdCons("SellingPrice"), _
-                        strNull & strToLocationCode)
+                        strNull & strWarehouseID6)
 
                         'ProdConsDetail -- Child Table
 
@@ -264,9 +264,9 @@ Partial Public Class frmTransfer
                         ' A failed detail line also removes the voucher header and its lines
                         ' already written, and marks the serial. Rows still to come for that serial
                         ' are skipped.
-                        dblCheckSerial = rowProdCons("SerialNumber")
-                        clsDataAccess.ExecuteDataSet("Delete from ProdConsHeader where SerialNumber=" & dblCheckSerial, FR6Conn)
-                        clsDataAccess.ExecuteDataSet("Delete from ProdConsDetail where SerialNumber=" & dblCheckSerial, FR6Conn)
+                        dblFailedSerial = rowProdCons("SerialNumber")
+                        clsDataAccess.ExecuteDataSet("Delete from ProdConsHeader where SerialNumber=" & dblFailedSerial, FR6Conn)
+                        clsDataAccess.ExecuteDataSet("Delete from ProdConsDetail where SerialNumber=" & dblFailedSerial, FR6Conn)
                         Exit Try
 
 
