@@ -22,7 +22,7 @@ Partial Public Class frmTransfer
             Dim FromLocID As String
             Dim ToLocID As String
             Dim UpdateLocID As String
-            Dim DuplicateSerialNumber As Double
+            Dim PreviousSerialNumber As Double
             Dim FailedSerialNumber As Double
 
             ' Grid rows 13 and 14 show header and detail counts.
@@ -32,7 +32,7 @@ Partial Public Class frmTransfer
             ProcRow = 14
             ProcCount = 0
 
-            Dim SqlCommand As String
+            Dim strSQL As String
             Dim ChildID As String
             Dim ProductID As String
             Dim FromWareHouseName As String
@@ -40,11 +40,11 @@ Partial Public Class frmTransfer
             Dim WareHouseName As String
             Dim RowValue As Long = 1
             Dim RowData As Integer
-            Dim RowIns As Integer = 0
+            Dim IsError As Integer = 0
             Dim UserId As Integer
             Dim DefaultFromWarehouseID As String
             Dim DefaultToWarehouseID As String
-            Dim LocationCode As Integer
+            Dim IsProduction As Integer
             Dim ModifyLocationID As Integer
             Dim CostCenterID As Integer
             Dim VchIdPreFix As String
@@ -66,17 +66,17 @@ Partial Public Class frmTransfer
             Next
             ds(0) = Nothing
 
-            SqlCommand = ""
+            strSQL = ""
             ' Null warehouses default to '0001' and a missing user to '1'. OperatorCode is matched
             ' by PrintName to the lowest UserID in the newer database's UserMaster.
-            SqlCommand = "SELECT TM.SerialNumber,isnull(TM.MemoID,'') as MemoID,isnull(TM.MemoDate,'') as MemoDate,isnull(TM.FromWarehouse,'0001') as FromWarehouse, isnull(TM.ToWarehouse,'0001') as ToWarehouse,isnull(TM.Remarks,'') as Remarks, isNull(U.UserID,'1') as OperatorCode, TC.ProductId, TC.ChildId,TC.Quantity, isnull(TC.Rate,0) as Rate FROM TransferMaster AS TM INNER JOIN TransferChild AS TC ON TM.SerialNumber = TC.SerialNumber LEFT JOIN (SELECT PrintName, MIN(UserID) AS UserID FROM " & m_FR6Data & "..UserMaster GROUP BY PrintName) AS U ON TM.OperatorCode = U.PrintName WHERE TM.CompanyCode='0001' AND TM.TempID = -1 AND TM.MemoDate " & GblDateRange & " ORDER BY TM.SerialNumber,TC.ProductId"
+            strSQL = "SELECT TM.SerialNumber,isnull(TM.MemoID,'') as MemoID,isnull(TM.MemoDate,'') as MemoDate,isnull(TM.FromWarehouse,'0001') as FromWarehouse, isnull(TM.ToWarehouse,'0001') as ToWarehouse,isnull(TM.Remarks,'') as Remarks, isNull(U.UserID,'1') as OperatorCode, TC.ProductId, TC.ChildId,TC.Quantity, isnull(TC.Rate,0) as Rate FROM TransferMaster AS TM INNER JOIN TransferChild AS TC ON TM.SerialNumber = TC.SerialNumber LEFT JOIN (SELECT PrintName, MIN(UserID) AS UserID FROM " & m_FR6Data & "..UserMaster GROUP BY PrintName) AS U ON TM.OperatorCode = U.PrintName WHERE TM.CompanyCode='0001' AND TM.TempID = -1 AND TM.MemoDate " & GblDateRange & " ORDER BY TM.SerialNumber,TC.ProductId"
 
-            ds(0) = clsDataAccess.ExecuteDataSet(SqlCommand, FR5Conn)
+            ds(0) = clsDataAccess.ExecuteDataSet(strSQL, FR5Conn)
             RowCnt = 1
             WarehouseRowCnt = 4
             UserId = 1
             ModifyLocationID = 1
-            LocationCode = 1
+            IsProduction = 1
             CostCenterID = 1
             RowData = 0
             FromLocCode = 0.0001
@@ -157,21 +157,21 @@ Partial Public Class frmTransfer
 
                 'Update Remarks 
                 If dr!Remarks.ToString.ToUpper = "CON" Then
-                    LocationCode = 0
+                    IsProduction = 0
                 ElseIf dr!Remarks.ToString.ToUpper = "PRO" Then
-                    LocationCode = 1
+                    IsProduction = 1
                 End If
                 'Update MemoID
-                Dim Ar As String()
+                Dim MemoIDParts As String()
                 ' MemoID parsing. "A/B/C/25" has four parts, so the prefix is "A/B", the number is
                 ' "25" and the YMD comes from MemoDate. "INV/2/7" gives prefix "INV/2", number
                 ' "7" and no YMD. Without a slash the whole MemoID is the number and the prefix is
                 ' empty.
                 If InStr(dr!MemoID, "/") > 0 Then
-                    Ar = dr!MemoID.ToString.Split("/")
-                    VchNumber = Ar(UBound(Ar))
-                    If UBound(Ar) = 3 Then
-                        VchIdPreFix = Ar(0) & "/" & Ar(1)
+                    MemoIDParts = dr!MemoID.ToString.Split("/")
+                    VchNumber = MemoIDParts(UBound(MemoIDParts))
+                    If UBound(MemoIDParts) = 3 Then
+                        VchIdPreFix = MemoIDParts(0) & "/" & MemoIDParts(1)
                         VchIdYMD = GetYMD(CDate(dr!MemoDate.ToString), "Daily")
                     Else
                         VchIdPreFix = Mid(dr!MemoID.ToString, 1, Len(dr!MemoID.ToString) - Len(VchNumber) - 1)
@@ -192,7 +192,7 @@ Partial Public Class frmTransfer
                 End If
                 If ProductID = "" Or ProductID Is Nothing Then
                     CreateLog("TransferStockTransferTransaction -- " & " No Data found for product : " & dr!ProductId)
-                    RowIns = 1
+                    IsError = 1
                 Else
 
                     FR5Conn.Open()
@@ -203,16 +203,16 @@ Partial Public Class frmTransfer
                         ' A header is written only when the serial number differs from the
                         ' previous row's. The query sorts by SerialNumber, so each transfer's rows
                         ' arrive together and get one header plus one detail per row.
-                        ' DuplicateSerialNumber starts at 0, so the first row always writes a
+                        ' PreviousSerialNumber starts at 0, so the first row always writes a
                         ' header.
-                        If DuplicateSerialNumber <> dr!SerialNumber Then
+                        If PreviousSerialNumber <> dr!SerialNumber Then
                             Try
                                 'StockTransferHeader
-                                SqlCommand = "insert into " _
+                                strSQL = "insert into " _
                                        & "StockTransferHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID, Narration, FromLocationID, FromWarehouseID, ToLocationID, ToWarehouseID,CreateLocationId, ModifyLocationID, UserID ) " _
                                     & "values(" & dr!SerialNumber.ToString & ",'" & dr!MemoDate.ToString _
                                     & "','" & VchIdPreFix.Replace("'", "''") & "','" & VchIdYMD & "'," & VchNumber & ",18,'" & dr!Remarks.ToString.Replace("'", "''") & "'," & FromLocID & "," & DefaultFromWarehouseID & "," & ToLocID & "," & DefaultToWarehouseID & "," & UpdateLocID & "," & UpdateLocID & "," & UserId & ")"
-                                clsDataAccess.InsTableData(SqlCommand)
+                                clsDataAccess.InsTableData(strSQL)
                                 ProcRow = 13
                                 Me.fgFR6T2(13, 1) = RowValue
                                 RowValue = RowValue + 1
@@ -223,11 +223,11 @@ Partial Public Class frmTransfer
                                 If ex.Message.ToLower.Contains("unique") = True And ex.Message.Contains("duplicate key") = True Then
 
                                     'StockTransferHeader
-                                    SqlCommand = "insert into " _
+                                    strSQL = "insert into " _
                                            & "StockTransferHeader(SerialNumber, VoucherDate, VchIDPrefix, VchIDYMD, VchNumber, VoucherID, Narration, FromLocationID, FromWarehouseID, ToLocationID, ToWarehouseID,CreateLocationId, ModifyLocationID, UserID ) " _
                                         & "values(" & dr!SerialNumber.ToString & ",'" & dr!MemoDate.ToString _
                                         & "','" & VchIdPreFix.Replace("'", "''") & "','" & RandomNumber() & "'," & VchNumber & ",18,'" & dr!Remarks.ToString.Replace("'", "''") & "'," & FromLocID & "," & DefaultFromWarehouseID & "," & ToLocID & "," & DefaultToWarehouseID & "," & UpdateLocID & "," & UpdateLocID & "," & UserId & ")"
-                                    clsDataAccess.InsTableData(SqlCommand)
+                                    clsDataAccess.InsTableData(strSQL)
                                     ProcRow = 13
                                     Me.fgFR6T2(13, 1) = RowValue
                                     RowValue = RowValue + 1
@@ -235,7 +235,7 @@ Partial Public Class frmTransfer
                                     CreateLog("TransferStockTransferTransaction -- " & "StockTransferHeader VoucherNo Change To : " & UserNumber & " where  Serial Number : " & dr!SerialNumber.ToString)
                                 Else
                                     CreateLog("TransferStockTransferTransaction -- " & " " & ex.Message & "StockTransfer Serial Number : " & dr!SerialNumber.ToString)
-                                    RowIns = 1
+                                    IsError = 1
                                     ' Any other header failure logs the row, marks the run as
                                     ' failed and skips its detail insert.
                                     clsDataAccess.ExecuteDataSet("Delete from StockTransferHeader where SerialNumber=" & dr!SerialNumber, FR6Conn)
@@ -254,7 +254,7 @@ Partial Public Class frmTransfer
                         I = I + 1
                     Catch ex As Exception
                         CreateLog("TransferStockTransferTransaction -- " & " " & ex.Message & "StockTransfer Serial Number : " & dr!SerialNumber.ToString)
-                        RowIns = 1
+                        IsError = 1
                         FailedSerialNumber = dr!SerialNumber
                         clsDataAccess.ExecuteDataSet("Delete from StockTransferHeader where SerialNumber=" & dr!SerialNumber, FR6Conn)
                         clsDataAccess.ExecuteDataSet("Delete from StockTransferDetail where SerialNumber=" & dr!SerialNumber, FR6Conn)
@@ -264,7 +264,7 @@ Partial Public Class frmTransfer
                     ' detail marks the serial so its remaining rows are skipped. After a failed
                     ' header the Continue For skips this line, so the next row with the same
                     ' serial tries the header again.
-                    DuplicateSerialNumber = dr!SerialNumber
+                    PreviousSerialNumber = dr!SerialNumber
                 End If
 
             Next
@@ -272,7 +272,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             ' True means no row was marked failed, which is the reverse of what the name blnError
             ' suggests. The outer Catch always returns False.
-            If RowIns = 0 Then
+            If IsError = 0 Then
                 blnError = True
             Else
                 blnError = False
@@ -324,8 +324,8 @@ Partial Public Class frmTransfer
             Dim SerialNumber As Double
             Dim VoucherID As String
             Dim VoucherNo As String
-            Dim RowIns As Integer
-            Dim RowIns1 As Integer
+            Dim IsError As Integer
+            Dim RowNo As Integer
             Dim RowValue As Integer
 
             Dim AccountID As String
@@ -342,22 +342,22 @@ Partial Public Class frmTransfer
             AccountID = 51
             ContraID = 51
             CostCenterID = 1
-            RowIns1 = 0
+            RowNo = 0
             TransAmt = 0
-            RowIns = 0
+            IsError = 0
             RowValue = 1
 
             ' Only positive amounts are included. Each group is one MemoID, Remarks, MemoDate,
             ' UserID and Type combination.
             ds(0) = clsDataAccess.ExecuteDataSet("Select Type,isnull(MemoID,'') as MemoID,sum(amount) as Amount,isnull(Remarks,'') as Remarks,isnull(MemoDate,'') as MemoDate,isnull(UserID,1) as UserID from CreditNote where CompanyCode='0001' AND Amount > 0 group by MemoID,Remarks,MemoDate,UserID,Type", FR5Conn)
 
-            Dim Mix As String
+            Dim strSQL As String
 
-            Mix = ""
+            strSQL = ""
 
             ' AutoNumber must be updated before GenerateSerialNumber is called.
-            Mix = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
-            clsDataAccess.ExecuteDataSet(Mix, FR6Conn)
+            strSQL = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
 
             ' One serial number is shared by all credit notes. They produce a single
             ' TransactionMaster, one debit and one credit TransactionChild carrying the grand
@@ -365,7 +365,7 @@ Partial Public Class frmTransfer
             SerialNumber = GenerateSerialNumber(FR6Conn, "TransactionMaster", "SerialNumber", 1, Nothing)
 
             For Each dr As DataRow In ds(0).Tables(0).Rows
-                RowIns1 = RowIns1 + 1
+                RowNo = RowNo + 1
 
                 ' The amount is added before the inserts, so the last row's total includes itself.
                 TransAmt = TransAmt + dr!Amount
@@ -381,7 +381,7 @@ Partial Public Class frmTransfer
                 Try
                     ' The master is inserted only on the first group row. With no rows, nothing is
                     ' written.
-                    If RowIns1 = 1 Then
+                    If RowNo = 1 Then
                         'Transaction Master
                         clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)" _
                                                         & "values('" & SerialNumber & "','" & dr("MemoDate").ToString _
@@ -399,7 +399,7 @@ Partial Public Class frmTransfer
                         CreateLog("TransferCreditNoteTransaction -- " & " " & ex.Message)
                         ' Only master failures affect the return value. Child and RefMaster
                         ' failures are logged only.
-                        RowIns = 1
+                        IsError = 1
                     End If
                 End Try
 
@@ -407,7 +407,7 @@ Partial Public Class frmTransfer
                     ' Child lines are written only on the last row, after TransAmt holds every
                     ' amount. For example, groups of 100, 250 and 50 give a debit line and a
                     ' credit line of 400 each.
-                    If RowIns1 = ds(0).Tables(0).Rows.Count Then
+                    If RowNo = ds(0).Tables(0).Rows.Count Then
                         'Transaction Child
                         clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )" _
                                                     & "values('" & SerialNumber & "'," & 43 & "," & AccountID & "," & CostCenterID & ", " & ContraID & "," & TransAmt & "," & 0 & ",'')")
@@ -440,7 +440,7 @@ Partial Public Class frmTransfer
 
             ds(0) = Nothing
 
-            If RowIns = 0 Then
+            If IsError = 0 Then
                 blnError = True
             Else
                 blnError = False
