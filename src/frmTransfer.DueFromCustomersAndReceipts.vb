@@ -38,26 +38,26 @@ Partial Public Class frmTransfer
                 Return True
             End If
             Dim rCount As Double = 0
-            Dim AccID As String = 1
-            Dim AccType As String = ""
+            Dim VoucherNo As String = 1
+            Dim AccountName As String = ""
             Dim AccountID As String = 0
             Dim ContraAcc As String = 2
             Dim CcID As String = 1
             Dim ProcCountTemp As Integer = 0
             Dim TotalAmountTemp As Double = 0.0
-            Dim rcnt As Integer = 0
+            Dim IsError As Integer = 0
             Dim intcnt As Integer = 0
-            Dim TotalBal As Double = 0.0
+            Dim SerialNumber As Double = 0.0
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT D.ReceivedDate, " & _
                 "ISNULL(D.IsSaleOrder, 0) AS IsSaleOrder, SUM(isNull(D.ReceivedAmount,0)) AS Amount, M.AccountCode FROM DueFromCustomers AS D INNER JOIN ModeOfPayment AS M" & _
                 " ON M.ModeOfPaymentID = D.ModeOfPaymentID WHERE D.CompanyCode='0001' AND D.ReceivedAmount > 0 AND D.TempID = -1 AND D.ModeOfPaymentID <> 0" & _
                 " GROUP BY D.ReceivedDate, D.ModeOfPaymentID, ISNULL(D.IsSaleOrder, 0), M.AccountCode" & _
                 " ORDER BY D.ReceivedDate, ISNULL(D.IsSaleOrder, 0), M.AccountCode", FR5Conn)
-            Dim lastnumberTemp As String = ""
+            Dim strSQL As String = ""
             ' The AutoNumber row for TransactionMaster.SerialNumber is set from CheckFr6Data once,
             ' before any serial is generated in the loop.
-            lastnumberTemp = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
-            clsDataAccess.ExecuteDataSet(lastnumberTemp, FR6Conn)
+            strSQL = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
             For Each dr As DataRow In ds(0).Tables(0).Rows
                 ' Falls back to 1 when the code has no FR5 account or the name has no FR6 match
                 ' (-1).
@@ -65,8 +65,8 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
                 FR5Conn.Close()
                 If ReturnFieldNameFromFR5(dr.Item("AccountCode"), "AccountMaster", "AccountCode").Rows.Count > 0 Then
-                    AccType = ReturnFieldNameFromFR5(dr.Item("AccountCode"), "AccountMaster", "AccountCode").Rows(0).Item("Name").ToString
-                    AccountID = ReturnFieldIdFromFR6(AccType, "AccountMaster", "AccountName", "AccountID")
+                    AccountName = ReturnFieldNameFromFR5(dr.Item("AccountCode"), "AccountMaster", "AccountCode").Rows(0).Item("Name").ToString
+                    AccountID = ReturnFieldIdFromFR6(AccountName, "AccountMaster", "AccountName", "AccountID")
                     If CDbl(AccountID) = -1 Then AccountID = 1
                 End If
                 ProcCountTemp = ProcCountTemp + 1
@@ -77,25 +77,25 @@ Partial Public Class frmTransfer
                 FR5Conn.Open()
                 FR6Conn.Open()
                 Dim strVoucherDate As String = GetYMD(CDate(dr.Item("ReceivedDate").ToString()), "Daily")
-                lastnumberTemp = ""
-                lastnumberTemp = "Update AccountMaster Set BillWiseDetail=1 where Accountid=" & AccountID
-                clsDataAccess.ExecuteDataSet(lastnumberTemp, FR6Conn)
+                strSQL = ""
+                strSQL = "Update AccountMaster Set BillWiseDetail=1 where Accountid=" & AccountID
+                clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
                 Try
-                    ' TotalBal holds the new serial number, not a balance. Each group row gets its
+                    ' SerialNumber holds the new serial number, not a balance. Each group row gets its
                     ' own serial.
-                    TotalBal = GenerateSerialNumber(FR6Conn, "TransactionMaster", "SerialNumber", 1, Nothing)
-                    clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TotalBal & "','" & dr.Item("ReceivedDate").ToString() & "','" & strVoucherDate & "'," & AccID & ", " & VoucherID & ",'System generated voucher during Migration.',1)")
+                    SerialNumber = GenerateSerialNumber(FR6Conn, "TransactionMaster", "SerialNumber", 1, Nothing)
+                    clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & SerialNumber & "','" & dr.Item("ReceivedDate").ToString() & "','" & strVoucherDate & "'," & VoucherNo & ", " & VoucherID & ",'System generated voucher during Migration.',1)")
                 Catch ex As Exception
                     ' On a duplicate-key failure the header is retried with the same serial, but
                     ' VchIDYMD is replaced by RandomNumber().
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TotalBal & "','" & dr.Item("ReceivedDate").ToString() & "','" & RandomNumber() & "'," & AccID & ", " & VoucherID & ",'System generated voucher during Migration.',1)")
+                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & SerialNumber & "','" & dr.Item("ReceivedDate").ToString() & "','" & RandomNumber() & "'," & VoucherNo & ", " & VoucherID & ",'System generated voucher during Migration.',1)")
                         CreateLog("TransferDueFromCustomerTransaction -- " & " TransactionMaster Change to " & UserNumber)
                     Else
                         CreateLog("TransferDueFromCustomerTransaction -- " & " " & ex.Message)
-                        ' Any other header failure sets rcnt, which makes the final result False.
+                        ' Any other header failure sets IsError, which makes the final result False.
                         ' The child inserts below still run.
-                        rcnt = 1
+                        IsError = 1
                     End If
                 End Try
                 Try
@@ -108,11 +108,11 @@ Partial Public Class frmTransfer
                     ' This is a balanced pair, and each row names the other account as ContraID.
                     ' With Amount 500, AccountID gets a debit of 500 with ToBy 43, and ContraAcc
                     ' gets a credit of 500 with ToBy 42.
-                    clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & TotalBal & "'," & 43 & "," & "" & AccountID & "," & CcID & ", " & ContraAcc & "," & dr.Item("Amount") & "," & 0 & ",'')")
-                    clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & TotalBal & "'," & 42 & "," & "" & ContraAcc & "," & CcID & ", " & AccountID & "," & 0 & "," & dr.Item("Amount") & ",'')")
-                    ' AccID is written as VchNumber. It starts at 1 and advances only when both
+                    clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & SerialNumber & "'," & 43 & "," & "" & AccountID & "," & CcID & ", " & ContraAcc & "," & dr.Item("Amount") & "," & 0 & ",'')")
+                    clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & SerialNumber & "'," & 42 & "," & "" & ContraAcc & "," & CcID & ", " & AccountID & "," & 0 & "," & dr.Item("Amount") & ",'')")
+                    ' VoucherNo is written as VchNumber. It starts at 1 and advances only when both
                     ' child rows were inserted.
-                    AccID = AccID + 1
+                    VoucherNo = VoucherNo + 1
                     ProcRow = 15
                     fgFR6T2(15, 1) = I
                 Catch ex As Exception
@@ -121,7 +121,7 @@ Partial Public Class frmTransfer
             Next
             ds(0) = Nothing
 
-            If rcnt = 0 Then
+            If IsError = 0 Then
                 blnError = True
             Else
                 blnError = False
@@ -158,15 +158,15 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
             ds(1) = Nothing
 
-            Dim TransAmount As Double = 0.0
-            Dim AccID As String = 1
-            Dim AccType As String = ""
+            Dim SerialNumber As Double = 0.0
+            Dim VoucherNo As String = 1
+            Dim AccountName As String = ""
             Dim AccountID As String = 0
             Dim ContraAcc As String = 2
             Dim CcID As String = 1
             Dim ProcCountTemp As Integer = 0
             Dim TotalAmountTemp As Double = 0.0
-            Dim rcnt As Integer = 0
+            Dim IsError As Integer = 0
             Dim EntCode As Integer = 0
             Dim AmountTemp As Double = 0
             ' MemoDate falls back to the latest received date for the memo. The HAVING clause
@@ -178,12 +178,12 @@ Partial Public Class frmTransfer
                 "GROUP BY D.MemoID, D.EntityCode,E.AccountCode,E.CardID,E.Name " & _
                 "HAVING SUM(ISNULL(D.DueAmount, 0) - ISNULL(D.ReceivedAmount, 0)) <> 0 " & _
                 "ORDER BY D.EntityCode", FR5Conn)
-            Dim lastnumberTemp As String = ""
-            lastnumberTemp = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
-            clsDataAccess.ExecuteDataSet(lastnumberTemp, FR6Conn)
+            Dim strSQL As String = ""
+            strSQL = "Update AutoNumber Set LastNumber=" & CheckFr6Data("TransactionMaster", "SerialNumber") & " where TableName='TransactionMaster' and FieldName='SerialNumber'"
+            clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
             ' A single serial is taken for the whole run, and every row below writes under
-            ' TransAmount.
-            TransAmount = GenerateSerialNumber(FR6Conn, "TransactionMaster", "SerialNumber", 1, Nothing)
+            ' SerialNumber.
+            SerialNumber = GenerateSerialNumber(FR6Conn, "TransactionMaster", "SerialNumber", 1, Nothing)
             For Each dr As DataRow In ds(0).Tables(0).Rows
                 ' The lookup order is the FR5 account code mapped to its FR6 name first, then the
                 ' entity name. A result of 0 means no match was found.
@@ -191,8 +191,8 @@ Partial Public Class frmTransfer
                 FR6Conn.Close()
                 FR5Conn.Close()
                 If ReturnFieldNameFromFR5(dr.Item("AccountCode"), "AccountMaster", "AccountCode").Rows.Count > 0 Then
-                    AccType = ReturnFieldNameFromFR5(dr.Item("AccountCode"), "AccountMaster", "AccountCode").Rows(0).Item("Name").ToString
-                    AccountID = ReturnFieldIdFromFR6(AccType, "AccountMaster", "AccountName", "AccountID")
+                    AccountName = ReturnFieldNameFromFR5(dr.Item("AccountCode"), "AccountMaster", "AccountCode").Rows(0).Item("Name").ToString
+                    AccountID = ReturnFieldIdFromFR6(AccountName, "AccountMaster", "AccountName", "AccountID")
                     If CDbl(AccountID) = -1 Then AccountID = 0
                 End If
                 If AccountID = 0 Then
@@ -228,23 +228,23 @@ Partial Public Class frmTransfer
                 FR5Conn.Open()
                 FR6Conn.Open()
                 Dim strVoucherDate As String = GetYMD(CDate(dr.Item("MemoDate").ToString()), "Daily")
-                lastnumberTemp = ""
-                lastnumberTemp = "Update AccountMaster Set BillWiseDetail=1 where Accountid=" & AccountID
-                clsDataAccess.ExecuteDataSet(lastnumberTemp, FR6Conn)
+                strSQL = ""
+                strSQL = "Update AccountMaster Set BillWiseDetail=1 where Accountid=" & AccountID
+                clsDataAccess.ExecuteDataSet(strSQL, FR6Conn)
                 Try
                     ' The header is inserted only for the first row, so VoucherDate is that row's
                     ' MemoDate. If that insert fails, later rows still write children and
-                    ' references under TransAmount.
+                    ' references under SerialNumber.
                     If ProcCountTemp = 1 Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TransAmount & "','" & dr.Item("MemoDate").ToString() & "','" & strVoucherDate & "'," & AccID & ", " & VoucherID & ",'Pending Due from Customer. System generated voucher during Migration .',1)")
+                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & SerialNumber & "','" & dr.Item("MemoDate").ToString() & "','" & strVoucherDate & "'," & VoucherNo & ", " & VoucherID & ",'Pending Due from Customer. System generated voucher during Migration .',1)")
                     End If
                 Catch ex As Exception
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
-                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & TransAmount & "','" & dr.Item("MemoDate").ToString() & "','" & RandomNumber() & "'," & AccID & ", " & VoucherID & ",'Pending Due from Customer. System generated voucher during Migration .',1)")
+                        clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration,UserID)values('" & SerialNumber & "','" & dr.Item("MemoDate").ToString() & "','" & RandomNumber() & "'," & VoucherNo & ", " & VoucherID & ",'Pending Due from Customer. System generated voucher during Migration .',1)")
                         CreateLog("TransferReceipt -- " & " TransactionMaster Change to " & UserNumber)
                     Else
                         CreateLog("TransferReceipt -- " & " " & ex.Message)
-                        rcnt = 1
+                        IsError = 1
                     End If
                 End Try
                 Try
@@ -263,12 +263,12 @@ Partial Public Class frmTransfer
                             AmountTemp = 0
                         End If
                         If AmountTemp > 0 Then
-                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & TransAmount & "'," & 43 & "," & "" & AccountID & "," & CcID & ", " & ContraAcc & "," & AmountTemp & "," & 0 & ",'')")
+                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & SerialNumber & "'," & 43 & "," & "" & AccountID & "," & CcID & ", " & ContraAcc & "," & AmountTemp & "," & 0 & ",'')")
                             AmountTemp = 0
                         Else
                             ' A customer whose memos net to zero finds no row in ds(1) and gets a
                             ' credit row of 0.
-                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & TransAmount & "'," & 42 & "," & "" & AccountID & "," & CcID & ", " & ContraAcc & "," & 0 & "," & Math.Abs(AmountTemp) & ",'')")
+                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & SerialNumber & "'," & 42 & "," & "" & AccountID & "," & CcID & ", " & ContraAcc & "," & 0 & "," & Math.Abs(AmountTemp) & ",'')")
                             AmountTemp = 0
                         End If
 
@@ -281,13 +281,13 @@ Partial Public Class frmTransfer
                     If ProcCountTemp = ds(0).Tables(0).Rows.Count Then
 
                         If TotalAmountTemp > 0 Then
-                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & TransAmount & "'," & 42 & "," & "" & ContraAcc & "," & CcID & ", " & AccountID & "," & 0 & "," & TotalAmountTemp & ",'')")
+                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & SerialNumber & "'," & 42 & "," & "" & ContraAcc & "," & CcID & ", " & AccountID & "," & 0 & "," & TotalAmountTemp & ",'')")
                         Else
-                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & TransAmount & "'," & 43 & "," & "" & ContraAcc & "," & CcID & ", " & AccountID & "," & Math.Abs(TotalAmountTemp) & "," & 0 & ",'')")
+                            clsDataAccess.InsTableData("insert into TransactionChild(SerialNumber, ToBy, AccountID, CostCenterID, ContraID, DebitAmount, CreditAmount, ReconciliationDate )values('" & SerialNumber & "'," & 43 & "," & "" & ContraAcc & "," & CcID & ", " & AccountID & "," & Math.Abs(TotalAmountTemp) & "," & 0 & ",'')")
                         End If
 
                     End If
-                    AccID = AccID + 1
+                    VoucherNo = VoucherNo + 1
                     ProcRow = 15
                     fgFR6T2(15, 1) = I
                 Catch ex As Exception
@@ -299,9 +299,9 @@ Partial Public Class frmTransfer
                     ' A positive amount is written as a debit, and a negative amount as a credit
                     ' of its absolute value.
                     If dr.Item("Amount") > 0 Then
-                        clsDataAccess.InsTableData("insert into RefMaster(SerialNumber, AccountID, ToBy,RefType, RefName, RefDate, DebitAmount, CreditAmount)values('" & TransAmount & "'," & AccountID & "," & 43 & ",46," & "'" & dr.Item("MemoID").ToString().Replace("'", "''") & "','" & dr.Item("MemoDate").ToString() & "'," & dr.Item("Amount") & "," & 0 & ")")
+                        clsDataAccess.InsTableData("insert into RefMaster(SerialNumber, AccountID, ToBy,RefType, RefName, RefDate, DebitAmount, CreditAmount)values('" & SerialNumber & "'," & AccountID & "," & 43 & ",46," & "'" & dr.Item("MemoID").ToString().Replace("'", "''") & "','" & dr.Item("MemoDate").ToString() & "'," & dr.Item("Amount") & "," & 0 & ")")
                     Else
-                        clsDataAccess.InsTableData("insert into RefMaster(SerialNumber, AccountID, ToBy,RefType, RefName, RefDate, DebitAmount, CreditAmount)values('" & TransAmount & "'," & AccountID & "," & 42 & ",46," & "'" & dr.Item("MemoID").ToString().Replace("'", "''") & "','" & dr.Item("MemoDate").ToString() & "'," & 0 & "," & Math.Abs(dr.Item("Amount")) & ")")
+                        clsDataAccess.InsTableData("insert into RefMaster(SerialNumber, AccountID, ToBy,RefType, RefName, RefDate, DebitAmount, CreditAmount)values('" & SerialNumber & "'," & AccountID & "," & 42 & ",46," & "'" & dr.Item("MemoID").ToString().Replace("'", "''") & "','" & dr.Item("MemoDate").ToString() & "'," & 0 & "," & Math.Abs(dr.Item("Amount")) & ")")
                     End If
                     I = I + 1
                 Catch ex As Exception
@@ -312,7 +312,7 @@ Partial Public Class frmTransfer
             ds(0) = Nothing
 
 
-            If rcnt = 0 Then
+            If IsError = 0 Then
                 blnError = True
             Else
                 blnError = False
