@@ -350,12 +350,10 @@ Partial Public Class frmTransfer
             ' This is set True after the payment pass even when payments failed; failures show
             ' only through IsError.
             SaleOrderSuccess = True
-            Dim strQuery As String = ""
 
             ' This runs over every SaleOrderHeader row, not only this date range. RoundOffAmt is
             ' BillAmount minus subtotal, e.g. 1000.40 - 1000 = 0.40.
-            strQuery = "Update SaleOrderHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
-            clsDataAccess.ExecuteDataSet(strQuery, FR6Conn)
+            clsDataAccess.ExecuteDataSet("Update SaleOrderHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)", FR6Conn)
             Me.Footer4.Text = "Transfer Sale Order to Account"
             Call TransferDataToAccount(TransactionEntry.SaleOrder)
             Me.Footer4.Text = ""

@@ -264,9 +264,7 @@ NextRow:
 
             Next
 
-            Dim strRoundOffSql As String = ""
-            strRoundOffSql = "Update SaleReturnHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
-            frmTransfer.clsDataAccess.ExecuteDataSet(strRoundOffSql, FR6Conn)
+            frmTransfer.clsDataAccess.ExecuteDataSet("Update SaleReturnHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)", FR6Conn)
 
             'Transfer Sale Return Amount to account 
             Footer5.Text = "Transfer Sale Return Amount"

@@ -300,9 +300,7 @@ NextRow:
 
             FR6Conn.Close()
             FR6Conn.Open()
-            Dim strRoundOffSql As String = ""
-            strRoundOffSql = "Update SaleHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)"
-            clsDataAccess.ExecuteDataSet(strRoundOffSql, FR6Conn)
+            clsDataAccess.ExecuteDataSet("Update SaleHeader Set RoundOffAmt=BillAmount - CAST(subtotal AS float)", FR6Conn)
 
             'Transfer Sale Amount to account 
             Footer5.Text = "Transfer Sale Amount"
