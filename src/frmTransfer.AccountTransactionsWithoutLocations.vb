@@ -16,7 +16,7 @@ Partial Public Class frmTransfer
         Dim ContraCode, AccountID, CostCentreCode, ChqNo As String
         Dim PreviousSerial As Double
         Dim intRefType As Integer
-        Dim StrVoucherIDNo, VchType As String
+        Dim StrVoucherIDNo, VoucherID As String
         Dim rno As Integer
         Dim Flag As Integer
         Dim strSQL As String
@@ -51,14 +51,14 @@ Partial Public Class frmTransfer
             For Each row As DataRow In ds(0).Tables(0).Rows
                 FR5Conn.Close()
                 FR6Conn.Close()
-                VchType = row("VoucherID")
+                VoucherID = row("VoucherID")
 
                 FR5Conn.Open()
                 FR6Conn.Open()
 
                 strVoucherYMD = GetYMD(CDate(row("VoucherDate").ToString), "Daily")
                 Try
-                    clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & CDate(row("VoucherDate")).ToString("dd-MMM-yyyy", Globalization.CultureInfo.InvariantCulture) & "','" & strVoucherYMD & "'," & StrVoucherIDNo & ", " + VchType + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
+                    clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & CDate(row("VoucherDate")).ToString("dd-MMM-yyyy", Globalization.CultureInfo.InvariantCulture) & "','" & strVoucherYMD & "'," & StrVoucherIDNo & ", " + VoucherID + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
                     StrVoucherIDNo += 1
                     ProcRow = 1
                     fgFR6T(1, 1) = rno
@@ -66,7 +66,7 @@ Partial Public Class frmTransfer
                 Catch ex As Exception
                     If ex.Message.ToLower.Contains("unique") And ex.Message.Contains("duplicate key") Then
                         Try
-                            clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & CDate(row("VoucherDate")).ToString("dd-MMM-yyyy", Globalization.CultureInfo.InvariantCulture) & "','" & RandomNumber() & "'," & StrVoucherIDNo & ", " + VchType + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
+                            clsDataAccess.InsTableData("insert into TransactionMaster(SerialNumber, VoucherDate, VchIDYMD, VchNumber, VoucherID, Narration)values('" & row("SerialNumber").ToString & ".0001','" & CDate(row("VoucherDate")).ToString("dd-MMM-yyyy", Globalization.CultureInfo.InvariantCulture) & "','" & RandomNumber() & "'," & StrVoucherIDNo & ", " + VoucherID + ",'" & row("Narration").ToString.Replace("'", "''") & "')")
                             CreateLog("TransferAccountsTransaction --  TransactionMaster Change to " + UserNumber)
                         Catch ex1 As Exception
                             CreateLog("TransferAccountsTransaction --  " + ex1.Message + "TransactionMaster Serial Number : " + row("SerialNumber").ToString)

@@ -22,7 +22,7 @@ Partial Public Class frmTransfer
         Dim intCheckNegative, intIsOpening, intErrorFlag, intOpeningNo As Integer
         Dim strVchNumber As String
         Dim strAccountSerialNumber As String
-        Dim intTaxID1, intTaxID2, intTaxID3, intTaxID4, intTaxID5 As Integer
+        Dim intTaxID, intTaxID1, intTaxID2, intTaxID3, intTaxID4 As Integer
         Dim dblSubTotal As Double
         Dim strLocationID6, strWHouse6LocID, strWarehouseID6 As String
         Dim strMultiWarehouseName As String
@@ -104,7 +104,7 @@ Partial Public Class frmTransfer
             intLedgerId = 4
             intOperatorId = 1
             strAccountSerialNumber = 0.0001
-            intTaxID1 = 1 : intTaxID2 = 1 : intTaxID3 = 1 : intTaxID4 = 1 : intTaxID5 = 1
+            intTaxID = 1 : intTaxID1 = 1 : intTaxID2 = 1 : intTaxID3 = 1 : intTaxID4 = 1
             intOpeningNo = 1
             intIsOpening = 0
             intCheckNegative = 0
@@ -211,7 +211,7 @@ Partial Public Class frmTransfer
                     CreateLog("TransferPurchaseReturnTransaction -- MemoID Converted to " & UserNumber & "/1  Serial Number : " & dataRow("SerialNumber").ToString)
                 End If
 
-                intTaxID1 = dataRow("TaxID") : intTaxID2 = dataRow("TaxCode1") : intTaxID3 = dataRow("TaxCode2") : intTaxID4 = dataRow("TaxCode3") : intTaxID5 = dataRow("TaxCode4")
+                intTaxID = dataRow("TaxID") : intTaxID1 = dataRow("TaxCode1") : intTaxID2 = dataRow("TaxCode2") : intTaxID3 = dataRow("TaxCode3") : intTaxID4 = dataRow("TaxCode4")
 
                 strAccountSerialNumber = dataRow("VoucherNumber").ToString & ".0001"
 
@@ -309,7 +309,7 @@ Partial Public Class frmTransfer
 
                     clsDataAccess.InsTableData("insert into PurchaseReturnDetail(SerialNumber, ProductID, ChildID, LocationCode, Quantity, PurchaseCost, SellingRate, WarehouseID, TaxID, TaxRate," & _
                     "IncludeInRate, TaxID1, TaxRate1, TaxAmount1, TaxID2, TaxRate2, TaxAmount2, TaxID3, TaxRate3, TaxAmount3, TaxID4, TaxRate4, TaxAmount4, POSerialNumber,DiscPercent) " & _
-                    "values(" & dataRow("SerialNumber").ToString & ",'" & Replace(strProductId, "'", "''") & "', " & "'" & Replace(strChildId, "'", "''") & "','001'," & dataRow.Item("Quantity") & "," & dataRow.Item("CostPrice") & ",0," & strWarehouseID6 & "," & intTaxID1 & "," & Math.Abs(dataRow.Item("TaxRate")) & "," & intCheckNegative & "," & intTaxID2 & "," & Math.Abs(dataRow.Item("TaxRate1")) & "," & dblTaxAmt1 & "," & intTaxID3 & "," & Math.Abs(dataRow.Item("TaxRate2")) & "," & dblTaxAmt2 & "," & intTaxID4 & "," & Math.Abs(dataRow.Item("TaxRate3")) & "," & dblTaxAmt3 & "," & intTaxID5 & "," & Math.Abs(dataRow.Item("TaxRate4")) & "," & dblTaxAmt4 & ",0," & Val(dataRow("BillDiscountPercent")) + Val(dataRow("OtherDiscountPercent")) & ")")
+                    "values(" & dataRow("SerialNumber").ToString & ",'" & Replace(strProductId, "'", "''") & "', " & "'" & Replace(strChildId, "'", "''") & "','001'," & dataRow.Item("Quantity") & "," & dataRow.Item("CostPrice") & ",0," & strWarehouseID6 & "," & intTaxID & "," & Math.Abs(dataRow.Item("TaxRate")) & "," & intCheckNegative & "," & intTaxID1 & "," & Math.Abs(dataRow.Item("TaxRate1")) & "," & dblTaxAmt1 & "," & intTaxID2 & "," & Math.Abs(dataRow.Item("TaxRate2")) & "," & dblTaxAmt2 & "," & intTaxID3 & "," & Math.Abs(dataRow.Item("TaxRate3")) & "," & dblTaxAmt3 & "," & intTaxID4 & "," & Math.Abs(dataRow.Item("TaxRate4")) & "," & dblTaxAmt4 & ",0," & Val(dataRow("BillDiscountPercent")) + Val(dataRow("OtherDiscountPercent")) & ")")
                     ProcRow = 11
                     fgFR6T(11, 1) = I
                     I = I + 1
