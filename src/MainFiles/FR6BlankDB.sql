@@ -785,7 +785,7 @@ CREATE TABLE PurchaseReturnDetail (
 
 -- ---------------------------------------------------------------------------------------------
 -- Sale side. Each Payment table has a foreign key to its Header: the transfers log a payment
--- whose bill did not come across by the FOREIGN KEY message (frmTransfer.18.vb, .19.vb).
+-- whose bill did not come across by the FOREIGN KEY message (frmTransfer.SaleOrders.vb, frmTransfer.SaleReturns.vb).
 -- ---------------------------------------------------------------------------------------------
 
 CREATE TABLE SaleOrderHeader (
