@@ -529,8 +529,8 @@ Public Class frmMain
             ds(0) = clsDataAccess.ExecuteDataSet("SELECT * from Entity where len(ltrim(rtrim('Name')))>0", FR5Conn)
             Dim CustomerRow As DataRow
 
-            Dim AccountNObject As String
-            Dim AccountNId As String
+            Dim CustomerId As String
+            Dim LinkNo As String
             Dim FirstName As String
             Dim LastName As String
             Dim CustomerName As String
@@ -547,7 +547,7 @@ Public Class frmMain
                 ' Customer ids, card numbers and link ids all come from this one counter, which
                 ' starts at 2, so the first customer gets "00002" in all three. From the 99999th
                 ' row on, the counter reaches 100000 and FormatNo returns an empty string.
-                AccountNObject = clsDataAccess.FormatNo(counter)
+                CustomerId = clsDataAccess.FormatNo(counter)
                 Dim SalutationId As Integer = 82
 
                 ' The name is split at 20 characters. A 25-character name gives its first 20
@@ -561,13 +561,13 @@ Public Class frmMain
                 Dim CardTypeId As Integer = 1
                 Dim LinkId As Integer = 1
 
-                AccountNId = clsDataAccess.FormatNo(counter)
+                LinkNo = clsDataAccess.FormatNo(counter)
                 Dim PricelistId As Integer = 1
                 Dim CustCityId As Integer = 1
                 Dim CustStateId As Integer = 1
                 Dim CustCountryId As Integer = 1
 
-                clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid) values(@p0,82,@p1,@p2,@p3,@p4,1,1,2,@p5,1,1,1,1)", AccountNObject, FirstName, LastName, CustomerName, CardNo, AccountNId)
+                clsDataAccess.InsTableData("insert into customermaster(customerid,salutationid,firstname,lastname,companyname,cardid,customertypeid,cardtypeid,accountid,linkid,pricelistid,cityid,stateid,countryid) values(@p0,82,@p1,@p2,@p3,@p4,1,1,2,@p5,1,1,1,1)", CustomerId, FirstName, LastName, CustomerName, CardNo, LinkNo)
                 ProgressBar1.Value = counter - 1
                 counter = counter + 1
             Next
