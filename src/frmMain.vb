@@ -356,7 +356,7 @@ Public Class frmMain
             ds(0) = clsDataAccess.ExecuteDataSet("select StateName,CountryName from statemaster where statename not in('[NONE]','[None')", FR5Conn)
 
             Dim statesRow As DataRow
-            Dim CountryRowID As DataRow
+            Dim TargetCountryRow As DataRow
 
             counter = 1
             ProgressBar1.Minimum = counter
@@ -366,9 +366,9 @@ Public Class frmMain
                 ' match the state is not written, and the cities under it then find no state
                 ' either.
                 ds(1) = clsDataAccess.ExecuteDataSet("select countryid,countryname from countrymaster where countryname=@p0", FR6Conn, statesRow(1).ToString)
-                For Each CountryRowID In ds(1).Tables(0).Rows
+                For Each TargetCountryRow In ds(1).Tables(0).Rows
                     'states
-                    clsDataAccess.InsTableData("insert into statemaster(StateName,CountryID) values(@p0,@p1)", statesRow(0).ToString, CountryRowID(0))
+                    clsDataAccess.InsTableData("insert into statemaster(StateName,CountryID) values(@p0,@p1)", statesRow(0).ToString, TargetCountryRow(0))
                 Next
                 ds(1) = Nothing
                 ProgressBar1.Value = counter
@@ -1007,19 +1007,19 @@ Public Class frmMain
         ''' open connection open. The connections opened in Transfer_Proc therefore stay usable.
         ''' </summary>
         Public Shared Function ExecuteDataSet(ByVal SQLCommand As String, ByVal SQLConnection As SqlConnection)
-            Dim dt As New SqlDataAdapter(SQLCommand, SQLConnection)
+            Dim adapter As New SqlDataAdapter(SQLCommand, SQLConnection)
             Dim ds As New DataSet
-            dt.Fill(ds)
-            dt.Dispose()
+            adapter.Fill(ds)
+            adapter.Dispose()
             Return ds
         End Function
 
         Public Shared Function ExecuteDataSet(ByVal SQLCommand As String, ByVal SQLConnection As SqlConnection, ByVal ParamArray Values() As Object)
-            Dim dt As New SqlDataAdapter(SQLCommand, SQLConnection)
-            AddParameters(dt.SelectCommand, Values)
+            Dim adapter As New SqlDataAdapter(SQLCommand, SQLConnection)
+            AddParameters(adapter.SelectCommand, Values)
             Dim ds As New DataSet
-            dt.Fill(ds)
-            dt.Dispose()
+            adapter.Fill(ds)
+            adapter.Dispose()
             Return ds
         End Function
 
