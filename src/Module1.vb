@@ -590,7 +590,7 @@ Public Module Module1
     Public Sub TransferDataToAccount(ByVal iTransactionEntry As TransactionEntry)
         Try
             Dim AccountMasterDataSet As New DataSet
-            Dim AccountChildDataSet As New DataSet
+            Dim VoucherOptionDataSet As New DataSet
             Dim SalePaymentDataSet As New DataSet
             Dim TableRows() As DataRow = Nothing
             Dim SalePaymentRows() As DataRow = Nothing
@@ -598,7 +598,7 @@ Public Module Module1
             Dim dOtherDiscAmt As Double = 0
             Dim dOtherChargesAmt As Double = 0
             Dim dAmount As Double = 0
-            Dim RFPSerialNumber As Double = 0
+            Dim dblBillSerialNumber As Double = 0
             Dim dblAmount As Double = 0
             Dim dblDrAmt As Double = 0
             Dim dblCrAmt As Double = 0
@@ -614,17 +614,15 @@ Public Module Module1
             Dim strAccountSerialNumber As String
             Dim strHeaderTable As String = ""
             Dim strsql As String = ""
-            Dim tyAC As Integer = 0
+            Dim iBillCounter As Integer = 0
             Dim where As String = ""
             Dim bAccountChild As Boolean = False
 
             Select Case iTransactionEntry
                 Case TransactionEntry.Purchase
                     strHeaderTable = "PurchaseHeader"
-                    ' Const_TIPAccount is 10, the same value as VoucherType.Purchase. Changing
-                    ' that constant changes which vouchers this query reads.
-                    strsql = "SELECT V.VoucherID, O.OptionData FROM VoucherMaster AS V INNER JOIN OptionChild AS O ON O.OptionID = V.VoucherOptionID WHERE O.OptionTypeID = " & OptionType.PurchaseOption & " AND V.VoucherTypeID = " & Const_TIPAccount
-                    AccountChildDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
+                    strsql = "SELECT V.VoucherID, O.OptionData FROM VoucherMaster AS V INNER JOIN OptionChild AS O ON O.OptionID = V.VoucherOptionID WHERE O.OptionTypeID = " & OptionType.PurchaseOption & " AND V.VoucherTypeID = " & VoucherType.Purchase
+                    VoucherOptionDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
                     ' The tax subquery sums each of the four tax slots per tax ID and bill, then
                     ' groups again across slots. A tax ID used in two slots thus gives one row
                     ' with the combined amount. Sums of zero are dropped. The LEFT JOIN keeps
@@ -641,7 +639,7 @@ Public Module Module1
                 Case TransactionEntry.PurchaseReturn
                     strHeaderTable = "PurchaseReturnHeader"
                     strsql = "SELECT V.VoucherID, O.OptionData FROM VoucherMaster AS V INNER JOIN OptionChild AS O ON O.OptionID = V.VoucherOptionID WHERE O.OptionTypeID = " & OptionType.PurchaseReturnOption & " AND V.VoucherTypeID = " & VoucherType.PurchaseReturn
-                    AccountChildDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
+                    VoucherOptionDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
                     strsql = "SELECT H.VoucherDate, H.VchIDPrefix, H.VchIDYMD, H.VchNumber, H.VoucherID, H.Narration, H.CreateLocationID, H.LocationID, H.ModifyLocationID, H.AccountSerialNumber, 0 AS OtherDiscount, 0 AS OtherCharges, 0 AS RoundOffAmt, H.PurchaseAccountID AS Ledger, H.AccountID, H.BillAmount, H.SupplierRef, H.Narration, UserID, TaxTotal, ISNULL(D.TaxAccount, 0) AS TaxAccount, ISNULL(D.TaxAmt, 0) AS TaxAmt, H.SerialNumber " & _
                                "FROM PurchaseReturnHeader AS H LEFT JOIN " & _
                                "(SELECT TaxAccount, SUM(TaxAmt) AS TaxAmt, SerialNumber FROM " & _
@@ -653,7 +651,7 @@ Public Module Module1
                 Case TransactionEntry.Sale
                     strHeaderTable = "SaleHeader"
                     strsql = "SELECT V.VoucherID, O.OptionData FROM VoucherMaster AS V INNER JOIN OptionChild AS O ON O.OptionID = V.VoucherOptionID WHERE O.OptionTypeID = " & OptionType.SalesOption & " AND V.VoucherTypeID = " & VoucherType.Sale
-                    AccountChildDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
+                    VoucherOptionDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
 
                     ' The payment lines are netted as Amount minus ReturnAmount and grouped per
                     ' account, mode type, reference and bill. Lines that net to zero are left out.
@@ -679,7 +677,7 @@ Public Module Module1
                 Case TransactionEntry.SaleReturn
                     strHeaderTable = "SaleReturnHeader"
                     strsql = "SELECT V.VoucherID, O.OptionData FROM VoucherMaster AS V INNER JOIN OptionChild AS O ON O.OptionID = V.VoucherOptionID WHERE O.OptionTypeID = " & OptionType.SalesReturnOption & " AND V.VoucherTypeID = " & VoucherType.SaleReturn
-                    AccountChildDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
+                    VoucherOptionDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
 
                     strsql = "SELECT M.AccountID, M.MOPTypeID, SUM(P.Amount - P.ReturnAmount) AS Amount, P.RefName, P.SerialNumber " & _
                              "FROM (SaleReturnHeader AS H INNER JOIN SaleReturnPayment AS P ON P.SerialNumber = H.SerialNumber) LEFT JOIN ModeOfPayment AS M ON P.MOPID = M.MOPID " & _
@@ -700,7 +698,7 @@ Public Module Module1
                 Case TransactionEntry.SaleOrder
                     strHeaderTable = "SaleOrderHeader"
                     strsql = "SELECT V.VoucherID, O.OptionData FROM VoucherMaster AS V INNER JOIN OptionChild AS O ON O.OptionID = V.VoucherOptionID WHERE O.OptionTypeID = " & OptionType.SaleOrderOption & " AND V.VoucherTypeID = " & VoucherType.SaleOrder
-                    AccountChildDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
+                    VoucherOptionDataSet = clsDataAccess.ExecuteDataSet(MainConnectionString, strsql)
 
                     strsql = "SELECT M.AccountID, M.MOPTypeID, SUM(P.Amount - P.ReturnAmount) AS Amount, P.RefName, P.SerialNumber " & _
                              "FROM (SaleOrderHeader AS H INNER JOIN SaleOrderPayment AS P ON P.SerialNumber = H.SerialNumber) LEFT JOIN ModeOfPayment AS M ON P.MOPID = M.MOPID " & _
@@ -732,9 +730,9 @@ Public Module Module1
                     ' then "AccountSerialNumber1". The master insert, the child and reference
                     ' rows, and the header back-update all name the same placeholder, so they
                     ' resolve to one new TransactionMaster serial.
-                    strAccountSerialNumber = "AccountSerialNumber" & tyAC
-                    RFPSerialNumber = objectDataTable.Rows(iRowNumber).Item("SerialNumber")
-                    TableRows = AccountChildDataSet.Tables(0).Select("VoucherID = " & objectDataTable.Rows(iRowNumber).Item("VoucherID"))
+                    strAccountSerialNumber = "AccountSerialNumber" & iBillCounter
+                    dblBillSerialNumber = objectDataTable.Rows(iRowNumber).Item("SerialNumber")
+                    TableRows = VoucherOptionDataSet.Tables(0).Select("VoucherID = " & objectDataTable.Rows(iRowNumber).Item("VoucherID"))
                     If iTransactionEntry = TransactionEntry.Sale Or iTransactionEntry = TransactionEntry.SaleReturn Or iTransactionEntry = TransactionEntry.SaleOrder Then SalePaymentRows = SalePaymentDataSet.Tables(0).Select("SerialNumber = " & objectDataTable.Rows(iRowNumber).Item("SerialNumber"))
 
                     ' If no option row matches this VoucherID, the option XML left by the previous
@@ -809,14 +807,14 @@ Public Module Module1
                                     ' Adjusting a credit note or a sale order settles an existing
                                     ' reference (AgainstRef). Issuing a credit note opens a new
                                     ' one.
-                                    Dim bRefType As RefType = IIf(SalePaymentRows(SalePayRowCounter).Item("MOPTypeID") = MopType.CreditNoteAdjusted Or SalePaymentRows(SalePayRowCounter).Item("MOPTypeID") = MopType.SalesOrderAdjust, RefType.AgainstRef, RefType.NewRef)
+                                    Dim iRefType As RefType = IIf(SalePaymentRows(SalePayRowCounter).Item("MOPTypeID") = MopType.CreditNoteAdjusted Or SalePaymentRows(SalePayRowCounter).Item("MOPTypeID") = MopType.SalesOrderAdjust, RefType.AgainstRef, RefType.NewRef)
                                     InsertIntoAccountChild(objectDataTable.Rows(iRowNumber).Item("AccountSerialNumber"), iToBy, iContraID, iLedgerID, dblDrAmt, dblCrAmt, strAccountSerialNumber)
                                     ' With no RefName, a reference is generated as "CRN/" plus the
                                     ' voucher serial, for example "CRN/125".
                                     If SalePaymentRows(SalePayRowCounter).Item("RefName") = "" Then
-                                        InsertIntoRef(objectDataTable.Rows(iRowNumber).Item("BillReference"), objectDataTable.Rows(iRowNumber).Item("AccountSerialNumber"), iContraID, objectDataTable.Rows(iRowNumber).Item("VoucherDate").ToString, bRefType, iToBy, dblDrAmt, dblCrAmt, True, "CRN/", , strAccountSerialNumber)
+                                        InsertIntoRef(objectDataTable.Rows(iRowNumber).Item("BillReference"), objectDataTable.Rows(iRowNumber).Item("AccountSerialNumber"), iContraID, objectDataTable.Rows(iRowNumber).Item("VoucherDate").ToString, iRefType, iToBy, dblDrAmt, dblCrAmt, True, "CRN/", , strAccountSerialNumber)
                                     Else
-                                        InsertIntoRef(SalePaymentRows(SalePayRowCounter).Item("RefName"), objectDataTable.Rows(iRowNumber).Item("AccountSerialNumber"), iContraID, objectDataTable.Rows(iRowNumber).Item("VoucherDate").ToString, bRefType, iToBy, dblDrAmt, dblCrAmt, False, , , strAccountSerialNumber)
+                                        InsertIntoRef(SalePaymentRows(SalePayRowCounter).Item("RefName"), objectDataTable.Rows(iRowNumber).Item("AccountSerialNumber"), iContraID, objectDataTable.Rows(iRowNumber).Item("VoucherDate").ToString, iRefType, iToBy, dblDrAmt, dblCrAmt, False, , , strAccountSerialNumber)
                                     End If
 
                                 Case MopType.CreditSale
@@ -931,7 +929,7 @@ Public Module Module1
                         ' InsertIntoAccountChild drops that row. After the loop, iRowNumber points
                         ' at the next bill. The code below therefore reads this bill through
                         ' iRowNumber - 1.
-                        Do While (RFPSerialNumber = objectDataTable.Rows(iRowNumber).Item("SerialNumber")) And (iRowNumber < objectDataTable.Rows.Count)
+                        Do While (dblBillSerialNumber = objectDataTable.Rows(iRowNumber).Item("SerialNumber")) And (iRowNumber < objectDataTable.Rows.Count)
                             iToBy = IIf(iTransactionEntry = TransactionEntry.Purchase, 43, 42)
                             dblDrAmt = IIf(iToBy = 43, Math.Abs(objectDataTable.Rows(iRowNumber).Item("TaxAmt")), 0)
                             dblCrAmt = IIf(iToBy = 42, Math.Abs(objectDataTable.Rows(iRowNumber).Item("TaxAmt")), 0)
@@ -1037,7 +1035,7 @@ Public Module Module1
                             ' current SerialNumber. It is the only place in the sale branch that
                             ' sets bAccountChild, so a sale-type bill is always executed. For a
                             ' sale order it only advances past the rows, with no tax entries.
-                            Do While (RFPSerialNumber = objectDataTable.Rows(iRowNumber).Item("SerialNumber")) And (iRowNumber < objectDataTable.Rows.Count)
+                            Do While (dblBillSerialNumber = objectDataTable.Rows(iRowNumber).Item("SerialNumber")) And (iRowNumber < objectDataTable.Rows.Count)
                                 If iTransactionEntry <> TransactionEntry.SaleOrder Then
                                     ' In VB, And binds tighter than Or. A sale return therefore
                                     ' always debits (43), and a sale credits (42) unless its tax
@@ -1077,7 +1075,7 @@ Public Module Module1
                     End If
                     bAccountChild = False
                     If iRowNumber > objectDataTable.Rows.Count Then Exit Do
-                    tyAC += 1
+                    iBillCounter += 1
                 Loop
             End If
             objectDataTable = Nothing
@@ -1180,14 +1178,14 @@ Public Module Module1
     Public Function GetOptionData(ByVal strXML As String, ByVal iOptionID As OptionID) As String
         Dim strRet As String = ""
         Try
-            Dim XDocBusCurrDoc As XElement = XElement.Parse(strXML)
+            Dim xOptions As XElement = XElement.Parse(strXML)
             Dim ChildNode As XElement
-            For Each ChildNode In XDocBusCurrDoc.Elements()
+            For Each ChildNode In xOptions.Elements()
                 ' A child name shorter than five characters throws, and the whole lookup then
                 ' returns "".
                 If Val(ChildNode.Name.LocalName.Substring(5)) = iOptionID Then strRet = ChildNode.Value
             Next
-            XDocBusCurrDoc.RemoveAll()
+            xOptions.RemoveAll()
             Return strRet
         Catch ex As Exception
             Return ""
