@@ -33,8 +33,7 @@ Public Class clsXmlUtility
         Delete = 2
     End Enum
     Private Shared Function GetDeleteCommand(ByVal xElement As XElement) As String
-        Dim sCommand As String = " WHERE " + xElement.Value
-        Return sCommand
+        Return " WHERE " + xElement.Value
     End Function
     Private Shared Function GetUpdateCommand(ByVal xElement As XElement, ByVal sIDColumnName As String) As String
         Dim sCommand As String = " set "
@@ -284,13 +283,12 @@ Public Class clsXmlUtility
                 listColumnNameValue.Clear()
                 If xElement.HasElements Then
                     If xElement.Attributes("Version").Any = False Then
-                        xElement.Add(New XAttribute("Version", 1.0001))
+                        xElement.Add(New XAttribute("Version", POSExeVersion))
                     End If
                 End If
 
                 'Get updated serial number
-                Dim strServer As String = iCurrentLocationID
-                Dim dblSerial As Double = clsXmlUtility.GenerateSerialNumber(sqlConnection, "OutboxData", "ID", strServer, my_Transaction)
+                Dim dblSerial As Double = clsXmlUtility.GenerateSerialNumber(sqlConnection, "OutboxData", "ID", iCurrentLocationID, my_Transaction)
 
                 sbSQL = New StringBuilder
                 sbSQL.Append("insert into OutBoxData(ID, OutBoxXML, LocationID,IsResponse) values(@ID, @OutboxXML,@LocationId, @IsResponse)")
@@ -663,9 +661,9 @@ Public Class clsXmlUtility
         End If
 
 
-        Dim xElementDelete As New XElement("sql", sQuery)
+        Dim xElementQuery As New XElement("sql", sQuery)
 
-        xElement.Add(xElementDelete)
+        xElement.Add(xElementQuery)
     End Sub
 #Region "Function"
     Public Shared Function GenerateSerialNumber(ByVal SQLConnection As SqlConnection, ByVal strTableName As String, ByVal strFieldName As String, ByVal iLocationID As Integer, ByVal mytransaction As SqlTransaction) As Double
@@ -715,8 +713,8 @@ Public Class clsXmlUtility
         Using mySQLDataReader As SqlDataReader = mySQLCommand.ExecuteReader
             While mySQLDataReader.Read
                 iStaringNumber = CType(mySQLDataReader.GetValue(0), Integer)
-                strPrefix = CType(mySQLDataReader.GetString(1), String)
-                strFormatType = CType(mySQLDataReader.GetString(2), String)
+                strPrefix = mySQLDataReader.GetString(1)
+                strFormatType = mySQLDataReader.GetString(2)
             End While
         End Using
 
@@ -772,25 +770,25 @@ Public Class clsXmlUtility
             strLastnumber = CType(mySQLCommand.ExecuteScalar, String)
             If strLastnumber = "" Then
                 Select Case iNoOfChar
-                    Case 1
+                    Case NoOfChar.OneDigit
                         strLastnumber = "0"
-                    Case 2
+                    Case NoOfChar.TwoDigit
                         strLastnumber = "00"
-                    Case 3
+                    Case NoOfChar.ThreeDigit
                         strLastnumber = "000"
-                    Case 4
+                    Case NoOfChar.FourDigit
                         strLastnumber = "0000"
-                    Case 5
+                    Case NoOfChar.FiveDigit
                         strLastnumber = "00000"
-                    Case 6
+                    Case NoOfChar.SixDigit
                         strLastnumber = "000000"
-                    Case 7
+                    Case NoOfChar.SevenDigit
                         strLastnumber = "0000000"
-                    Case 8
+                    Case NoOfChar.EightDigit
                         strLastnumber = "00000000"
-                    Case 9
+                    Case NoOfChar.NineDigit
                         strLastnumber = "000000000"
-                    Case 10
+                    Case NoOfChar.TenDigit
                         strLastnumber = "0000000000"
 
                 End Select
@@ -807,7 +805,6 @@ Public Class clsXmlUtility
     End Function
     Public Shared Function GenerateCharID(ByVal SQLConnection As SqlConnection, ByVal strTable As String, ByVal strField As String, ByVal iNoOfChar As NoOfChar, ByVal iBase As Base, ByVal mytransaction As SqlTransaction) As String
         Dim mySQLCommand As SqlCommand = Nothing
-        Dim strNewNumber As String
         Dim strLastnumber As String = ""
         Dim strSelect As New Text.StringBuilder
 
@@ -817,33 +814,31 @@ Public Class clsXmlUtility
         strLastnumber = CType(mySQLCommand.ExecuteScalar, String)
         If strLastnumber = "" Then
             Select Case iNoOfChar
-                Case 1
+                Case NoOfChar.OneDigit
                     strLastnumber = "0"
-                Case 2
+                Case NoOfChar.TwoDigit
                     strLastnumber = "00"
-                Case 3
+                Case NoOfChar.ThreeDigit
                     strLastnumber = "000"
-                Case 4
+                Case NoOfChar.FourDigit
                     strLastnumber = "0000"
-                Case 5
+                Case NoOfChar.FiveDigit
                     strLastnumber = "00000"
-                Case 6
+                Case NoOfChar.SixDigit
                     strLastnumber = "000000"
-                Case 7
+                Case NoOfChar.SevenDigit
                     strLastnumber = "0000000"
-                Case 8
+                Case NoOfChar.EightDigit
                     strLastnumber = "00000000"
-                Case 9
+                Case NoOfChar.NineDigit
                     strLastnumber = "000000000"
-                Case 10
+                Case NoOfChar.TenDigit
                     strLastnumber = "0000000000"
 
             End Select
         End If
 
-        strNewNumber = ReturnNewNumber(strLastnumber, iBase)
-
-        Return strNewNumber
+        Return ReturnNewNumber(strLastnumber, iBase)
 
     End Function
     Public Shared Function ReturnNewNumber(ByVal strLastNumber As String, ByVal ibase As Base) As String
