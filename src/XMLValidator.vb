@@ -140,11 +140,9 @@ Public Class XMLValidator
     End Sub
 
     Private Function ReturnField(ByVal xElement As IEnumerable(Of XElement), ByVal strTable As String, ByVal strField As String) As Decimal
-        Dim FunctionReturnValue As Decimal
         Dim xNewElement = (From X1 In xElement Where X1.Attribute("Table").Value = strTable.ToLower)
         ' A missing table or field sums to 0 instead of throwing.
-        FunctionReturnValue = xNewElement.Elements(strField.ToLower).Sum(Function(x) Decimal.Parse(x.Value))
-        Return FunctionReturnValue
+        Return xNewElement.Elements(strField.ToLower).Sum(Function(x) Decimal.Parse(x.Value))
     End Function
 
     ''' <summary>

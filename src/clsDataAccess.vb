@@ -25,8 +25,7 @@ Public Class clsDataAccess
     ''' and a returned reader keeps its connection until it is closed.
     ''' </summary>
     Private Shared Function CreateConnection(ByVal sConnString As String) As Database
-        Dim db As Database = New SqlDatabase(sConnString)
-        Return db
+        Return New SqlDatabase(sConnString)
     End Function
 
     ' ************************************************************************************************************
@@ -605,9 +604,7 @@ Public Class clsDataAccess
     Public Shared Function ExecuteScalar(ByVal cnTemp As Database, ByVal commandText As String) As Object
         ' This returns the first column of the first row. The result is Nothing when there are no
         ' rows and DBNull.Value when that cell is NULL. The default timeout of 30 seconds applies.
-        Dim o As Object = cnTemp.ExecuteScalar(CommandType.Text, commandText)
-
-        Return o
+        Return cnTemp.ExecuteScalar(CommandType.Text, commandText)
     End Function
 
     ' ************************************************************************************************************
