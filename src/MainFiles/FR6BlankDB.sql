@@ -468,7 +468,7 @@ CREATE TABLE RateTypeMaster (
     CONSTRAINT UQ_RateTypeMaster_RateTypeName UNIQUE (RateTypeName)
 );
 
--- The unique keys' names carry the column names: the retry at frmTransfer.10.vb tells a
+-- The unique keys' names carry the column names: the retry at frmTransfer.ColorProductMasters.vb tells a
 -- duplicate UPCEAN from a duplicate ProductName by the text of the message.
 CREATE TABLE ProductMaster (
     ProductID nvarchar(20) COLLATE NOCASE NOT NULL,
@@ -503,7 +503,7 @@ CREATE TABLE ProductMaster (
     CONSTRAINT UQ_ProductMaster_UPCEAN UNIQUE (UPCEAN)
 );
 
--- frmTransfer_New.vb:157 recognises a repeated child by "PRIMARY KEY" and this name.
+-- frmTransfer.ProductChildUserLayoutMasters.vb:157 recognises a repeated child by "PRIMARY KEY" and this name.
 CREATE TABLE ProductChildMaster (
     ProductID nvarchar(20) COLLATE NOCASE NOT NULL,
     ChildID nvarchar(10) COLLATE NOCASE NOT NULL,
